@@ -1,0 +1,4 @@
+Partial Public Class frmProfile
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,2 @@
+Namespace InTheHand.Data.Adoce
+End Namespace

@@ -83,8 +83,8 @@ Public Class frmViewBirthday
                     ' New Year. For example, today Dec 30 and birthday Jan 1 gives -363 and 2,
                     ' which falls within 2 days. DateSerial moves Feb 29 to Mar 1 in non-leap
                     ' years.
-                    dtStart = DateSerial(Year(Now), Month(objData.Birthday), Day(objData.Birthday))
-                    dtEnd = DateSerial(Year(Now) + 1, Month(objData.Birthday), Day(objData.Birthday))
+                    dtStart = DateSerial(Year(Now), Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
+                    dtEnd = DateSerial(Year(Now) + 1, Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
                     ' DateValue drops the time of day, so a birthday today counts as 0 days.
                     dtNow = DateValue(Now)
                     lDaysFromB = DateDiff(DateInterval.DayOfYear, dtNow, dtStart)

@@ -17,7 +17,7 @@ Module modSearch
 
         ' If BegProcess refuses, the sub leaves before the Try, so EndProcess is only called for a
         ' search that actually began.
-        If BegProcess(enmProcessor.PopulateSearch) = False Then Exit Sub
+        If BegProcess(ciProcSearchList) = False Then Exit Sub
 
         Try
 
@@ -31,7 +31,7 @@ Module modSearch
             For Each oContact In pOLA.Contacts.Items
                 ' Checked on every item so a stop request ends the loop; DoEvents below lets that
                 ' request be handled while the search runs.
-                If ShouldProcessStop(enmProcessor.PopulateSearch) = True Then Exit For
+                If ShouldProcessStop(ciProcSearchList) = True Then Exit For
                 If IsContactShown(oContact, sSearch) Then
                     ' Icon index doubles as the item kind: 0 company, 3 contact.
                     ' ShowSearchItemDetails branches on these same numbers.
@@ -52,7 +52,7 @@ Module modSearch
 
             '/ find appointments
             For Each oAppoint In pOLA.Calendar.Items
-                If ShouldProcessStop(enmProcessor.PopulateSearch) = True Then Exit For
+                If ShouldProcessStop(ciProcSearchList) = True Then Exit For
                 If IsAppointmentShown(oAppoint, sSearch) Then
                     lType = GetAppointIcon(oAppoint)
                     sName = GetAppointName(oAppoint)
@@ -76,7 +76,7 @@ Module modSearch
 
             '/ find tasks
             For Each oTask In pOLA.Tasks.Items
-                If ShouldProcessStop(enmProcessor.PopulateSearch) = True Then Exit For
+                If ShouldProcessStop(ciProcSearchList) = True Then Exit For
                 If IsTaskShown(oTask, sSearch) Then
                     sName = GetTaskName(oTask)
                     ' 16 is a completed task, 17 an open one; both open the task viewer.
@@ -107,7 +107,7 @@ Module modSearch
             Current = Cursors.Default
             MsgBox("Error searching items: " & ex.Message)
         Finally
-            EndProcess(enmProcessor.PopulateSearch)
+            EndProcess(ciProcSearchList)
         End Try
 
     End Sub

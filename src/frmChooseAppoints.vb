@@ -136,10 +136,10 @@ Public Class frmChooseAppoints
 				.FullRowSelect = True
 				' With a width of 232 the columns get 132, 93 and 39 pixels; the ID column is
 				' hidden at width 0.
-				.Columns.Add(New ColHeader("Appointment", CInt((.Width * 5.7) / 10), HorizontalAlignment.Left, True, ColDataType.tpString))
-				.Columns.Add(New ColHeader("Starts", CInt((.Width * 4) / 10), HorizontalAlignment.Left, False, ColDataType.tpDate))
-				.Columns.Add(New ColHeader("Ends", CInt((.Width * 1.7) / 10), HorizontalAlignment.Left, False, ColDataType.tpDate))
-				.Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColDataType.tpInt))
+				.Columns.Add(New ColHeader("Appointment", CInt((.Width * 5.7) / 10), HorizontalAlignment.Left, True, ColHeader.eDataType.iString))
+				.Columns.Add(New ColHeader("Starts", CInt((.Width * 4) / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+				.Columns.Add(New ColHeader("Ends", CInt((.Width * 1.7) / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+				.Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
 			End With
 			Me.BackColor = clrEditable4
 			Call RefreshForm()

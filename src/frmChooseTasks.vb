@@ -139,12 +139,12 @@ Public Class frmChooseTasks
                 .FullRowSelect = True
                 ' At a list width of 232 the four columns come to 132, 93, 39 and 0 pixels.
                 .Columns.Add(New ColHeader("Task", _
-                    CInt(.Width * 5.7 / 10), HorizontalAlignment.Left, True, DataType.gtString))
+                    CInt(.Width * 5.7 / 10), HorizontalAlignment.Left, True, ColHeader.eDataType.iString))
                 .Columns.Add(New ColHeader("Starts", _
-                    CInt(.Width * 4 / 10), HorizontalAlignment.Left, False, DataType.gtDate))
+                    CInt(.Width * 4 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
                 .Columns.Add(New ColHeader("Due", _
-                    CInt(.Width * 1.7 / 10), HorizontalAlignment.Left, False, DataType.gtDate))
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, DataType.gtNumeric))
+                    CInt(.Width * 1.7 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
             BackColor = clrEditable4

@@ -133,21 +133,21 @@ Public Class frmEditFeature
                 ' Importance is stored as 0, 1 or 2. On load, any value other than 0 or 1 shows as
                 ' High.
                 If optImpLow.Checked = True Then
-                    adoRs.Fields(sFldImp).Value = 0 'IMP_LOW
+                    adoListRS.Fields(sFldImp).Value = 0 'IMP_LOW
                 ElseIf optImpNormal.Checked = True Then
-                    adoRs.Fields(sFldImp).Value = 1 'IMP_NORMAL
+                    adoListRS.Fields(sFldImp).Value = 1 'IMP_NORMAL
                 Else
-                    adoRs.Fields(sFldImp).Value = 2 'IMP_HIGH
+                    adoListRS.Fields(sFldImp).Value = 2 'IMP_HIGH
                 End If
 
-                If sFldDesc <> "" Then adoRs.Fields(sFldDesc).Value = txtDesc.Text
-                If sFldDefValue <> "" Then adoRs.Fields(sFldDefValue).Value = txtDefValue.Text
+                If sFldDesc <> "" Then adoListRS.Fields(sFldDesc).Value = txtDesc.Text
+                If sFldDefValue <> "" Then adoListRS.Fields(sFldDefValue).Value = txtDefValue.Text
 
                 If sFldURL <> "" Then   'flag to hold if value field has hyperlink
                     If cbURL.Checked = True Then
-                        adoRs.Fields(sFldURL).Value = 1
+                        adoListRS.Fields(sFldURL).Value = 1
                     Else
-                        adoRs.Fields(sFldURL).Value = 0
+                        adoListRS.Fields(sFldURL).Value = 0
                     End If
                 End If
 

@@ -154,11 +154,11 @@ Public Class frmViewBirthday
                 .Activation = ItemActivation.OneClick
                 ' The widths are 30%, 31% and 35% of the list width. A width of 232 gives about
                 ' 70, 72 and 81.
-                .Columns.Add(New ColHeader("First", .Width * 3 / 10, HorizontalAlignment.Left, False, CStd.Alpha))
-                .Columns.Add(New ColHeader("Last", .Width * 3.1 / 10, HorizontalAlignment.Left, False, CStd.Alpha))
-                .Columns.Add(New ColHeader("Birthday", .Width * 3.5 / 10, HorizontalAlignment.Left, False, CStd.Date))
+                .Columns.Add(New ColHeader("First", .Width * 3 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Last", .Width * 3.1 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Birthday", .Width * 3.5 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
                 ' A zero width keeps this column out of view.
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, CStd.Numeric))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
             Me.BackColor = clrEditable2

@@ -213,9 +213,9 @@ Public Class frmViewDocs
                 .FullRowSelect = True
                 ' The URL column takes 99% of the list width, for example CInt(232 * 9.9 / 10) =
                 ' 230. The Date and ID columns are zero width and stay hidden.
-                .Columns.Add(New ColHeader("URL", CInt(.Width * 9.9 / 10), HorizontalAlignment.Left, True, ColHeader.eHdrJust.hdrString))
-                .Columns.Add(New ColHeader("Date", .Width * 0, HorizontalAlignment.Left, False, ColHeader.eHdrJust.hdrDate))
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eHdrJust.hdrID))
+                .Columns.Add(New ColHeader("URL", CInt(.Width * 9.9 / 10), HorizontalAlignment.Left, True, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Date", .Width * 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
             Me.BackColor = clrEditable3
             bUpdated = False

@@ -286,12 +286,12 @@ Public Class frmViewEmployees
                 ' The ID column must stay the last one added, because the add-employee check reads
                 ' the OID from the last column. With a list width of 232, these three widths come
                 ' to 70, 72 and 81.
-                .Columns.Add(New ColHeader("First", CInt(.Width * 3 / 10), HorizontalAlignment.Left, False, ListSortTypes.SortText))
-                .Columns.Add(New ColHeader("Last", CInt(.Width * 3.1 / 10), HorizontalAlignment.Left, False, ListSortTypes.SortText))
-                .Columns.Add(New ColHeader("Company", CInt(.Width * 3.5 / 10), HorizontalAlignment.Left, False, ListSortTypes.SortText))
+                .Columns.Add(New ColHeader("First", CInt(.Width * 3 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Last", CInt(.Width * 3.1 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Company", CInt(.Width * 3.5 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
                 ' A width of 0 hides the OID column while keeping it available to the selection
                 ' and sorting helpers.
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ListSortTypes.SortNumber))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
             Me.BackColor = clrEditable3

@@ -477,10 +477,10 @@ Public Class frmViewTasks
                 ' Widths are fractions of the list width. For the 224 px list that gives 128, 90
                 ' and 38 px, which together exceed the width. The ID column has width 0, so it is
                 ' hidden but still readable.
-                .Columns.Add(New ColHeader("Subject", CInt(.Width * 5.7 / 10), HorizontalAlignment.Left, False, DataType.STRING))
-                .Columns.Add(New ColHeader("Starts", CInt(.Width * 4 / 10), HorizontalAlignment.Left, False, DataType.DTTM))
-                .Columns.Add(New ColHeader("Due", CInt(.Width * 1.7 / 10), HorizontalAlignment.Left, False, DataType.DTTM))
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, DataType.LONG))
+                .Columns.Add(New ColHeader("Subject", CInt(.Width * 5.7 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Starts", CInt(.Width * 4 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("Due", CInt(.Width * 1.7 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
             Me.BackColor = clrEditable3

@@ -38,6 +38,16 @@ Module modGlobals
     Public Const ciIconTypePersGroup = 24
     Public Const ciIconTypeCategory = 25
 
+    ' tree node images: TIMG_CATEGORY_OPEN is a personal group node; no node shows TIMG_COMPANY_OPEN
+    Public Enum eTreeImg
+        TIMG_COMPANY = ciIconTypeCompany
+        TIMG_COMPANY_OPEN = ciIconTypePersonal
+        TIMG_DEPARTMENT = ciIconTypeDepartment
+        TIMG_CONTACT = ciIconTypePerson
+        TIMG_CATEGORY_OPEN = ciIconTypePersGroup
+        TIMG_CATEGORY = ciIconTypeCategory
+    End Enum
+
     ' importance/priority constants
     Public Const ciImpHigh = 2
     Public Const ciImpNormal = 1

@@ -83,8 +83,8 @@ Public Class frmViewBirthday
                     ' New Year. For example, today Dec 30 and birthday Jan 1 gives -363 and 2,
                     ' which falls within 2 days. DateSerial moves Feb 29 to Mar 1 in non-leap
                     ' years.
-                    dtStart = DateSerial(Year(Now), Month(objData.Birthday), Day(objData.Birthday))
-                    dtEnd = DateSerial(Year(Now) + 1, Month(objData.Birthday), Day(objData.Birthday))
+                    dtStart = DateSerial(Year(Now), Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
+                    dtEnd = DateSerial(Year(Now) + 1, Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
                     ' DateValue drops the time of day, so a birthday today counts as 0 days.
                     dtNow = DateValue(Now)
                     lDaysFromB = DateDiff(DateInterval.DayOfYear, dtNow, dtStart)
@@ -154,11 +154,11 @@ Public Class frmViewBirthday
                 .Activation = ItemActivation.OneClick
                 ' The widths are 30%, 31% and 35% of the list width. A width of 232 gives about
                 ' 70, 72 and 81.
-                .Columns.Add(New ColHeader("First", .Width * 3 / 10, HorizontalAlignment.Left, False, CStd.Alpha))
-                .Columns.Add(New ColHeader("Last", .Width * 3.1 / 10, HorizontalAlignment.Left, False, CStd.Alpha))
-                .Columns.Add(New ColHeader("Birthday", .Width * 3.5 / 10, HorizontalAlignment.Left, False, CStd.Date))
+                .Columns.Add(New ColHeader("First", .Width * 3 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Last", .Width * 3.1 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Birthday", .Width * 3.5 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
                 ' A zero width keeps this column out of view.
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, CStd.Numeric))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
             Me.BackColor = clrEditable2

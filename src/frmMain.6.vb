@@ -175,7 +175,7 @@ Partial Public Class frmMain
                     oCont.Categories = ""
 				End If
             Else
-                Dim oItem As Contact = CType(pOLA.GetItemFromOid(lID, ItemType.olContactItem), Contact)
+                Dim oItem As Contact = CType(pOLA.GetItemFromOid(lID, ItemType.Contact), Contact)
                 ' Categories are read before the company item is disposed.
                 Dim sCatOrig As Object = oItem.Categories
                 oItem.Dispose()

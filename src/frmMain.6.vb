@@ -60,7 +60,7 @@ Partial Public Class frmMain
                     If lSelItemOID <> lParentID Then
                         curADO = AdoCreateRS()
                         Dim sSQL As String = "SELECT * FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & CStr(lSelItemOID)
-                        curADO.Open(sSQL, GetAdoCon(), LockType.adLockOptimistic, CommandType.Text)
+                        curADO.Open(sSQL, GetAdoCon(), LockType.Optimistic, CommandType.Text)
                         ' If a row already exists for this company, it is updated in place rather
                         ' than duplicated, and the node just added is removed from this branch.
                         If curADO.EOF Then curADO.AddNew() Else treeProfiles.SelectedNode.Nodes.Remove(tnCompanyNew)

@@ -107,7 +107,7 @@ Public Class frmSplash
 
             Dim sAppExePath As String
 
-            sAppExePath = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
+            sAppExePath = System.Reflection.Assembly.GetExecutingAssembly().Location
             sAppExePath = Path.GetDirectoryName(sAppExePath)
 
             'Get paths

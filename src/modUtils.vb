@@ -782,7 +782,7 @@ Module modUtils
                 sForm &= sPart
             End If
 
-            Dim oStr As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase
+            Dim oStr As String = System.Reflection.Assembly.GetExecutingAssembly.Location
             oStr = System.IO.Path.GetDirectoryName(oStr)
             If Not oStr.EndsWith("\") Then oStr &= "\"
             sFile = oStr & sForm & ".html"

@@ -1,2 +1,0 @@
-Namespace InTheHand.Data.Adoce
-End Namespace

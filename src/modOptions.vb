@@ -79,6 +79,7 @@ Module modOptions
         ElseIf Len(sValue) > 0 Then
             htOptions.Add(sName, sValue)
             Dim iID As Integer = AdoGetID("OPTIONS")
+            htOptID(sName) = iID
             ' Single quotes are doubled so names and values can hold apostrophes inside the SQL
             ' literals.
             sSQL = "INSERT INTO OPTIONS(OPT_ID, OPT_NAME, OPT_VALUE) VALUES(" & CStr(iID) & ", '" & Replace(sName, "'", "''") & "', '" & Replace(sValue, "'", "''") & "')"

@@ -17,9 +17,9 @@ Public Class DatabaseTests
             Init()
             Assert.True(File.Exists(sCdb))
             Assert.Equal(3, AdoGetRowCount("SELECT * FROM CONTACT_TEMPLATES"))
-            Assert.Equal(1, AdoGetFirstField("SELECT CT_ID FROM CONTACT_TEMPLATES WHERE CT_NAME='Common Company Profile'"))
-            Assert.Equal("Stock Exchange Symbol", AdoGetFirstField("SELECT CTD_NAME FROM CONTACT_TEMPLATE_DETAILS WHERE CTD_ID=2"))
-            Assert.Equal(False, AdoGetFirstField("SELECT CTD_DEPR FROM CONTACT_TEMPLATE_DETAILS WHERE CTD_ID=2"))
+            Assert.Equal(CObj(1), AdoGetFirstField("SELECT CT_ID FROM CONTACT_TEMPLATES WHERE CT_NAME='Common Company Profile'"))
+            Assert.Equal(CObj("Stock Exchange Symbol"), AdoGetFirstField("SELECT CTD_NAME FROM CONTACT_TEMPLATE_DETAILS WHERE CTD_ID=2"))
+            Assert.Equal(CObj(False), AdoGetFirstField("SELECT CTD_DEPR FROM CONTACT_TEMPLATE_DETAILS WHERE CTD_ID=2"))
         Finally
             TermADO()
         End Try
@@ -35,7 +35,7 @@ Public Class DatabaseTests
             SetOption(sName, "two")
             TermADO()
             Init()
-            Assert.Equal("two", AdoGetFirstField("SELECT OPT_VALUE FROM OPTIONS WHERE OPT_NAME='" & sName & "'"))
+            Assert.Equal(CObj("two"), AdoGetFirstField("SELECT OPT_VALUE FROM OPTIONS WHERE OPT_NAME='" & sName & "'"))
             Assert.Equal(1, AdoGetRowCount("SELECT * FROM OPTIONS WHERE OPT_NAME='" & sName & "'"))
             Assert.Equal("two", GetOption(sName))
         Finally

@@ -15,4 +15,22 @@ Friend Module TestEnv
         InitProcesses()
         sCurCategory = ""
     End Sub
+
+    ' Runs act on the first open form of type T once a modal dialog shows it, then closes that
+    ' form, so a handler that calls ShowDialog returns to the test.
+    Friend Sub WhenShown(Of T As Form)(ByVal act As Action(Of T))
+        Dim tmr As New Timer With {.Interval = 50}
+        AddHandler tmr.Tick, Sub()
+                                 For Each f As Form In Application.OpenForms
+                                     If TypeOf f Is T AndAlso f.Visible Then
+                                         tmr.Stop()
+                                         tmr.Dispose()
+                                         act(CType(f, T))
+                                         f.Close()
+                                         Return
+                                     End If
+                                 Next
+                             End Sub
+        tmr.Start()
+    End Sub
 End Module

@@ -60,6 +60,7 @@ Public Class AgendaTasksTests
         frm.btnFilter2.PerformClick()
         Assert.Equal("Inside", Names(frm.lstList2))
         frm.txtFilter2.Text = ""
+        ' As a click does: Mono raises CheckStateChanged for CheckState, not for Checked.
         frm.cbFrom2.CheckState = CheckState.Unchecked
         Assert.Equal("Before,Inside,Weekly", Names(frm.lstList2))
         frm.cbTo2.CheckState = CheckState.Unchecked

@@ -40,6 +40,32 @@ Public Class ProfileTests
         Return lvi.SubItems(1).Text
     End Function
 
+    ' As WhenShown, once the dialog has finished filling its lists (no job of modProc runs), as a
+    ' user would wait for it; a close while a list fills is refused.
+    Private Shared Sub WhenReady(Of T As Form)(ByVal act As Action(Of T))
+        Dim tmr As New Timer With {.Interval = 50}
+        AddHandler tmr.Tick, Sub()
+                                 For i As Integer = 1 To 16
+                                     If IsProcessRunning(i) Then Return
+                                 Next
+                                 For Each f As Form In Application.OpenForms
+                                     If TypeOf f Is T AndAlso f.Visible Then
+                                         tmr.Dispose()
+                                         act(CType(f, T))
+                                         f.Close()
+                                         Return
+                                     End If
+                                 Next
+                             End Sub
+        tmr.Start()
+    End Sub
+
+    ' The option cache of modOptions belongs to the database it was loaded from.
+    Private Shared Sub FreshOptions()
+        Fresh()
+        GetType(frmProfile).Assembly.GetType("SolviRa.modOptions").GetField("htOptions", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+    End Sub
+
     Private Shared Function Reload(ByVal c As Contact) As Contact
         Return pOLA.GetItemFromOid(c.Oid, ItemType.Contact)
     End Function
@@ -87,5 +113,75 @@ Public Class ProfileTests
         Assert.Equal(hold.Oid, CInt(AdoGetFirstField("SELECT CCO_PARENT_ID FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & co.Oid)))
         Assert.Equal(7, GetContactGroup(co.Oid, "Business"))
         Assert.Equal(7, GetContactGroup(emp.Oid, "Business"))
+    End Sub
+
+    <Fact>
+    Public Sub EditCategoriesPassesThemToEmployees()
+        Fresh()
+        Dim co As Contact = NewContact("", "", "Acme")
+        co.Categories = "Business" : co.Save()
+        Dim emp As Contact = NewContact("Ann", "Lee", "Acme")
+        Dim frm As frmProfile = Open(co)
+        Pick(frm, frm.lstDetails, "Categories")
+        Assert.Equal("...", frm.btnEditGroups.Text)
+        WhenShown(Of frmCategories)(Sub(f) f.AddCategory("VIP", True))
+        frm.btnEditGroups.PerformClick()
+        Assert.Equal("Business, VIP", Row(frm.lstDetails, "Categories"))
+        frm.Close() : frm.Dispose()
+        Assert.Equal("Business, VIP", Reload(emp).Categories)
+    End Sub
+
+    <Fact>
+    Public Sub RenameGroupFromGroupRow()
+        Fresh()
+        sCurCategory = "Business"
+        AdoUpdate("INSERT INTO PERSONAL_GROUPS(PG_ID, PG_CATEGORY, PG_NAME) VALUES(7, 'Business', 'Key accounts')")
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        Dim frm As frmProfile = Open(c)
+        Pick(frm, frm.lstDetails, "PersonalGroup")
+        WhenShown(Of frmEditGroups)(Sub(f) f.txtGroupName.Text = "Top accounts")
+        frm.btnEditGroups.PerformClick()
+        Assert.Equal("Top accounts", AdoGetFirstField("SELECT PG_NAME FROM PERSONAL_GROUPS WHERE PG_ID=7"))
+        Assert.Equal("Top accounts", frm.cmbDetails.Items(1).ToString())
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ShowAllAndAllowEditingToggles()
+        FreshOptions()
+        GetOption("Spouse") : SetOption("Spouse", "1")
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        Dim frm As frmProfile = Open(c, , False)
+        Assert.False(frm.txtDetails.Visible)
+        Assert.Null(Row(frm.lstDetails, "JobTitle"))
+        frm.mnuAllowEditing.PerformClick()
+        Assert.True(frm.txtDetails.Visible And frm.mnu2AllowEditing.Checked)
+        Assert.Equal("", Row(frm.lstDetails, "JobTitle"))
+        Assert.Null(Row(frm.lstDetails, "Spouse"))
+        frm.mnuShowAll.PerformClick()
+        Assert.True(frm.mnuList2ShowAll.Checked)
+        Assert.Equal("", Row(frm.lstDetails, "Spouse"))
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub DisplayOptionsHideRowAndSetDefaults()
+        FreshOptions()
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        c.JobTitle = "Boss" : c.Save()
+        Dim frm As frmProfile = Open(c, , False)
+        Assert.Equal("Boss", Row(frm.lstDetails, "JobTitle"))
+        WhenReady(Of frmOptions)(Sub(f)
+                                     For Each lvi As ListViewItem In f.lstDetails.Items
+                                         If lvi.Text = "Job Title" Then lvi.Checked = False
+                                     Next
+                                     ' A click, as Mono raises CheckStateChanged for a click but not for Checked set by code.
+                                     GetType(CheckBox).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f.cbDefaultAllowEditable, New Object() {EventArgs.Empty})
+                                 End Sub)
+        frm.mnuOptions.PerformClick()
+        Assert.Equal("1", AdoGetFirstField("SELECT OPT_VALUE FROM OPTIONS WHERE OPT_NAME='Job Title'"))
+        Assert.True(frm.mnuAllowEditing.Checked And frm.txtDetails.Visible)
+        Assert.Null(Row(frm.lstDetails, "JobTitle"))
+        frm.Close() : frm.Dispose()
     End Sub
 End Class

@@ -60,6 +60,29 @@ Public Class ProfileTests
         tmr.Start()
     End Sub
 
+    Private Declare Ansi Function dup Lib "libc" Alias "dup" (ByVal fd As Integer) As Integer
+    Private Declare Ansi Function dup2 Lib "libc" Alias "dup2" (ByVal fd As Integer, ByVal fd2 As Integer) As Integer
+    Private Declare Ansi Function close Lib "libc" Alias "close" (ByVal fd As Integer) As Integer
+    Private Declare Ansi Function open Lib "libc" Alias "open" (ByVal path As String, ByVal flags As Integer, ByVal mode As Integer) As Integer
+
+    ' What the coredll stand-in's ShellExecuteEx prints to the process's standard output during act.
+    Private Shared Function Shell(ByVal act As Action) As String
+        Dim sFile As String = IO.Path.GetTempFileName()
+        Dim fdSaved As Integer = dup(1)
+        Dim fd As Integer = open(sFile, 1, 0)
+        dup2(fd, 1) : close(fd)
+        Try
+            act()
+        Finally
+            dup2(fdSaved, 1) : close(fdSaved)
+        End Try
+        Return IO.File.ReadAllText(sFile).Trim()
+    End Function
+
+    Private Shared Sub Click(ByVal ctl As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, New Object() {EventArgs.Empty})
+    End Sub
+
     ' The option cache of modOptions belongs to the database it was loaded from.
     Private Shared Sub FreshOptions()
         Fresh()
@@ -176,12 +199,69 @@ Public Class ProfileTests
                                          If lvi.Text = "Job Title" Then lvi.Checked = False
                                      Next
                                      ' A click, as Mono raises CheckStateChanged for a click but not for Checked set by code.
-                                     GetType(CheckBox).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f.cbDefaultAllowEditable, New Object() {EventArgs.Empty})
+                                     Click(f.cbDefaultAllowEditable)
                                  End Sub)
         frm.mnuOptions.PerformClick()
         Assert.Equal("1", AdoGetFirstField("SELECT OPT_VALUE FROM OPTIONS WHERE OPT_NAME='Job Title'"))
         Assert.True(frm.mnuAllowEditing.Checked And frm.txtDetails.Visible)
         Assert.Null(Row(frm.lstDetails, "JobTitle"))
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub FullDetailsKeepsCompanyFiledUnderItsName()
+        Fresh()
+        Dim co As Contact = NewContact("", "", "Acme")
+        co.FileAs = "Old" : co.Save()
+        Dim frm As frmProfile = Open(co)
+        frm.mnuViewDetails.PerformClick()
+        Assert.Equal("Acme", Reload(co).FileAs)
+        Assert.Equal("Company 'Acme'", frm.lblName.Text)
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub SendMailOpensMailto()
+        Fresh()
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        c.Email1Address = "ann@example.org" : c.Save()
+        Dim frm As frmProfile = Open(c)
+        Assert.Equal("open mailto:ann@example.org", Shell(Sub() frm.mnuSendMail.PerformClick()))
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub StockExchangePageOfSymbolFeature()
+        Fresh()
+        Dim co As Contact = NewContact("", "", "Acme")
+        Dim frm As frmProfile = Open(co)
+        frm.tabPane.SelectedIndex = 1
+        Pick(frm, frm.lstProfile, AdoGetFirstField("SELECT CP_ID FROM CONTACT_PROFILES WHERE CP_DETAIL_ID=2 AND CP_CONTACT_ID=" & co.Oid).ToString())
+        frm.txtDetails2.Text = "ACME"
+        frm.tabPane.SelectedIndex = 0
+        Invoke(frm, "SaveUpdatedProfile")
+        Assert.Equal("open http://finance.yahoo.com/q?s=ACME", Shell(Sub() frm.mnuStockExchange.PerformClick()))
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub LinksOpenListsAndRecount()
+        Fresh()
+        Dim co As Contact = NewContact("", "", "Acme")
+        Dim frm As frmProfile = Open(co)
+        Assert.Equal("Notes: 0", frm.lblNote.Text)
+        AdoUpdate("INSERT INTO CONTACT_NOTES(CN_ID, CN_CONTACT_ID, CN_SUBJECT, CN_DATE, CN_NOTE) VALUES(1, " & co.Oid & ", 'Met', '2024-01-01 00:00:00', 'x')")
+        Dim iNotes As Integer = -1
+        WhenReady(Of frmViewNotes)(Sub(f) iNotes = f.lstListNotes.Items.Count)
+        Click(frm.lblNote)
+        Assert.Equal(1, iNotes)
+        Assert.Equal("Notes: 1", frm.lblNote.Text)
+        NewContact("Ann", "Lee", "Acme")
+        Dim iEmps As Integer = -1
+        WhenReady(Of frmViewEmployees)(Sub(f) iEmps = f.lstList.Items.Count)
+        frm.mnuEmployees.PerformClick()
+        Assert.Equal(1, iEmps)
+        Assert.Equal("Employees: 1", frm.mnuEmployees.Text)
         frm.Close() : frm.Dispose()
     End Sub
 End Class

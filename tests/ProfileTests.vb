@@ -22,8 +22,9 @@ Public Class ProfileTests
         Return frm
     End Function
 
-    Private Shared Sub Invoke(ByVal frm As frmProfile, ByVal sName As String)
-        GetType(frmProfile).GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, Nothing)
+    ' Runs a handler of frm that no control of a test can raise (a focus change).
+    Private Shared Sub Raise(ByVal frm As frmProfile, ByVal sName As String, ByVal sender As Object)
+        GetType(frmProfile).GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, New Object() {sender, EventArgs.Empty})
     End Sub
 
     ' Clicks the row with key sKey in lst (its ItemActivate follows a click).
@@ -82,6 +83,30 @@ Public Class ProfileTests
     Private Shared Sub Click(ByVal ctl As Control)
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, New Object() {EventArgs.Empty})
     End Sub
+
+    ' A template "Car": a lookup detail, a date detail and a link detail with a default value.
+    Private Shared Sub CarTemplate()
+        AdoUpdate("INSERT INTO CONTACT_TEMPLATES(CT_ID, CT_NAME, CT_DESC, CT_DEPR) VALUES(10, 'Car', 'A car', 0)")
+        AdoUpdate("INSERT INTO CONTACT_TEMPLATE_DETAILS(CTD_ID, CTD_TEMPLATE_ID, CTD_NAME, CTD_TYPE, CTD_IMPORTANCE, CTD_DEPR, CTD_LOOKUP, CTD_URL) VALUES(11, 10, 'Make', 8, 1, 0, 'SELECT PG_NAME FROM PERSONAL_GROUPS ORDER BY PG_NAME', 0)")
+        AdoUpdate("INSERT INTO CONTACT_TEMPLATE_DETAILS(CTD_ID, CTD_TEMPLATE_ID, CTD_NAME, CTD_TYPE, CTD_FORMAT, CTD_IMPORTANCE, CTD_DEPR, CTD_URL) VALUES(12, 10, 'Bought', 7, 2, 1, 0, 0)")
+        AdoUpdate("INSERT INTO CONTACT_TEMPLATE_DETAILS(CTD_ID, CTD_TEMPLATE_ID, CTD_NAME, CTD_TYPE, CTD_IMPORTANCE, CTD_DEPR, CTD_DEF_VALUE, CTD_URL) VALUES(13, 10, 'Site', 8, 1, 0, 'www.example.org', 1)")
+        AdoUpdate("INSERT INTO PERSONAL_GROUPS(PG_ID, PG_CATEGORY, PG_NAME) VALUES(1, 'X', 'Audi')")
+        AdoUpdate("INSERT INTO PERSONAL_GROUPS(PG_ID, PG_CATEGORY, PG_NAME) VALUES(2, 'X', 'Volvo')")
+    End Sub
+
+    ' Opens c on the Features tab with template "Car" applied.
+    Private Shared Function OpenWithCar(ByVal c As Contact) As frmProfile
+        CarTemplate()
+        Dim frm As frmProfile = Open(c)
+        frm.tabPane.SelectedIndex = 1
+        frm.cmbTemplate.SelectedIndex = frm.cmbTemplate.FindStringExact("Car")
+        frm.mnuTemplateAdd.PerformClick()
+        Return frm
+    End Function
+
+    Private Shared Function CP(ByVal c As Contact, ByVal iDetail As Integer) As String
+        Return AdoGetFirstField("SELECT CP_ID FROM CONTACT_PROFILES WHERE CP_CONTACT_ID=" & c.Oid & " AND CP_DETAIL_ID=" & iDetail).ToString()
+    End Function
 
     ' The option cache of modOptions belongs to the database it was loaded from.
     Private Shared Sub FreshOptions()
@@ -239,7 +264,7 @@ Public Class ProfileTests
         Pick(frm, frm.lstProfile, AdoGetFirstField("SELECT CP_ID FROM CONTACT_PROFILES WHERE CP_DETAIL_ID=2 AND CP_CONTACT_ID=" & co.Oid).ToString())
         frm.txtDetails2.Text = "ACME"
         frm.tabPane.SelectedIndex = 0
-        Invoke(frm, "SaveUpdatedProfile")
+        Raise(frm, "txtDetails2_LostFocus", frm.txtDetails2)
         Assert.Equal("open http://finance.yahoo.com/q?s=ACME", Shell(Sub() frm.mnuStockExchange.PerformClick()))
         frm.Close() : frm.Dispose()
     End Sub
@@ -262,6 +287,113 @@ Public Class ProfileTests
         frm.mnuEmployees.PerformClick()
         Assert.Equal(1, iEmps)
         Assert.Equal("Employees: 1", frm.mnuEmployees.Text)
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ClosingAfterDeleteSavesNothing()
+        Fresh()
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        Dim frm As frmProfile = Open(c)
+        frm.tabPane.SelectedIndex = 1
+        frm.tabPane.SelectedIndex = 2
+        frm.txtNotes.Text = "Gone"
+        ' As btnDeleteProfile_Click leaves it once the contact is gone (its confirmation is a
+        ' message box, so the test starts after it).
+        c.Delete()
+        bSelItemDelete = True
+        frm.Close() : frm.Dispose()
+        Assert.Equal(0, pOLA.Contacts.Items.Count)
+    End Sub
+
+    <Fact>
+    Public Sub EditFeatureValuesByLookupAndDate()
+        Fresh()
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        Dim frm As frmProfile = OpenWithCar(c)
+        Pick(frm, frm.lstProfile, CP(c, 11))
+        Assert.True(frm.cmbDetails2.Visible)
+        Assert.Equal(2, frm.cmbDetails2.Items.Count)
+        frm.cmbDetails2.SelectedIndex = 1
+        Pick(frm, frm.lstProfile, CP(c, 12))
+        Assert.True(frm.m_picker3.Visible)
+        frm.m_picker3.Value = New Date(2020, 3, 4)
+        Pick(frm, frm.lstProfile, CP(c, 13))
+        Assert.Equal("www.example.org", frm.txtDetails2.Text)
+        Assert.Equal("Volvo", AdoGetFirstField("SELECT CP_VALUE FROM CONTACT_PROFILES WHERE CP_ID=" & CP(c, 11)))
+        Assert.Equal(New Date(2020, 3, 4), CDate(AdoGetFirstField("SELECT CP_VALUE FROM CONTACT_PROFILES WHERE CP_ID=" & CP(c, 12))))
+        frm.Close() : frm.Dispose()
+        Assert.Contains("Make = Volvo", Reload(c).Body)
+    End Sub
+
+    <Fact>
+    Public Sub NewAndEditFeatureKeepsItsSettings()
+        Fresh()
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        Dim frm As frmProfile = Open(c)
+        frm.tabPane.SelectedIndex = 1
+        WhenReady(Of frmEditFeature)(Sub(f)
+                                         f.txtName.Text = "Colour"
+                                         Click(f.optImpHigh)
+                                         Click(f.cbURL)
+                                     End Sub)
+        frm.mnuFeatureNew.PerformClick()
+        Dim sID As String = AdoGetFirstField("SELECT CP_ID FROM CONTACT_PROFILES WHERE CP_NAME='Colour'").ToString()
+        Assert.Equal(sID, GetSelectedLVIKey(frm.lstProfile))
+        Assert.True(frm.mnuFollowLink.Enabled)
+        WhenReady(Of frmEditFeature)(Sub(f) f.txtName.Text = "Color")
+        frm.mnuFeatureEdit.PerformClick()
+        Assert.Equal("Color", frm.lstProfile.Items(frm.lstProfile.SelectedIndices(0)).Text)
+        Assert.Equal(2, CInt(AdoGetFirstField("SELECT CP_IMPORTANCE FROM CONTACT_PROFILES WHERE CP_ID=" & sID)))
+        Assert.Equal(1, CInt(AdoGetFirstField("SELECT CP_URL FROM CONTACT_PROFILES WHERE CP_ID=" & sID)))
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ApplyAndRemoveTemplate()
+        Fresh()
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        Dim frm As frmProfile = OpenWithCar(c)
+        Dim sCount As String = "SELECT * FROM CONTACT_PROFILES WHERE CP_DETAIL_ID>10 AND CP_CONTACT_ID=" & c.Oid
+        Assert.Equal(3, AdoGetRowCount(sCount))
+        frm.mnuTemplateAdd.PerformClick()
+        Assert.Equal(3, AdoGetRowCount(sCount))
+        Dim iRows As Integer = frm.lstProfile.Items.Count
+        frm.mnuTemplateDel.PerformClick()
+        Assert.Equal(0, AdoGetRowCount(sCount))
+        Assert.Equal(iRows - 3, frm.lstProfile.Items.Count)
+        WhenReady(Of frmEditTemplate)(Sub(f)
+                                          f.cmbTemplate.SelectedIndex = f.cmbTemplate.FindStringExact("Car")
+                                          f.txtName.Text = "Cars"
+                                      End Sub)
+        frm.mnuTemplateEdit.PerformClick()
+        Assert.True(frm.cmbTemplate.FindStringExact("Cars") >= 0)
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub FollowLinkAddsHttp()
+        Fresh()
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        Dim frm As frmProfile = OpenWithCar(c)
+        Pick(frm, frm.lstProfile, CP(c, 13))
+        Assert.True(frm.cbLink.Checked)
+        Assert.Equal("open http://www.example.org", Shell(Sub() frm.mnuFollowLink.PerformClick()))
+        Assert.Equal("http://www.example.org", frm.txtDetails2.Text)
+        frm.Close() : frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub NotesTabKeepsFeatureLines()
+        Fresh()
+        Dim c As Contact = NewContact("Ann", "Lee", "")
+        c.Body = "Call back" & vbCrLf & "Size = 4" & vbCrLf : c.Save()
+        Dim frm As frmProfile = Open(c)
+        frm.tabPane.SelectedIndex = 2
+        Assert.Equal("Call back" & vbCrLf, frm.txtNotes.Text)
+        frm.txtNotes.Text = "Call Monday"
+        frm.tabPane.SelectedIndex = 0
+        Assert.Equal("Call Monday" & vbCrLf & "Size = 4" & vbCrLf, Reload(c).Body)
         frm.Close() : frm.Dispose()
     End Sub
 End Class

@@ -12,12 +12,12 @@ Public Class ProfileTests
     End Function
 
     ' Opens the profile of c as frmMain's btnViewProfile does; bNew opens it editable.
-    Private Shared Function Open(ByVal c As Contact, Optional ByVal iTab As Integer = -1, Optional ByVal bNew As Boolean = True) As frmProfile
+    Private Shared Function Open(ByVal c As Contact, Optional ByVal bNew As Boolean = True) As frmProfile
         lSelItemOID = c.Oid
         bSelItemCompany = (c.FirstName & c.LastName = "")
         bSelItemNew = bNew
         bSelItemDelete = False
-        Dim frm As New frmProfile(iTab)
+        Dim frm As New frmProfile
         frm.Show()
         Return frm
     End Function
@@ -77,7 +77,9 @@ Public Class ProfileTests
         Finally
             dup2(fdSaved, 1) : close(fdSaved)
         End Try
-        Return IO.File.ReadAllText(sFile).Trim()
+        Dim sOut As String = IO.File.ReadAllText(sFile).Trim()
+        IO.File.Delete(sFile)
+        Return sOut
     End Function
 
     Private Shared Sub Click(ByVal ctl As Control)
@@ -199,7 +201,7 @@ Public Class ProfileTests
         FreshOptions()
         GetOption("Spouse") : SetOption("Spouse", "1")
         Dim c As Contact = NewContact("Ann", "Lee", "")
-        Dim frm As frmProfile = Open(c, , False)
+        Dim frm As frmProfile = Open(c, False)
         Assert.False(frm.txtDetails.Visible)
         Assert.Null(Row(frm.lstDetails, "JobTitle"))
         frm.mnuAllowEditing.PerformClick()
@@ -217,7 +219,7 @@ Public Class ProfileTests
         FreshOptions()
         Dim c As Contact = NewContact("Ann", "Lee", "")
         c.JobTitle = "Boss" : c.Save()
-        Dim frm As frmProfile = Open(c, , False)
+        Dim frm As frmProfile = Open(c, False)
         Assert.Equal("Boss", Row(frm.lstDetails, "JobTitle"))
         WhenReady(Of frmOptions)(Sub(f)
                                      For Each lvi As ListViewItem In f.lstDetails.Items

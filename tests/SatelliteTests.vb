@@ -1,0 +1,72 @@
+Imports InTheHand.PocketOutlook
+
+' The satellite screens a contact's profile opens (jobs 45-52), set up as frmProfile.5 sets them
+' for the selected contact lSelItemOID.
+Public Class SatelliteTests
+    Private Shared Function NewContact(ByVal sFirst As String, ByVal sCompany As String) As Contact
+        Dim c As Contact = pOLA.CreateContact
+        c.FirstName = sFirst : c.LastName = "Lee" : c.CompanyName = sCompany
+        c.Save()
+        Return c
+    End Function
+
+    ' As WhenShown, but waits until ready(form) holds: a chooser's Load fills its list with
+    ' DoEvents between items, and closing it then only stops the filling.
+    Private Shared Sub WhenReady(Of T As Form)(ByVal ready As Func(Of T, Boolean), ByVal act As Action(Of T))
+        Dim tmr As New Timer With {.Interval = 50}
+        AddHandler tmr.Tick, Sub()
+                                 For Each f As Form In Application.OpenForms
+                                     If TypeOf f Is T AndAlso f.Visible AndAlso ready(CType(f, T)) Then
+                                         tmr.Stop() : tmr.Dispose()
+                                         act(CType(f, T))
+                                         f.Close()
+                                         Return
+                                     End If
+                                 Next
+                             End Sub
+        tmr.Start()
+    End Sub
+
+    Private Shared Function RowCount(ByVal sSQL As String) As Integer
+        Return CInt(AdoGetRowCount(sSQL))
+    End Function
+
+    <Fact>
+    Public Sub AppointmentsAreLinkedChosenAndNewWithRoleStatusAndNotes()
+        Fresh()
+        lSelItemOID = NewContact("Ann", "").Oid
+        Dim ap As Appointment = pOLA.CreateAppointment
+        ap.Subject = "Review" : ap.Start = #3/1/2024 10:00:00 AM# : ap.End = #3/1/2024 11:00:00 AM# : ap.Save()
+        Dim frm As New frmViewAppoints
+        frm.ResetInited()
+        frm.sAppointSQL = "SELECT * FROM APPOINTS_CONTACTS WHERE AC_CONTACT_ID=" & lSelItemOID
+        frm.sAppointTable = "APPOINTS_CONTACTS" : frm.sAppointFldID = "AC_APPOINT_ID" : frm.sAppointFldPK = "AC_ID"
+        frm.sAppointFldRole = "AC_ROLE" : frm.sAppointFldStatus = "AC_STATUS" : frm.sAppointFldParent = "AC_CONTACT_ID"
+        frm.lAppointValParent = lSelItemOID
+        ' No links yet: Load opens the chooser at once; the pick is passed back in iChosenID.
+        WhenReady(Of frmChooseAppoints)(Function(f) f.mnuRefresh.Enabled, Sub(f) f.lstContacts.Items(0).Selected = True)
+        frm.Show()
+        Assert.Equal(ap.Oid, iChosenID)
+        Assert.Equal(1, RowCount("SELECT * FROM APPOINTS_CONTACTS WHERE AC_CONTACT_ID=" & lSelItemOID & " AND AC_APPOINT_ID=" & ap.Oid & " AND AC_ROLE=1 AND AC_STATUS=1"))
+        Assert.Equal(1, frm.lstListAppoints.Items.Count)
+        ' Select it, set role Chairman and status Accepted; selecting another item saves them.
+        frm.lstListAppoints.Items(0).Selected = True
+        Assert.Equal("Review", frm.lstListAppoints.Items(0).Text)
+        frm.cmbRole.SelectedIndex = 3
+        frm.cmbStatus.SelectedIndex = 1
+        ' New: a new appointment (Display saves it) linked with role and status 1.
+        frm.mnuNew.PerformClick()
+        Assert.Equal(2, pOLA.Calendar.Items.Count)
+        Assert.Equal(2, frm.lstListAppoints.Items.Count)
+        Assert.Equal(1, RowCount("SELECT * FROM APPOINTS_CONTACTS WHERE AC_APPOINT_ID=" & ap.Oid & " AND AC_ROLE=4 AND AC_STATUS=2"))
+        Assert.Equal(2, RowCount("SELECT * FROM APPOINTS_CONTACTS WHERE AC_CONTACT_ID=" & lSelItemOID))
+        ' Sub-link: the notes of the selected appointment; the screen opens with a new note.
+        SetListViewSelection(frm.lstListAppoints, CStr(ap.Oid))
+        WhenShown(Of frmViewNotes)(Sub(f) f.txtSubject.Text = "Agenda")
+        frm.mnuNotes.PerformClick()
+        Assert.Equal("Notes: 1", frm.mnuNotes.Text)
+        Assert.Equal(1, RowCount("SELECT * FROM APPOINT_NOTES WHERE AN_APPOINT_ID=" & ap.Oid & " AND AN_SUBJECT='Agenda'"))
+        frm.Close()
+        frm.Dispose()
+    End Sub
+End Class

@@ -69,4 +69,48 @@ Public Class SatelliteTests
         frm.Close()
         frm.Dispose()
     End Sub
+
+    ' Picks the chooser row whose text is sText (iChosenID then holds its Oid).
+    Private Shared Sub Pick(ByVal lst As ListView, ByVal sText As String)
+        For Each lvi As ListViewItem In lst.Items
+            If lvi.Text = sText Then lvi.Selected = True
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TasksAreLinkedOnceWithStatusAndCalls()
+        Fresh()
+        lSelItemOID = NewContact("Bob", "").Oid
+        Dim t1 As Task = pOLA.CreateTask : t1.Subject = "Send offer" : t1.Save()
+        Dim t2 As Task = pOLA.CreateTask : t2.Subject = "Call back" : t2.Save()
+        Dim frm As New frmViewTasks
+        frm.ResetInited()
+        frm.sTaskSQL = "SELECT * FROM TASKS_CONTACTS WHERE TC_CONTACT_ID=" & lSelItemOID
+        frm.sTaskTable = "TASKS_CONTACTS" : frm.sTaskFldID = "TC_TASK_ID" : frm.sTaskFldPK = "TC_ID"
+        frm.sTaskFldRole = "TC_ROLE" : frm.sTaskFldStatus = "TC_STATUS" : frm.sTaskFldParent = "TC_CONTACT_ID"
+        frm.lTaskValParent = lSelItemOID
+        WhenReady(Of frmChooseTasks)(Function(f) f.mnuRefresh.Enabled, Sub(f) Pick(f.lstContacts, "Call back"))
+        frm.Show()
+        Assert.Equal(t2.Oid, iChosenID)
+        ' Adding the same task again links nothing more.
+        WhenReady(Of frmChooseTasks)(Function(f) f.mnuRefresh.Enabled, Sub(f) Pick(f.lstContacts, "Call back"))
+        frm.mnuAdd.PerformClick()
+        Assert.Equal(1, RowCount("SELECT * FROM TASKS_CONTACTS WHERE TC_CONTACT_ID=" & lSelItemOID))
+        Assert.Equal(1, frm.lstListAppoints.Items.Count)
+        frm.lstListAppoints.Items(0).Selected = True
+        frm.cmbRole.SelectedIndex = 2
+        frm.cmbStatus.SelectedIndex = 4
+        ' Sub-link: the calls of the selected task; the screen opens with a new open call.
+        WhenShown(Of frmViewCalls)(Sub(f) f.txtNote.Text = "Said yes")
+        frm.mnuCalls.PerformClick()
+        Assert.Equal("Calls: 1", frm.mnuCalls.Text)
+        Assert.Equal(1, RowCount("SELECT * FROM TASK_CALLS WHERE TC_TASK_ID=" & t2.Oid & " AND TC_DETAILS='Said yes' AND TC_OPEN=1"))
+        Assert.Equal(1, RowCount("SELECT * FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & t2.Oid & " AND TC_ROLE=3 AND TC_STATUS=5"))
+        frm.mnuNew.PerformClick()
+        Assert.Equal(3, pOLA.Tasks.Items.Count)
+        Assert.Equal(2, RowCount("SELECT * FROM TASKS_CONTACTS WHERE TC_CONTACT_ID=" & lSelItemOID))
+        Assert.Equal(2, frm.lstListAppoints.Items.Count)
+        frm.Close()
+        frm.Dispose()
+    End Sub
 End Class

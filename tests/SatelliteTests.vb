@@ -10,13 +10,13 @@ Public Class SatelliteTests
         Return c
     End Function
 
-    ' As WhenShown, but waits until ready(form) holds: a chooser's Load fills its list with
-    ' DoEvents between items, and closing it then only stops the filling.
+    ' As WhenShown, but waits until ready(form) holds and no list is being filled: Load fills
+    ' lists with DoEvents between items, and closing the form then only stops the filling.
     Private Shared Sub WhenReady(Of T As Form)(ByVal ready As Func(Of T, Boolean), ByVal act As Action(Of T))
         Dim tmr As New Timer With {.Interval = 50}
         AddHandler tmr.Tick, Sub()
                                  For Each f As Form In Application.OpenForms
-                                     If TypeOf f Is T AndAlso f.Visible AndAlso ready(CType(f, T)) Then
+                                     If TypeOf f Is T AndAlso f.Visible AndAlso ready(CType(f, T)) AndAlso Not Enumerable.Range(1, 16).Any(AddressOf IsProcessRunning) Then
                                          tmr.Stop() : tmr.Dispose()
                                          act(CType(f, T))
                                          f.Close()
@@ -110,6 +110,37 @@ Public Class SatelliteTests
         Assert.Equal(3, pOLA.Tasks.Items.Count)
         Assert.Equal(2, RowCount("SELECT * FROM TASKS_CONTACTS WHERE TC_CONTACT_ID=" & lSelItemOID))
         Assert.Equal(2, frm.lstListAppoints.Items.Count)
+        frm.Close()
+        frm.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ContactsAreLinkedWithNoteAndNewOpensItsProfile()
+        Fresh()
+        lSelItemOID = NewContact("Ann", "").Oid
+        Dim lDee As Integer = NewContact("Dee", "Acme").Oid
+        NewContact("Cy", "")
+        Dim frm As New frmViewContacts
+        frm.ResetInited()
+        frm.sContactSQL = "SELECT * FROM CONTACTS_CONTACTS WHERE CC_CONTACT_ID=" & lSelItemOID
+        frm.sContactTable = "CONTACTS_CONTACTS" : frm.sContactFldID = "CC_CONTACT2_ID" : frm.sContactFldPK = "CC_ID"
+        frm.sContactFldNote = "CC_NOTE" : frm.sContactFldParent = "CC_CONTACT_ID" : frm.lContactValParent = lSelItemOID
+        WhenReady(Of frmChooseContacts)(Function(f) f.mnuRefresh.Enabled, Sub(f) Pick(f.lstContacts, "Dee"))
+        frm.Show()
+        Assert.Equal(lDee, iChosenID)
+        Assert.Equal(1, frm.lstList.Items.Count)
+        frm.lstList.Items(0).Selected = True
+        frm.txtNote.Text = "Met at fair"
+        ' New: a "Noname" contact linked and opened in its profile; the note is saved first.
+        Dim lOpened As Integer
+        WhenReady(Of frmProfile)(Function(f) True, Sub(f) lOpened = lSelItemOID)
+        frm.mnuNew.PerformClick()
+        Assert.Equal(lSelItemOID, frm.lContactValParent)
+        Assert.Equal(1, RowCount("SELECT * FROM CONTACTS_CONTACTS WHERE CC_CONTACT2_ID=" & lDee & " AND CC_NOTE='Met at fair'"))
+        Assert.Equal(2, RowCount("SELECT * FROM CONTACTS_CONTACTS WHERE CC_CONTACT_ID=" & lSelItemOID))
+        Dim oNew As Contact = pOLA.GetItemFromOid(lOpened, ItemType.Contact)
+        Assert.Equal("Noname", oNew.FirstName)
+        Assert.Equal(2, frm.lstList.Items.Count)
         frm.Close()
         frm.Dispose()
     End Sub

@@ -144,4 +144,34 @@ Public Class SatelliteTests
         frm.Close()
         frm.Dispose()
     End Sub
+
+    <Fact>
+    Public Sub EmployeesJoinTheCompanyByChooserAndNew()
+        Fresh()
+        lSelItemOID = CreateCompanyAsNeeded("Acme")
+        Dim oCo As Contact = pOLA.GetItemFromOid(lSelItemOID, ItemType.Contact)
+        oCo.Categories = "Business" : oCo.Save()
+        Dim lEve As Integer = NewContact("Eve", "").Oid
+        Dim frm As New frmViewEmployees
+        frm.ResetInited()
+        ' No employees yet: the chooser opens at once; the pick joins the company and its categories.
+        WhenReady(Of frmChooseContacts)(Function(f) f.mnuRefresh.Enabled, Sub(f) Pick(f.lstContacts, "Eve"))
+        frm.Show()
+        Dim oEve As Contact = pOLA.GetItemFromOid(lEve, ItemType.Contact)
+        Assert.Equal("Acme", oEve.CompanyName)
+        Assert.Equal("Business", oEve.Categories)
+        Assert.Equal(1, frm.lstList.Items.Count)
+        ' New: a "Noname" employee of Acme, opened in its profile; then lSelItemOID is the company again.
+        Dim lOpened As Integer
+        WhenReady(Of frmProfile)(Function(f) True, Sub(f) lOpened = lSelItemOID)
+        frm.mnuNew.PerformClick()
+        Assert.Equal(oCo.Oid, lSelItemOID)
+        Dim oNew As Contact = pOLA.GetItemFromOid(lOpened, ItemType.Contact)
+        Assert.Equal("Noname", oNew.FirstName)
+        Assert.Equal("Acme", oNew.CompanyName)
+        Assert.Equal(2, CInt(GetEmployeesCount("Acme")))
+        Assert.Equal(2, frm.lstList.Items.Count)
+        frm.Close()
+        frm.Dispose()
+    End Sub
 End Class

@@ -174,4 +174,47 @@ Public Class SatelliteTests
         frm.Close()
         frm.Dispose()
     End Sub
+
+    <Fact>
+    Public Sub NotesAndCallsAreNewEditedAndTurnedIntoFileNotes()
+        Fresh()
+        IO.Directory.CreateDirectory("/My Documents/SolviRa")
+        lSelItemOID = NewContact("Ann", "").Oid
+        Dim frm As New frmViewNotes
+        frm.ResetInited()
+        frm.sNoteSQL = "SELECT * FROM CONTACT_NOTES WHERE CN_CONTACT_ID=" & lSelItemOID
+        frm.sNoteTable = "CONTACT_NOTES" : frm.sNoteFldID = "CN_ID" : frm.sNoteFldSubject = "CN_SUBJECT"
+        frm.sNoteFldDate = "CN_DATE" : frm.sNoteFldNote = "CN_NOTE" : frm.sNoteFldFile = "CN_FILE"
+        frm.sNoteFldParent = "CN_CONTACT_ID" : frm.lNoteValParent = lSelItemOID
+        ' No notes yet: Load makes one; an edit is saved when the next note is made.
+        frm.Show()
+        Assert.Equal(1, frm.lstListNotes.Items.Count)
+        frm.txtSubject.Text = "Visit"
+        frm.txtNote.Text = "Bring samples"
+        frm.mnuNew.PerformClick()
+        Assert.Equal(1, RowCount("SELECT * FROM CONTACT_NOTES WHERE CN_CONTACT_ID=" & lSelItemOID & " AND CN_SUBJECT='Visit' AND CN_NOTE='Bring samples' AND CN_FILE IS NULL"))
+        Assert.Equal(2, frm.lstListNotes.Items.Count)
+        ' The new note becomes a file note (.pwi) that the shell opens.
+        frm.txtSubject.Text = "Long"
+        frm.mnuListViewDoc.PerformClick()
+        Dim sFile As String = CStr(AdoGetFirstField("SELECT CN_FILE FROM CONTACT_NOTES WHERE CN_SUBJECT='Long'"))
+        Assert.EndsWith(".pwi", sFile)
+        Assert.True(IO.File.Exists(sFile))
+        frm.Close()
+        frm.Dispose()
+
+        Dim frmC As New frmViewCalls
+        frmC.ResetInited()
+        frmC.sCallSQL = "SELECT * FROM CONTACT_CALLS WHERE CC_CONTACT_ID=" & lSelItemOID
+        frmC.sCallTable = "CONTACT_CALLS" : frmC.sCallFldID = "CC_ID" : frmC.sCallFldSubject = "CC_SUBJECT"
+        frmC.sCallFldDate = "CC_DATE" : frmC.sCallFldNote = "CC_DETAILS" : frmC.sCallFldFile = "CC_FILE"
+        frmC.sCallFldOpen = "CC_OPEN" : frmC.sCallFldParent = "CC_CONTACT_ID" : frmC.lCallValParent = lSelItemOID
+        frmC.Show()
+        frmC.txtSubject.Text = "Order"
+        frmC.mnuListViewDoc.PerformClick()
+        Assert.Equal("Yes", frmC.lstListNotes.Items(0).SubItems(2).Text)
+        Assert.Equal(1, RowCount("SELECT * FROM CONTACT_CALLS WHERE CC_SUBJECT='Order' AND CC_OPEN=1 AND CC_FILE LIKE '%.pwi'"))
+        frmC.Close()
+        frmC.Dispose()
+    End Sub
 End Class

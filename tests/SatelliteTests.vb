@@ -217,4 +217,80 @@ Public Class SatelliteTests
         frmC.Close()
         frmC.Dispose()
     End Sub
+
+    ' A folder with a.txt and sub\b.txt, as the device path (backslashes) the program uses.
+    Private Shared Function NewDocsFolder() As String
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "solvira-docs-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(IO.Path.Combine(sDir, "sub"))
+        IO.File.WriteAllText(IO.Path.Combine(sDir, "a.txt"), "a")
+        IO.File.WriteAllText(IO.Path.Combine(sDir, "sub", "b.txt"), "b")
+        Return sDir.Replace("/"c, "\"c)
+    End Function
+
+    ' Taps the chooser row named sText (the list activates on one click).
+    Private Shared Sub Tap(ByVal f As frmChooseFile, ByVal sText As String)
+        Pick(f.lstFiles, sText)
+        GetType(frmChooseFile).GetMethod("lstFiles_ItemActivate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {f.lstFiles, EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub FileChooserBrowsesUpAndIntoFoldersAndPicksAFile()
+        Fresh()
+        Dim sDir As String = NewDocsFolder()
+        sCurDirectory = sDir & "\sub"
+        Dim f As New frmChooseFile
+        f.Show()
+        Assert.Equal(1, f.lstFiles.Items.Count)
+        Assert.Equal(sDir & "\sub", f.cmbPath.Text)
+        f.btnUpOneLevel.PerformClick()
+        Assert.Equal(sDir, f.cmbPath.Text)
+        Assert.Equal(2, f.lstFiles.Items.Count)
+        Tap(f, "sub")
+        Assert.Equal("b.txt", f.lstFiles.Items(0).Text)
+        ' A file closes the chooser and is passed back in sChosenText; the folder is kept.
+        Tap(f, "b.txt")
+        Assert.False(f.Visible)
+        Assert.Equal(1, iChosenID)
+        Assert.Equal(sDir & "\sub\b.txt", sChosenText)
+        Assert.Equal(sDir & "\sub", sCurDirectory)
+        f.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub DocumentsAreAddedDescribedViewedChangedAndDroppedWhenEmptied()
+        Fresh()
+        Dim sDir As String = NewDocsFolder()
+        sCurDirectory = sDir
+        lSelItemOID = NewContact("Ann", "").Oid
+        Dim sSQL As String = "SELECT * FROM CONTACT_DOCS WHERE CD_CONTACT_ID=" & lSelItemOID
+        Dim frm As New frmViewDocs
+        frm.ResetInited()
+        frm.sDocSQL = sSQL
+        frm.sDocTable = "CONTACT_DOCS" : frm.sDocFldID = "CD_ID" : frm.sDocFldURL = "CD_URL" : frm.sDocFldDate = "CD_DATE"
+        frm.sDocFldDesc = "CD_DESC" : frm.sDocFldParent = "CD_CONTACT_ID" : frm.lDocValParent = lSelItemOID
+        ' No documents yet: Load opens the file chooser at once.
+        WhenReady(Of frmChooseFile)(Function(f) f.mnuRefresh.Enabled, Sub(f) Tap(f, "a.txt"))
+        frm.Show()
+        Assert.Equal(sDir & "\a.txt", CStr(AdoGetFirstField("SELECT CD_URL FROM CONTACT_DOCS")))
+        frm.lstDocs.Items(0).Selected = True
+        frm.txtDesc.Text = "Price list"
+        frm.mnuView.PerformClick()
+        Assert.Equal("Price list", CStr(AdoGetFirstField("SELECT CD_DESC FROM CONTACT_DOCS")))
+        ' Change: browse to another file; Add of a file already listed adds nothing.
+        WhenReady(Of frmChooseFile)(Function(f) f.mnuRefresh.Enabled, Sub(f)
+                                                                                   Tap(f, "sub")
+                                                                                   Tap(f, "b.txt")
+                                                                               End Sub)
+        frm.btnBrowse.PerformClick()
+        Assert.Equal(sDir & "\sub\b.txt", frm.lstDocs.Items(0).Text)
+        WhenReady(Of frmChooseFile)(Function(f) f.mnuRefresh.Enabled, Sub(f) Tap(f, "b.txt"))
+        frm.mnuAdd.PerformClick()
+        Assert.Equal(1, RowCount(sSQL))
+        Assert.Equal(sDir & "\sub\b.txt", CStr(AdoGetFirstField("SELECT CD_URL FROM CONTACT_DOCS")))
+        ' A document whose URL is emptied is dropped when saved.
+        frm.txtURL.Text = ""
+        frm.Close()
+        Assert.Equal(0, RowCount(sSQL))
+        frm.Dispose()
+    End Sub
 End Class

@@ -221,8 +221,7 @@ Partial Public Class frmEditGroups
                 If itemi.ItemData = lChoice Then
                     Dim itemr As MyList
                     itemr = New MyList(txtGroupName.Text, itemi.ItemData)
-                    lstGroups.Items.RemoveAt(i)
-                    lstGroups.Items.Insert(i, itemr)
+                    lstGroups.Items(i) = itemr
                     itemr = Nothing
                     Exit For
                 End If

@@ -293,4 +293,31 @@ Public Class SatelliteTests
         Assert.Equal(0, RowCount(sSQL))
         frm.Dispose()
     End Sub
+
+    ' New (InputBox), delete (confirm) and a duplicate name (message) can't be answered here;
+    ' groups are made as New makes them.
+    <Fact>
+    Public Sub GroupsOfTheCategoryAreListedAndRenamed()
+        Fresh()
+        sCurCategory = "Clients"
+        AdoUpdate("INSERT INTO PERSONAL_GROUPS (PG_ID, PG_CATEGORY, PG_NAME) VALUES (1, 'Clients', 'Golf')")
+        AdoUpdate("INSERT INTO PERSONAL_GROUPS (PG_ID, PG_CATEGORY, PG_NAME) VALUES (2, 'Clients', 'Board')")
+        AdoUpdate("INSERT INTO PERSONAL_GROUPS (PG_ID, PG_CATEGORY, PG_NAME) VALUES (3, 'Family', 'Cousins')")
+        Dim frm As New frmEditGroups(False)
+        frm.Show()
+        Assert.Equal("Clients Groups:", frm.lblGroups.Text)
+        Assert.Equal(New String() {"Board", "Golf"}, frm.lstGroups.Items.Cast(Of MyList).Select(Function(m) m.Name).ToArray())
+        Assert.Equal("Board", frm.txtGroupName.Text)
+        ' A rename is saved when another group is selected; an emptied name is not saved.
+        frm.txtGroupName.Text = "Board's"
+        frm.lstGroups.SelectedIndex = 1
+        Assert.Equal("Golf", frm.txtGroupName.Text)
+        Assert.Equal("Board""s", CStr(AdoGetFirstField("SELECT PG_NAME FROM PERSONAL_GROUPS WHERE PG_ID=2")))
+        Assert.Equal("Board""s", frm.lstGroups.Items(0).ToString())
+        frm.txtGroupName.Text = ""
+        frm.Close()
+        Assert.Equal("Golf", CStr(AdoGetFirstField("SELECT PG_NAME FROM PERSONAL_GROUPS WHERE PG_ID=1")))
+        frm.Dispose()
+        sCurCategory = ""
+    End Sub
 End Class

@@ -320,4 +320,37 @@ Public Class SatelliteTests
         frm.Dispose()
         sCurCategory = ""
     End Sub
+
+    ' Removing a template or a feature asks first (untestable here).
+    <Fact>
+    Public Sub TemplatesAreNewRenamedDescribedWithFeaturesAddedAndEdited()
+        Fresh()
+        sCurTemplate = "Common Personal Profile"
+        Dim frm As New frmEditTemplate
+        frm.Show()
+        Assert.Equal("Common Personal Profile", frm.txtName.Text)
+        frm.mnuTemplateAdd.PerformClick()
+        Assert.Equal("Noname", frm.txtName.Text)
+        Dim lID As Integer = CType(frm.cmbTemplate.SelectedItem, MyList).ItemData
+        frm.txtName.Text = "Partners"
+        frm.txtDesc.Text = "Business partners"
+        ' New feature: a "Noname" text feature opened in frmEditFeature, which saves it on close.
+        WhenReady(Of frmEditFeature)(Function(f) True, Sub(f)
+                                                           Assert.Equal("Noname", f.txtName.Text)
+                                                           f.txtName.Text = "Since"
+                                                           f.cmbType.SelectedIndex = 5
+                                                           f.cmbFormat.SelectedIndex = 2
+                                                           f.optImpHigh.Checked = True
+                                                       End Sub)
+        frm.mnuFeatureAdd.PerformClick()
+        Assert.Equal(1, frm.lstProfile.Items.Count)
+        Assert.Equal("Since", frm.lstProfile.Items(0).Text)
+        frm.lstProfile.Items(0).Selected = True
+        WhenReady(Of frmEditFeature)(Function(f) True, Sub(f) f.txtDesc.Text = "First contract")
+        frm.mnuFeatureEdit.PerformClick()
+        Assert.Equal(1, RowCount("SELECT * FROM CONTACT_TEMPLATE_DETAILS WHERE CTD_TEMPLATE_ID=" & lID & " AND CTD_NAME='Since' AND CTD_TYPE=7 AND CTD_FORMAT=2 AND CTD_IMPORTANCE=2 AND CTD_DESC='First contract'"))
+        frm.Close()
+        Assert.Equal(1, RowCount("SELECT * FROM CONTACT_TEMPLATES WHERE CT_ID=" & lID & " AND CT_NAME='Partners' AND CT_DESC='Business partners'"))
+        frm.Dispose()
+    End Sub
 End Class

@@ -598,6 +598,7 @@ Module modImport
 
     Private Sub ImportContactCustomData(ByRef pItem As InTheHand.PocketOutlook.Contact)
         Dim hProps As New Hashtable
+        Dim hAttrs As New Hashtable
 
         Dim sName, sValue As String
         Do
@@ -607,6 +608,9 @@ Module modImport
             sValue = GetStrAttr("value")
             If Len(sName) > 0 Then
                 hProps(sName) = sValue
+                ' The field's type attributes are kept with it: by the inserts below the reader has
+                ' moved past the entries.
+                hAttrs(sName) = New Object() {GetIntAttr("type", 8), GetStrAttr("format"), GetIntAttr("imp", 1), GetIntAttr("url", 0), GetIntAttr("flags", 0)}
             End If
         Loop
         ' Sorted so entries are processed in name order. A repeated name keeps its last value, and
@@ -639,11 +643,11 @@ Module modImport
             If rs.EOF Then
                 ' Missing type, imp, url and flags fall back to 8, 1, 0 and 0. An explicit 0 for
                 ' type or imp also gives the default.
-                Dim iType As Integer = GetIntAttr("type", 8)
-                Dim sFormat As String = GetStrAttr("format")
-                Dim iImp As Integer = GetIntAttr("imp", 1)
-                Dim iURL As Integer = GetIntAttr("url", 0)
-                Dim iFlags As Integer = GetIntAttr("flags", 0)
+                Dim iType As Integer = hAttrs(sName)(0)
+                Dim sFormat As String = hAttrs(sName)(1)
+                Dim iImp As Integer = hAttrs(sName)(2)
+                Dim iURL As Integer = hAttrs(sName)(3)
+                Dim iFlags As Integer = hAttrs(sName)(4)
                 With rs
                     .AddNew()
                     .Fields("CP_ID").Value = AdoGetID("CONTACT_PROFILES")

@@ -210,6 +210,7 @@ Public Class SearchExtrasTests
         frm.Close() : frm.Dispose()
         Assert.Equal(sDir.Replace("/", "\"), sCurDirectory)
         sCurDirectory = "\My Documents"
+        Directory.Delete(sDir, True)
     End Sub
 
     <Fact>

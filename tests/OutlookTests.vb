@@ -1,24 +1,10 @@
 Imports InTheHand.PocketOutlook
 
-' The Pocket Outlook stand-in through the program's own code. Each test starts from an empty
-' store: the store file is deleted before the session object is created.
+' The Pocket Outlook stand-in through the program's own code. Each test starts from an empty store.
 Public Class OutlookTests
-    Private Shared Sub NewStore()
-        Dim sStore As String = "\My Documents\pim.xml".Replace("\"c, IO.Path.DirectorySeparatorChar)
-        If IO.File.Exists(sStore) Then IO.File.Delete(sStore)
-        pOLA = New OutlookApplication(Nothing)
-    End Sub
-
-    Private Shared Function NewContact(ByVal sFirst As String, ByVal sCompany As String) As Contact
-        Dim c As Contact = pOLA.CreateContact
-        c.FirstName = sFirst : c.LastName = "Test" : c.CompanyName = sCompany
-        c.Save()
-        Return c
-    End Function
-
     <Fact>
     Public Sub CreatedCompanyIsFoundAgainByTheTreeFilters()
-        NewStore()
+        Fresh()
         sCurCategory = "Clients"
         Dim lOid As Integer = CreateCompanyAsNeeded("Acme Test")
         Assert.True(lOid > 0)
@@ -36,7 +22,7 @@ Public Class OutlookTests
 
     <Fact>
     Public Sub ChangeCompanyForAllContactsMovesTheEmployees()
-        NewStore()
+        Fresh()
         CreateCompanyAsNeeded("Old Co")
         Dim a As Contact = NewContact("Ann", "Old Co")
         Dim b As Contact = NewContact("Bob", "Old Co")
@@ -52,7 +38,7 @@ Public Class OutlookTests
 
     <Fact>
     Public Sub PopulateSearchListFindsContactAppointmentAndTask()
-        NewStore()
+        Fresh()
         InitProcesses()
         sCurCategory = csAllCategoriesNode
         Dim c As Contact = NewContact("Ann", "Zoo")

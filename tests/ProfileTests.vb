@@ -22,64 +22,18 @@ Public Class ProfileTests
         Return frm
     End Function
 
-    ' Runs a handler of frm that no control of a test can raise (a focus change).
-    Private Shared Sub Raise(ByVal frm As frmProfile, ByVal sName As String, ByVal sender As Object)
-        GetType(frmProfile).GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, New Object() {sender, EventArgs.Empty})
-    End Sub
-
     ' Clicks the row with key sKey in lst (its ItemActivate follows a click).
     Private Shared Sub Pick(ByVal frm As frmProfile, ByVal lst As ListView, ByVal sKey As String)
         For Each lvi As ListViewItem In lst.Items
             lvi.Selected = (lvi.SubItems(lst.Columns.Count - 1).Text = sKey)
         Next
-        GetType(frmProfile).GetMethod(IIf(lst Is frm.lstDetails, "lstDetails", "lstProfile") & "_ItemActivate", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, New Object() {lst, EventArgs.Empty})
+        Raise(frm, IIf(lst Is frm.lstDetails, "lstDetails", "lstProfile") & "_ItemActivate", lst)
     End Sub
 
     Private Shared Function Row(ByVal lst As ListView, ByVal sKey As String) As String
         Dim lvi As ListViewItem = GetListViewItem(lst, sKey)
         If lvi Is Nothing Then Return Nothing
         Return lvi.SubItems(1).Text
-    End Function
-
-    ' As WhenShown, once the dialog has finished filling its lists (no job of modProc runs), as a
-    ' user would wait for it; a close while a list fills is refused.
-    Private Shared Sub WhenReady(Of T As Form)(ByVal act As Action(Of T))
-        Dim tmr As New Timer With {.Interval = 50}
-        AddHandler tmr.Tick, Sub()
-                                 For i As Integer = 1 To 16
-                                     If IsProcessRunning(i) Then Return
-                                 Next
-                                 For Each f As Form In Application.OpenForms
-                                     If TypeOf f Is T AndAlso f.Visible Then
-                                         tmr.Dispose()
-                                         act(CType(f, T))
-                                         f.Close()
-                                         Return
-                                     End If
-                                 Next
-                             End Sub
-        tmr.Start()
-    End Sub
-
-    Private Declare Ansi Function dup Lib "libc" Alias "dup" (ByVal fd As Integer) As Integer
-    Private Declare Ansi Function dup2 Lib "libc" Alias "dup2" (ByVal fd As Integer, ByVal fd2 As Integer) As Integer
-    Private Declare Ansi Function close Lib "libc" Alias "close" (ByVal fd As Integer) As Integer
-    Private Declare Ansi Function open Lib "libc" Alias "open" (ByVal path As String, ByVal flags As Integer, ByVal mode As Integer) As Integer
-
-    ' What the coredll stand-in's ShellExecuteEx prints to the process's standard output during act.
-    Private Shared Function Shell(ByVal act As Action) As String
-        Dim sFile As String = IO.Path.GetTempFileName()
-        Dim fdSaved As Integer = dup(1)
-        Dim fd As Integer = open(sFile, 1, 0)
-        dup2(fd, 1) : close(fd)
-        Try
-            act()
-        Finally
-            dup2(fdSaved, 1) : close(fdSaved)
-        End Try
-        Dim sOut As String = IO.File.ReadAllText(sFile).Trim()
-        IO.File.Delete(sFile)
-        Return sOut
     End Function
 
     Private Shared Sub Click(ByVal ctl As Control)
@@ -109,12 +63,6 @@ Public Class ProfileTests
     Private Shared Function CP(ByVal c As Contact, ByVal iDetail As Integer) As String
         Return AdoGetFirstField("SELECT CP_ID FROM CONTACT_PROFILES WHERE CP_CONTACT_ID=" & c.Oid & " AND CP_DETAIL_ID=" & iDetail).ToString()
     End Function
-
-    ' The option cache of modOptions belongs to the database it was loaded from.
-    Private Shared Sub FreshOptions()
-        Fresh()
-        GetType(frmProfile).Assembly.GetType("SolviRa.modOptions").GetField("htOptions", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
-    End Sub
 
     Private Shared Function Reload(ByVal c As Contact) As Contact
         Return pOLA.GetItemFromOid(c.Oid, ItemType.Contact)
@@ -198,7 +146,7 @@ Public Class ProfileTests
 
     <Fact>
     Public Sub ShowAllAndAllowEditingToggles()
-        FreshOptions()
+        Fresh()
         GetOption("Spouse") : SetOption("Spouse", "1")
         Dim c As Contact = NewContact("Ann", "Lee", "")
         Dim frm As frmProfile = Open(c, False)
@@ -216,12 +164,12 @@ Public Class ProfileTests
 
     <Fact>
     Public Sub DisplayOptionsHideRowAndSetDefaults()
-        FreshOptions()
+        Fresh()
         Dim c As Contact = NewContact("Ann", "Lee", "")
         c.JobTitle = "Boss" : c.Save()
         Dim frm As frmProfile = Open(c, False)
         Assert.Equal("Boss", Row(frm.lstDetails, "JobTitle"))
-        WhenReady(Of frmOptions)(Sub(f)
+        WhenShown(Of frmOptions)(Sub(f)
                                      For Each lvi As ListViewItem In f.lstDetails.Items
                                          If lvi.Text = "Job Title" Then lvi.Checked = False
                                      Next
@@ -253,7 +201,7 @@ Public Class ProfileTests
         Dim c As Contact = NewContact("Ann", "Lee", "")
         c.Email1Address = "ann@example.org" : c.Save()
         Dim frm As frmProfile = Open(c)
-        Assert.Equal("open mailto:ann@example.org", Shell(Sub() frm.mnuSendMail.PerformClick()))
+        Assert.Equal("open mailto:ann@example.org", Stdout(Sub() frm.mnuSendMail.PerformClick()))
         frm.Close() : frm.Dispose()
     End Sub
 
@@ -267,7 +215,7 @@ Public Class ProfileTests
         frm.txtDetails2.Text = "ACME"
         frm.tabPane.SelectedIndex = 0
         Raise(frm, "txtDetails2_LostFocus", frm.txtDetails2)
-        Assert.Equal("open http://finance.yahoo.com/q?s=ACME", Shell(Sub() frm.mnuStockExchange.PerformClick()))
+        Assert.Equal("open http://finance.yahoo.com/q?s=ACME", Stdout(Sub() frm.mnuStockExchange.PerformClick()))
         frm.Close() : frm.Dispose()
     End Sub
 
@@ -279,13 +227,13 @@ Public Class ProfileTests
         Assert.Equal("Notes: 0", frm.lblNote.Text)
         AdoUpdate("INSERT INTO CONTACT_NOTES(CN_ID, CN_CONTACT_ID, CN_SUBJECT, CN_DATE, CN_NOTE) VALUES(1, " & co.Oid & ", 'Met', '2024-01-01 00:00:00', 'x')")
         Dim iNotes As Integer = -1
-        WhenReady(Of frmViewNotes)(Sub(f) iNotes = f.lstListNotes.Items.Count)
+        WhenShown(Of frmViewNotes)(Sub(f) iNotes = f.lstListNotes.Items.Count)
         Click(frm.lblNote)
         Assert.Equal(1, iNotes)
         Assert.Equal("Notes: 1", frm.lblNote.Text)
         NewContact("Ann", "Lee", "Acme")
         Dim iEmps As Integer = -1
-        WhenReady(Of frmViewEmployees)(Sub(f) iEmps = f.lstList.Items.Count)
+        WhenShown(Of frmViewEmployees)(Sub(f) iEmps = f.lstList.Items.Count)
         frm.mnuEmployees.PerformClick()
         Assert.Equal(1, iEmps)
         Assert.Equal("Employees: 1", frm.mnuEmployees.Text)
@@ -334,7 +282,7 @@ Public Class ProfileTests
         Dim c As Contact = NewContact("Ann", "Lee", "")
         Dim frm As frmProfile = Open(c)
         frm.tabPane.SelectedIndex = 1
-        WhenReady(Of frmEditFeature)(Sub(f)
+        WhenShown(Of frmEditFeature)(Sub(f)
                                          f.txtName.Text = "Colour"
                                          Click(f.optImpHigh)
                                          Click(f.cbURL)
@@ -343,7 +291,7 @@ Public Class ProfileTests
         Dim sID As String = AdoGetFirstField("SELECT CP_ID FROM CONTACT_PROFILES WHERE CP_NAME='Colour'").ToString()
         Assert.Equal(sID, GetSelectedLVIKey(frm.lstProfile))
         Assert.True(frm.mnuFollowLink.Enabled)
-        WhenReady(Of frmEditFeature)(Sub(f) f.txtName.Text = "Color")
+        WhenShown(Of frmEditFeature)(Sub(f) f.txtName.Text = "Color")
         frm.mnuFeatureEdit.PerformClick()
         Assert.Equal("Color", frm.lstProfile.Items(frm.lstProfile.SelectedIndices(0)).Text)
         Assert.Equal(2, CInt(AdoGetFirstField("SELECT CP_IMPORTANCE FROM CONTACT_PROFILES WHERE CP_ID=" & sID)))
@@ -364,7 +312,7 @@ Public Class ProfileTests
         frm.mnuTemplateDel.PerformClick()
         Assert.Equal(0, AdoGetRowCount(sCount))
         Assert.Equal(iRows - 3, frm.lstProfile.Items.Count)
-        WhenReady(Of frmEditTemplate)(Sub(f)
+        WhenShown(Of frmEditTemplate)(Sub(f)
                                           f.cmbTemplate.SelectedIndex = f.cmbTemplate.FindStringExact("Car")
                                           f.txtName.Text = "Cars"
                                       End Sub)
@@ -380,7 +328,7 @@ Public Class ProfileTests
         Dim frm As frmProfile = OpenWithCar(c)
         Pick(frm, frm.lstProfile, CP(c, 13))
         Assert.True(frm.cbLink.Checked)
-        Assert.Equal("open http://www.example.org", Shell(Sub() frm.mnuFollowLink.PerformClick()))
+        Assert.Equal("open http://www.example.org", Stdout(Sub() frm.mnuFollowLink.PerformClick()))
         Assert.Equal("http://www.example.org", frm.txtDetails2.Text)
         frm.Close() : frm.Dispose()
     End Sub

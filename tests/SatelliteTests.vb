@@ -3,30 +3,6 @@ Imports InTheHand.PocketOutlook
 ' The satellite screens a contact's profile opens (jobs 45-52), set up as frmProfile.5 sets them
 ' for the selected contact lSelItemOID.
 Public Class SatelliteTests
-    Private Shared Function NewContact(ByVal sFirst As String, ByVal sCompany As String) As Contact
-        Dim c As Contact = pOLA.CreateContact
-        c.FirstName = sFirst : c.LastName = "Lee" : c.CompanyName = sCompany
-        c.Save()
-        Return c
-    End Function
-
-    ' As WhenShown, but waits until ready(form) holds and no list is being filled: Load fills
-    ' lists with DoEvents between items, and closing the form then only stops the filling.
-    Private Shared Sub WhenReady(Of T As Form)(ByVal ready As Func(Of T, Boolean), ByVal act As Action(Of T))
-        Dim tmr As New Timer With {.Interval = 50}
-        AddHandler tmr.Tick, Sub()
-                                 For Each f As Form In Application.OpenForms
-                                     If TypeOf f Is T AndAlso f.Visible AndAlso ready(CType(f, T)) AndAlso Not Enumerable.Range(1, 16).Any(AddressOf IsProcessRunning) Then
-                                         tmr.Stop() : tmr.Dispose()
-                                         act(CType(f, T))
-                                         f.Close()
-                                         Return
-                                     End If
-                                 Next
-                             End Sub
-        tmr.Start()
-    End Sub
-
     Private Shared Function RowCount(ByVal sSQL As String) As Integer
         Return CInt(AdoGetRowCount(sSQL))
     End Function
@@ -34,7 +10,7 @@ Public Class SatelliteTests
     <Fact>
     Public Sub AppointmentsAreLinkedChosenAndNewWithRoleStatusAndNotes()
         Fresh()
-        lSelItemOID = NewContact("Ann", "").Oid
+        lSelItemOID = NewContact("Ann", "", "Lee").Oid
         Dim ap As Appointment = pOLA.CreateAppointment
         ap.Subject = "Review" : ap.Start = #3/1/2024 10:00:00 AM# : ap.End = #3/1/2024 11:00:00 AM# : ap.Save()
         Dim frm As New frmViewAppoints
@@ -44,7 +20,7 @@ Public Class SatelliteTests
         frm.sAppointFldRole = "AC_ROLE" : frm.sAppointFldStatus = "AC_STATUS" : frm.sAppointFldParent = "AC_CONTACT_ID"
         frm.lAppointValParent = lSelItemOID
         ' No links yet: Load opens the chooser at once; the pick is passed back in iChosenID.
-        WhenReady(Of frmChooseAppoints)(Function(f) f.mnuRefresh.Enabled, Sub(f) f.lstContacts.Items(0).Selected = True)
+        WhenShown(Of frmChooseAppoints)(Sub(f) f.lstContacts.Items(0).Selected = True, Function(f) f.mnuRefresh.Enabled)
         frm.Show()
         Assert.Equal(ap.Oid, iChosenID)
         Assert.Equal(1, RowCount("SELECT * FROM APPOINTS_CONTACTS WHERE AC_CONTACT_ID=" & lSelItemOID & " AND AC_APPOINT_ID=" & ap.Oid & " AND AC_ROLE=1 AND AC_STATUS=1"))
@@ -80,7 +56,7 @@ Public Class SatelliteTests
     <Fact>
     Public Sub TasksAreLinkedOnceWithStatusAndCalls()
         Fresh()
-        lSelItemOID = NewContact("Bob", "").Oid
+        lSelItemOID = NewContact("Bob", "", "Lee").Oid
         Dim t1 As Task = pOLA.CreateTask : t1.Subject = "Send offer" : t1.Save()
         Dim t2 As Task = pOLA.CreateTask : t2.Subject = "Call back" : t2.Save()
         Dim frm As New frmViewTasks
@@ -89,11 +65,11 @@ Public Class SatelliteTests
         frm.sTaskTable = "TASKS_CONTACTS" : frm.sTaskFldID = "TC_TASK_ID" : frm.sTaskFldPK = "TC_ID"
         frm.sTaskFldRole = "TC_ROLE" : frm.sTaskFldStatus = "TC_STATUS" : frm.sTaskFldParent = "TC_CONTACT_ID"
         frm.lTaskValParent = lSelItemOID
-        WhenReady(Of frmChooseTasks)(Function(f) f.mnuRefresh.Enabled, Sub(f) Pick(f.lstContacts, "Call back"))
+        WhenShown(Of frmChooseTasks)(Sub(f) Pick(f.lstContacts, "Call back"), Function(f) f.mnuRefresh.Enabled)
         frm.Show()
         Assert.Equal(t2.Oid, iChosenID)
         ' Adding the same task again links nothing more.
-        WhenReady(Of frmChooseTasks)(Function(f) f.mnuRefresh.Enabled, Sub(f) Pick(f.lstContacts, "Call back"))
+        WhenShown(Of frmChooseTasks)(Sub(f) Pick(f.lstContacts, "Call back"), Function(f) f.mnuRefresh.Enabled)
         frm.mnuAdd.PerformClick()
         Assert.Equal(1, RowCount("SELECT * FROM TASKS_CONTACTS WHERE TC_CONTACT_ID=" & lSelItemOID))
         Assert.Equal(1, frm.lstListAppoints.Items.Count)
@@ -117,15 +93,15 @@ Public Class SatelliteTests
     <Fact>
     Public Sub ContactsAreLinkedWithNoteAndNewOpensItsProfile()
         Fresh()
-        lSelItemOID = NewContact("Ann", "").Oid
-        Dim lDee As Integer = NewContact("Dee", "Acme").Oid
-        NewContact("Cy", "")
+        lSelItemOID = NewContact("Ann", "", "Lee").Oid
+        Dim lDee As Integer = NewContact("Dee", "Acme", "Lee").Oid
+        NewContact("Cy", "", "Lee")
         Dim frm As New frmViewContacts
         frm.ResetInited()
         frm.sContactSQL = "SELECT * FROM CONTACTS_CONTACTS WHERE CC_CONTACT_ID=" & lSelItemOID
         frm.sContactTable = "CONTACTS_CONTACTS" : frm.sContactFldID = "CC_CONTACT2_ID" : frm.sContactFldPK = "CC_ID"
         frm.sContactFldNote = "CC_NOTE" : frm.sContactFldParent = "CC_CONTACT_ID" : frm.lContactValParent = lSelItemOID
-        WhenReady(Of frmChooseContacts)(Function(f) f.mnuRefresh.Enabled, Sub(f) Pick(f.lstContacts, "Dee"))
+        WhenShown(Of frmChooseContacts)(Sub(f) Pick(f.lstContacts, "Dee"), Function(f) f.mnuRefresh.Enabled)
         frm.Show()
         Assert.Equal(lDee, iChosenID)
         Assert.Equal(1, frm.lstList.Items.Count)
@@ -133,7 +109,7 @@ Public Class SatelliteTests
         frm.txtNote.Text = "Met at fair"
         ' New: a "Noname" contact linked and opened in its profile; the note is saved first.
         Dim lOpened As Integer
-        WhenReady(Of frmProfile)(Function(f) True, Sub(f) lOpened = lSelItemOID)
+        WhenShown(Of frmProfile)(Sub(f) lOpened = lSelItemOID)
         frm.mnuNew.PerformClick()
         Assert.Equal(lSelItemOID, frm.lContactValParent)
         Assert.Equal(1, RowCount("SELECT * FROM CONTACTS_CONTACTS WHERE CC_CONTACT2_ID=" & lDee & " AND CC_NOTE='Met at fair'"))
@@ -151,11 +127,11 @@ Public Class SatelliteTests
         lSelItemOID = CreateCompanyAsNeeded("Acme")
         Dim oCo As Contact = pOLA.GetItemFromOid(lSelItemOID, ItemType.Contact)
         oCo.Categories = "Business" : oCo.Save()
-        Dim lEve As Integer = NewContact("Eve", "").Oid
+        Dim lEve As Integer = NewContact("Eve", "", "Lee").Oid
         Dim frm As New frmViewEmployees
         frm.ResetInited()
         ' No employees yet: the chooser opens at once; the pick joins the company and its categories.
-        WhenReady(Of frmChooseContacts)(Function(f) f.mnuRefresh.Enabled, Sub(f) Pick(f.lstContacts, "Eve"))
+        WhenShown(Of frmChooseContacts)(Sub(f) Pick(f.lstContacts, "Eve"), Function(f) f.mnuRefresh.Enabled)
         frm.Show()
         Dim oEve As Contact = pOLA.GetItemFromOid(lEve, ItemType.Contact)
         Assert.Equal("Acme", oEve.CompanyName)
@@ -163,7 +139,7 @@ Public Class SatelliteTests
         Assert.Equal(1, frm.lstList.Items.Count)
         ' New: a "Noname" employee of Acme, opened in its profile; then lSelItemOID is the company again.
         Dim lOpened As Integer
-        WhenReady(Of frmProfile)(Function(f) True, Sub(f) lOpened = lSelItemOID)
+        WhenShown(Of frmProfile)(Sub(f) lOpened = lSelItemOID)
         frm.mnuNew.PerformClick()
         Assert.Equal(oCo.Oid, lSelItemOID)
         Dim oNew As Contact = pOLA.GetItemFromOid(lOpened, ItemType.Contact)
@@ -179,7 +155,7 @@ Public Class SatelliteTests
     Public Sub NotesAndCallsAreNewEditedAndTurnedIntoFileNotes()
         Fresh()
         IO.Directory.CreateDirectory("/My Documents/SolviRa")
-        lSelItemOID = NewContact("Ann", "").Oid
+        lSelItemOID = NewContact("Ann", "", "Lee").Oid
         Dim frm As New frmViewNotes
         frm.ResetInited()
         frm.sNoteSQL = "SELECT * FROM CONTACT_NOTES WHERE CN_CONTACT_ID=" & lSelItemOID
@@ -261,7 +237,7 @@ Public Class SatelliteTests
         Fresh()
         Dim sDir As String = NewDocsFolder()
         sCurDirectory = sDir
-        lSelItemOID = NewContact("Ann", "").Oid
+        lSelItemOID = NewContact("Ann", "", "Lee").Oid
         Dim sSQL As String = "SELECT * FROM CONTACT_DOCS WHERE CD_CONTACT_ID=" & lSelItemOID
         Dim frm As New frmViewDocs
         frm.ResetInited()
@@ -269,7 +245,7 @@ Public Class SatelliteTests
         frm.sDocTable = "CONTACT_DOCS" : frm.sDocFldID = "CD_ID" : frm.sDocFldURL = "CD_URL" : frm.sDocFldDate = "CD_DATE"
         frm.sDocFldDesc = "CD_DESC" : frm.sDocFldParent = "CD_CONTACT_ID" : frm.lDocValParent = lSelItemOID
         ' No documents yet: Load opens the file chooser at once.
-        WhenReady(Of frmChooseFile)(Function(f) f.mnuRefresh.Enabled, Sub(f) Tap(f, "a.txt"))
+        WhenShown(Of frmChooseFile)(Sub(f) Tap(f, "a.txt"), Function(f) f.mnuRefresh.Enabled)
         frm.Show()
         Assert.Equal(sDir & "\a.txt", CStr(AdoGetFirstField("SELECT CD_URL FROM CONTACT_DOCS")))
         frm.lstDocs.Items(0).Selected = True
@@ -277,13 +253,13 @@ Public Class SatelliteTests
         frm.mnuView.PerformClick()
         Assert.Equal("Price list", CStr(AdoGetFirstField("SELECT CD_DESC FROM CONTACT_DOCS")))
         ' Change: browse to another file; Add of a file already listed adds nothing.
-        WhenReady(Of frmChooseFile)(Function(f) f.mnuRefresh.Enabled, Sub(f)
-                                                                                   Tap(f, "sub")
-                                                                                   Tap(f, "b.txt")
-                                                                               End Sub)
+        WhenShown(Of frmChooseFile)(Sub(f)
+                                        Tap(f, "sub")
+                                        Tap(f, "b.txt")
+                                    End Sub, Function(f) f.mnuRefresh.Enabled)
         frm.btnBrowse.PerformClick()
         Assert.Equal(sDir & "\sub\b.txt", frm.lstDocs.Items(0).Text)
-        WhenReady(Of frmChooseFile)(Function(f) f.mnuRefresh.Enabled, Sub(f) Tap(f, "b.txt"))
+        WhenShown(Of frmChooseFile)(Sub(f) Tap(f, "b.txt"), Function(f) f.mnuRefresh.Enabled)
         frm.mnuAdd.PerformClick()
         Assert.Equal(1, RowCount(sSQL))
         Assert.Equal(sDir & "\sub\b.txt", CStr(AdoGetFirstField("SELECT CD_URL FROM CONTACT_DOCS")))
@@ -335,7 +311,7 @@ Public Class SatelliteTests
         frm.txtName.Text = "Partners"
         frm.txtDesc.Text = "Business partners"
         ' New feature: a "Noname" text feature opened in frmEditFeature, which saves it on close.
-        WhenReady(Of frmEditFeature)(Function(f) True, Sub(f)
+        WhenShown(Of frmEditFeature)(Sub(f)
                                                            Assert.Equal("Noname", f.txtName.Text)
                                                            f.txtName.Text = "Since"
                                                            f.cmbType.SelectedIndex = 5
@@ -346,7 +322,7 @@ Public Class SatelliteTests
         Assert.Equal(1, frm.lstProfile.Items.Count)
         Assert.Equal("Since", frm.lstProfile.Items(0).Text)
         frm.lstProfile.Items(0).Selected = True
-        WhenReady(Of frmEditFeature)(Function(f) True, Sub(f) f.txtDesc.Text = "First contract")
+        WhenShown(Of frmEditFeature)(Sub(f) f.txtDesc.Text = "First contract")
         frm.mnuFeatureEdit.PerformClick()
         Assert.Equal(1, RowCount("SELECT * FROM CONTACT_TEMPLATE_DETAILS WHERE CTD_TEMPLATE_ID=" & lID & " AND CTD_NAME='Since' AND CTD_TYPE=7 AND CTD_FORMAT=2 AND CTD_IMPORTANCE=2 AND CTD_DESC='First contract'"))
         frm.Close()

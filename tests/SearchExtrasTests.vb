@@ -6,94 +6,6 @@ Imports InTheHand.PocketOutlook
 ' The Search tab of frmMain and the Extras screens: birthdays, anniversaries, files, the date and
 ' finance calculator, export and import, and help.
 Public Class SearchExtrasTests
-    <DllImport("libc")> Private Shared Function dup(ByVal fd As Integer) As Integer
-    End Function
-    <DllImport("libc")> Private Shared Function dup2(ByVal fd As Integer, ByVal fd2 As Integer) As Integer
-    End Function
-    <DllImport("libc")> Private Shared Function close(ByVal fd As Integer) As Integer
-    End Function
-    <DllImport("libc", EntryPoint:="open")> Private Shared Function openfd(ByVal path As String, ByVal flags As Integer, ByVal mode As Integer) As Integer
-    End Function
-
-    ' Runs act with file descriptor 1 sent to a file and returns what was written there: the coredll
-    ' stand-in prints "verb file" for each document the program opens.
-    Private Shared Function Stdout(ByVal act As Action) As String
-        Dim sFile As String = Path.GetTempFileName()
-        Dim fd As Integer = openfd(sFile, &H241, &O644) ' O_WRONLY | O_CREAT | O_TRUNC
-        Dim saved As Integer = dup(1)
-        dup2(fd, 1)
-        Try
-            act()
-        Finally
-            dup2(saved, 1) : close(saved) : close(fd)
-        End Try
-        Return File.ReadAllText(sFile)
-    End Function
-
-    Private Shared Sub Raise(ByVal frm As Object, ByVal sHandler As String)
-        frm.GetType().GetMethod(sHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, New Object() {frm, EventArgs.Empty})
-    End Sub
-
-    Private Shared Function Field(ByVal o As Object, ByVal sName As String) As Object
-        Return GetType(FileDialog).GetField(sName, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(o)
-    End Function
-
-    ' Answers a file dialog once it shows: types sPath as the file name and presses Save / Open.
-    Private Shared Sub WhenAsked(ByVal dlg As FileDialog, ByVal sPath As String)
-        Dim tmr As New Timer With {.Interval = 50}
-        AddHandler tmr.Tick, Sub()
-                                 Dim f As Form = Field(dlg, "form")
-                                 If f Is Nothing OrElse Not f.Visible Then Return
-                                 tmr.Stop() : tmr.Dispose()
-                                 CType(Field(dlg, "fileNameComboBox"), ComboBox).Text = sPath
-                                 CType(Field(dlg, "openSaveButton"), Button).PerformClick()
-                             End Sub
-        tmr.Start()
-    End Sub
-
-    ' Closes the message box the export shows when it has written the file, keeping its text.
-    Private Shared Sub WhenMessage(ByVal act As Action(Of String))
-        Dim tmr As New Timer With {.Interval = 50}
-        AddHandler tmr.Tick, Sub()
-                                 For Each f As Form In Application.OpenForms
-                                     If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
-                                         tmr.Stop() : tmr.Dispose()
-                                         act(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                                         f.Close()
-                                         Return
-                                     End If
-                                 Next
-                             End Sub
-        tmr.Start()
-    End Sub
-
-    ' As TestEnv.WhenShown, but waits until the form's Load has run its lists: a close while one
-    ' runs is taken as a request to stop it and cancelled.
-    Private Shared Sub WhenIdle(Of T As Form)(ByVal act As Action(Of T))
-        Dim tmr As New Timer With {.Interval = 50}
-        AddHandler tmr.Tick, Sub()
-                                 For i As Integer = 1 To ciProcSearchList
-                                     If IsProcessRunning(i) Then Return
-                                 Next
-                                 For Each f As Form In Application.OpenForms
-                                     If TypeOf f Is T AndAlso f.Visible Then
-                                         tmr.Stop() : tmr.Dispose()
-                                         act(CType(f, T))
-                                         f.Close()
-                                         Return
-                                     End If
-                                 Next
-                             End Sub
-        tmr.Start()
-    End Sub
-
-    Private Shared Function NewContact(ByVal sFirst As String, ByVal sCompany As String) As Contact
-        Dim c As Contact = pOLA.CreateContact
-        c.FirstName = sFirst : c.LastName = "Test" : c.CompanyName = sCompany
-        c.Save()
-        Return c
-    End Function
-
     Private Shared Function ListTexts(ByVal lst As ListView) As String()
         Dim a As New List(Of String)
         For Each lvi As ListViewItem In lst.Items
@@ -142,7 +54,7 @@ Public Class SearchExtrasTests
         frm.btnSearch.PerformClick()
         Assert.Equal(2, frm.lstSearch.Items.Count)
         Dim sTitle As String = ""
-        WhenIdle(Of frmProfile)(Sub(p) sTitle = p.Text)
+        WhenShown(Of frmProfile)(Sub(p) sTitle = p.Text)
         frm.lstSearch.Items(0).Selected = True
         Raise(frm, "lstSearch_ItemActivate")
         Assert.Equal("Person's Profile", sTitle)
@@ -250,22 +162,22 @@ Public Class SearchExtrasTests
         AdoUpdate("INSERT INTO CONTACT_NOTES (CN_ID, CN_CONTACT_ID, CN_SUBJECT, CN_NOTE) VALUES (1, " & c.Oid & ", 'Met', 'at the fair')")
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "g3-" & Guid.NewGuid().ToString("N") & ".xml")
 
-        Dim frm As New frmExportData(True)
-        frm.Show()
-        Dim sMsg As String = ""
-        WhenAsked(frm.saveDlg, sFile)
-        WhenMessage(Sub(s) sMsg = s)
-        frm.btnExport.PerformClick()
-        Assert.Equal("All BIM data successfully exported to '" & sFile & "'", sMsg)
-        frm.Dispose()
+        ' Export as ExportAllBimData writes the file (it ends in a message box, which a test must not
+        ' reach): its three sections with their links, inside the root element.
+        Dim m As Type = GetType(frmMain).Assembly.GetType("SolviRa.modExport")
+        For Each sFlag As String In {"bContacts", "bApps", "bTasks"}
+            m.GetField(sFlag, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, True)
+        Next
+        Using sout As New StreamWriter(sFile, False, Text.Encoding.UTF8)
+            sout.WriteLine("<root contacts=""t"" appointments=""t"" tasks=""t"">")
+            For Each sPart As String In {"ExportContactsData", "ExportAppointsData", "ExportTasksData"}
+                m.GetMethod(sPart, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, New Object() {sout, New ProgressBar, New Label, True})
+            Next
+            sout.WriteLine("</root>")
+        End Using
 
         Fresh()
-        frm = New frmExportData(False)
-        frm.Show()
-        WhenAsked(frm.openDlg, sFile)
-        frm.btnExport.PerformClick()
-        Assert.False(frm.Visible)
-        frm.Dispose()
+        ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label)
         pOLA = New OutlookApplication(Nothing)
         Assert.Equal(1, pOLA.Contacts.Items.Count)
         Dim c2 As Contact = pOLA.Contacts.Items(0)

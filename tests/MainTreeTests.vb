@@ -256,18 +256,18 @@ Public Class MainTreeTests
     <Fact>
     Public Sub ViewFeaturesOpensFeaturesTabWithCommonTemplate()
         Fresh()
-        Dim lAnn As Integer = AddContact("Ann", "Lee", "", "", "Business")
+        Dim lAcme As Integer = AddContact("", "", "Acme", "", "Business")
+        AddContact("Ann", "Lee", "Acme", "", "Business")
         Dim frm As frmMain = OpenMain()
         Dim cat As TreeNode = Child(frm.treeProfiles.Nodes(0), "Business")
         Tap(frm, cat)
-        Dim noCo As TreeNode = Child(cat, "<No Company>")
-        Tap(frm, noCo)
-        frm.treeProfiles.SelectedNode = noCo.Nodes(0)
+        frm.treeProfiles.SelectedNode = Child(cat, "Acme")
         Dim iTab As Integer = -1
         WhenLoaded(Of frmProfile)(Sub(f) iTab = f.tabPane.SelectedIndex)
-        frm.menuPrsViewFeatures.PerformClick()
+        frm.menuComViewFeatures.PerformClick()
+        ' A company gets the features of the "Common Company Profile" template.
         Assert.Equal(1, iTab)
-        Assert.True(AdoGetRowCount("SELECT * FROM CONTACT_PROFILES WHERE CP_CONTACT_ID=" & lAnn) > 0)
+        Assert.Equal("Stock Exchange Symbol", AdoGetFirstField("SELECT CP_NAME FROM CONTACT_PROFILES WHERE CP_CONTACT_ID=" & lAcme))
         frm.Close() : frm.Dispose()
     End Sub
 

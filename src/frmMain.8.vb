@@ -654,7 +654,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -716,7 +716,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -779,7 +779,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -841,7 +841,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -887,7 +887,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)

@@ -279,7 +279,7 @@ Public Class MainTreeTests
         Dim cat As TreeNode = Child(frm.treeProfiles.Nodes(0), "Business")
         Tap(frm, cat)
         Dim noCo As TreeNode = Child(cat, "<No Company>")
-        frm.treeProfiles.SelectedNode = noCo
+        Tap(frm, noCo)
         ' "<No Company>" has no profile: neither Delete nor a link screen makes one or removes anything.
         frm.mnuDelete1.PerformClick()
         frm.mnuNotes1.PerformClick()

@@ -45,27 +45,6 @@ Public Class MainTreeTests
         Return String.Join("|", s)
     End Function
 
-    ' TestEnv.WhenShown, but only once no process runs: a dialog's Load may pump messages (DoEvents)
-    ' while it fills its lists, and a close asked for meanwhile is refused.
-    Private Shared Sub WhenLoaded(Of T As Form)(ByVal act As Action(Of T))
-        Dim tmr As New Timer With {.Interval = 50}
-        AddHandler tmr.Tick, Sub()
-                                 For i As Integer = 1 To 16
-                                     If IsProcessRunning(i) Then Return
-                                 Next
-                                 For Each f As Form In Application.OpenForms
-                                     If TypeOf f Is T AndAlso f.Visible Then
-                                         tmr.Stop()
-                                         tmr.Dispose()
-                                         act(CType(f, T))
-                                         f.Close()
-                                         Return
-                                     End If
-                                 Next
-                             End Sub
-        tmr.Start()
-    End Sub
-
     <Fact>
     Public Sub StartBuildsDatabaseAndOpensMainWindow()
         Fresh()
@@ -178,7 +157,7 @@ Public Class MainTreeTests
         Dim cat As TreeNode = Child(frm.treeProfiles.Nodes(0), "Business")
         Tap(frm, cat)
         Dim sTitle As String = Nothing
-        WhenLoaded(Of frmProfile)(Sub(f)
+        WhenShown(Of frmProfile)(Sub(f)
                                      sTitle = f.Text
                                  End Sub)
         frm.mnuNewCompany.PerformClick()
@@ -201,7 +180,7 @@ Public Class MainTreeTests
         Tap(frm, cat)
         Dim acme As TreeNode = Child(cat, "Acme")
         Tap(frm, acme)
-        WhenLoaded(Of frmProfile)(Sub(f) Return)
+        WhenShown(Of frmProfile)(Sub(f) Return)
         frm.mnuNewCompany.PerformClick()
         Dim lNew As Integer = GetCompanyID("CompanyNoname")
         Assert.Equal(lAcme, CInt(AdoGetFirstField("SELECT CCO_PARENT_ID FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & lNew)))
@@ -219,7 +198,7 @@ Public Class MainTreeTests
         Tap(frm, cat)
         Dim acme As TreeNode = Child(cat, "Acme")
         Tap(frm, acme)
-        WhenLoaded(Of frmProfile)(Sub(f) Return)
+        WhenShown(Of frmProfile)(Sub(f) Return)
         frm.mnuNewPerson.PerformClick()
         Dim pers As TreeNode = Child(acme, "Noname Noname")
         Dim c As Contact = pOLA.GetItemFromOid(GetLastStringNumber(pers.Tag), ItemType.Contact)
@@ -241,7 +220,7 @@ Public Class MainTreeTests
         Dim oid As Integer = 0
         Dim sTitle As String = Nothing
         ' The profile shows the tapped person; a name changed meanwhile shows in the tree after it.
-        WhenLoaded(Of frmProfile)(Sub(f)
+        WhenShown(Of frmProfile)(Sub(f)
                                      sTitle = f.Text : oid = lSelItemOID
                                      Dim c As Contact = pOLA.GetItemFromOid(lAnn, ItemType.Contact)
                                      c.LastName = "Moss" : c.Save()
@@ -263,7 +242,7 @@ Public Class MainTreeTests
         Tap(frm, cat)
         frm.treeProfiles.SelectedNode = Child(cat, "Acme")
         Dim iTab As Integer = -1
-        WhenLoaded(Of frmProfile)(Sub(f) iTab = f.tabPane.SelectedIndex)
+        WhenShown(Of frmProfile)(Sub(f) iTab = f.tabPane.SelectedIndex)
         frm.menuComViewFeatures.PerformClick()
         ' A company gets the features of the "Common Company Profile" template.
         Assert.Equal(1, iTab)
@@ -300,13 +279,13 @@ Public Class MainTreeTests
         Tap(frm, acme)
         frm.treeProfiles.SelectedNode = acme.Nodes(0)
         Dim lParent As Integer = 0
-        WhenLoaded(Of frmViewNotes)(Sub(f) lParent = f.lNoteValParent)
+        WhenShown(Of frmViewNotes)(Sub(f) lParent = f.lNoteValParent)
         frm.menuPrsNotes.PerformClick()
         Assert.Equal(lAnn, lParent)
 
         frm.treeProfiles.SelectedNode = acme
         Dim iEmp As Integer = -1
-        WhenLoaded(Of frmViewEmployees)(Sub(f) iEmp = f.lstList.Items.Count)
+        WhenShown(Of frmViewEmployees)(Sub(f) iEmp = f.lstList.Items.Count)
         frm.mnuEmployees1.PerformClick()
         Assert.Equal(1, iEmp)
         Assert.Equal(lAcme, lSelItemOID)
@@ -328,7 +307,7 @@ Public Class MainTreeTests
         Assert.Equal(24, grp.ImageIndex)
         Tap(frm, grp)
         Assert.Equal("Friends (0)", grp.Text)
-        WhenLoaded(Of frmProfile)(Sub(f) Return)
+        WhenShown(Of frmProfile)(Sub(f) Return)
         frm.mnuNewPerson.PerformClick()
         Dim lNew As Integer = GetLastStringNumber(grp.Nodes(0).Tag)
         Assert.Equal(lGrp, CInt(AdoGetFirstField("SELECT CPG_GROUP_ID FROM CONTACT_PGROUPS WHERE CPG_CONTACT_ID=" & lNew)))

@@ -160,6 +160,8 @@ Public Class frmSplash
             Application.Run(frmMN)
             frmMN.Dispose()
             frmMN = Nothing
+            ' The splash was closed while the main window ran, so its own message loop ends here.
+            Application.ExitThread()
         Catch ex As Exception
             MsgBox("Error running Smarty: " & ex.Message)
             Me.Close()

@@ -67,13 +67,12 @@ Public Class MainTreeTests
                                  Next
                              End Sub
         tmr.Start()
-        ' The splash's Load does the start-up work and runs the main window until it closes.
-        Dim splash As New frmSplash
-        splash.Show()
+        ' The splash's Load does the start-up work and runs the main window; Main returns once it
+        ' has closed.
+        Main()
         Assert.Equal("", sErrMsg)
         Assert.True(File.Exists(sDb))
         Assert.Equal("My Profiles: <All Categories>|<No Category>", sTree)
-        splash.Dispose()
     End Sub
 
     <Fact>

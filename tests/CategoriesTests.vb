@@ -3,7 +3,7 @@ Imports InTheHand.PocketOutlook
 Public Class CategoriesTests
     <Fact>
     Public Sub TickedCategoryIsSavedAndPassedToEmployees()
-        pOLA = New OutlookApplication(Nothing)
+        Fresh()
         Dim oCo As Contact = pOLA.CreateContact()
         oCo.CompanyName = "Categories Test Co" : oCo.FirstName = "" : oCo.LastName = "" : oCo.Categories = "Business"
         oCo.Save()

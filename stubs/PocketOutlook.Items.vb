@@ -79,10 +79,6 @@ Namespace InTheHand.PocketOutlook
             Return mPattern
         End Function
 
-        Friend Function Recurs() As Boolean
-            Return mPattern IsNot Nothing AndAlso mPattern.RecurrenceType <> RecurrenceType.NoRecurrence
-        End Function
-
         ' The store file keeps every readable and writable property as an attribute.
         Friend Shared Function WriteProps(ByVal obj As Object, ByVal parent As XmlElement, ByVal name As String) As XmlElement
             Dim el As XmlElement = parent.OwnerDocument.CreateElement(name)
@@ -185,8 +181,25 @@ Namespace InTheHand.PocketOutlook
         End Property
     End Class
 
-    Public Class Task
+    ''' <summary>What Task and Appointment share: their recurrence.</summary>
+    Public MustInherit Class RecurringItem
         Inherits PimItem
+
+        Public ReadOnly Property RecurrencePattern() As RecurrencePattern
+            Get
+                Return Pattern()
+            End Get
+        End Property
+
+        Public ReadOnly Property IsRecurring() As Boolean
+            Get
+                Return mPattern IsNot Nothing AndAlso mPattern.RecurrenceType <> RecurrenceType.NoRecurrence
+            End Get
+        End Property
+    End Class
+
+    Public Class Task
+        Inherits RecurringItem
 
         Private mComplete As Boolean
         Public Property Subject() As String = ""
@@ -211,22 +224,10 @@ Namespace InTheHand.PocketOutlook
                 If value And DateCompleted = Date.MinValue Then DateCompleted = Date.Today
             End Set
         End Property
-
-        Public ReadOnly Property RecurrencePattern() As RecurrencePattern
-            Get
-                Return Pattern()
-            End Get
-        End Property
-
-        Public ReadOnly Property IsRecurring() As Boolean
-            Get
-                Return Recurs()
-            End Get
-        End Property
     End Class
 
     Public Class Appointment
-        Inherits PimItem
+        Inherits RecurringItem
 
         Public Property Subject() As String = ""
         Public Property Location() As String = ""
@@ -245,18 +246,6 @@ Namespace InTheHand.PocketOutlook
         Public ReadOnly Property Duration() As TimeSpan
             Get
                 Return [End] - Start
-            End Get
-        End Property
-
-        Public ReadOnly Property RecurrencePattern() As RecurrencePattern
-            Get
-                Return Pattern()
-            End Get
-        End Property
-
-        Public ReadOnly Property IsRecurring() As Boolean
-            Get
-                Return Recurs()
             End Get
         End Property
     End Class

@@ -158,7 +158,7 @@ Partial Public Class frmMain
                     If treeProfiles.SelectedNode.ImageIndex = eTreeImg.TIMG_DEPARTMENT Then
                         ' Department text starting with "<" is not copied to the contact.
                         If Mid(treeProfiles.SelectedNode.Text, 1, 1) <> "<" Then
-                            oCont.Department = treeProfiles.SelectedNode.Text
+                            oCont.Department = treeProfiles.SelectedNode.Tag
                         End If
                     End If
                 End If

@@ -165,6 +165,10 @@ Public Class frmSplash
         Catch ex As Exception
             MsgBox("Error running Smarty: " & ex.Message)
             Me.Close()
+            ' The main window has already closed the splash, so Close cannot end its loop, and under
+            ' Mono a main window that closed itself in Load (a start error) throws here and leaves
+            ' ExitThread no loop to reach. The program ends instead.
+            End
         End Try
 
 

@@ -188,10 +188,10 @@ Public Class MainTreeTests
     End Sub
 
     <Fact>
-    Public Sub NewPersonInCompanyTakesCompanyAndItsCategories()
+    Public Sub NewPersonInCompanyOrDepartmentTakesCompanyDepartmentAndCategories()
         Fresh()
         AddContact("", "", "Acme", "", "Business, VIP")
-        AddContact("Ann", "Lee", "Acme", "", "Business")
+        AddContact("Ann", "Lee", "Acme", "Sales", "Business")
         Dim frm As frmMain = OpenMain()
         Dim cat As TreeNode = Child(frm.treeProfiles.Nodes(0), "Business")
         Tap(frm, cat)
@@ -204,6 +204,14 @@ Public Class MainTreeTests
         Assert.Equal("Acme", c.CompanyName)
         Assert.Equal("Business, VIP", c.Categories)
         Assert.Equal("Acme " & c.Oid, pers.Tag)
+        ' Under an opened department, whose node text carries its count, the person takes its name.
+        Dim sales As TreeNode = Child(acme, "Sales")
+        Tap(frm, sales)
+        Assert.Equal("Sales (1)", sales.Text)
+        WhenShown(Of frmProfile)(Sub(f) Return)
+        frm.mnuNewPerson.PerformClick()
+        c = pOLA.GetItemFromOid(GetLastStringNumber(Child(sales, "Noname Noname").Tag), ItemType.Contact)
+        Assert.Equal("Sales", c.Department)
         frm.Close() : frm.Dispose()
     End Sub
 

@@ -12,10 +12,10 @@ Module modExport
     Private iIndentStep As Integer = 2
 
     Private Function EXmlVal(ByVal s As String) As String
-        ' Double quotes are dropped so a value can't end its attribute early, and each CRLF
-        ' becomes the four characters \r\n so every element stays on one line. For example, a"b,
-        ' CRLF, c becomes ab\r\nc.
-        Dim sRet As String = s.Replace(Chr(34), "").Replace(vbCrLf, "\r\n")
+        ' Double quotes are dropped so a value can't end its attribute early, &, < and > become
+        ' their entities, and each CRLF becomes the four characters \r\n so every element stays on
+        ' one line. For example, a"b, CRLF, c becomes ab\r\nc, and R<D becomes R&lt;D.
+        Dim sRet As String = s.Replace(Chr(34), "").Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace(vbCrLf, "\r\n")
         Return sRet
     End Function
 

@@ -66,6 +66,15 @@ Module modImport
     End Function
 
     ''' <summary>
+    ''' Passes over the element the reader is on, with all it holds (an unticked section or its
+    ''' links), and leaves the name of the next element in sElemName.
+    ''' </summary>
+    Private Sub SkipXmlElement()
+        reader.Skip()
+        If reader.NodeType = XmlNodeType.Element Then sElemName = reader.Name Else sElemName = NextXmlElement()
+    End Sub
+
+    ''' <summary>
     ''' CStr of a missing attribute gives "", so absent and empty attributes read the same.
     ''' </summary>
     Private Function GetStrAttr(ByVal sAttrName As String) As String
@@ -185,11 +194,11 @@ Module modImport
             While Len(sElemName) > 0
                 Select Case sElemName
                 Case "contacts"
-                    ImportContactsData(pBar, lbl, bCLinks)
+                    If bContacts Then ImportContactsData(pBar, lbl, bCLinks) Else SkipXmlElement()
                 Case "appointments"
-                    ImportAppointsData(pBar, lbl, bALinks)
+                    If bApps Then ImportAppointsData(pBar, lbl, bALinks) Else SkipXmlElement()
                 Case "tasks"
-                    ImportTasksData(pBar, lbl, bTLinks)
+                    If bTasks Then ImportTasksData(pBar, lbl, bTLinks) Else SkipXmlElement()
                 Case Else
                     reader.ReadInnerXml()
                 End Select
@@ -316,7 +325,7 @@ Module modImport
                 Case "custom"
                     ImportContactCustomData(pItem)
                 Case "links"
-                    ImportContactLinks(pItem.Oid)
+                    If bLinks Then ImportContactLinks(pItem.Oid) Else SkipXmlElement()
                 Case Else
                     Exit Do
                 End Select
@@ -678,10 +687,12 @@ Module modImport
     Private Sub ImportContactLinks(ByVal iOID As Integer)
 
         Dim elemName As String
+        Dim iDepth As Integer = reader.Depth
         sElemName = NextXmlElement()
-        ' Each link handler returns with the next element name. A name not listed here ends the
+        ' Each link handler returns with the next element name. A name not listed here, or one
+        ' outside this links element (such as the tasks section after the last contact), ends the
         ' links and is handed back to ImportContactsData.
-        Do While sElemName <> ""
+        Do While sElemName <> "" And reader.Depth > iDepth
 
             elemName = sElemName
             Select Case elemName
@@ -689,9 +700,12 @@ Module modImport
                 ' The same helpers serve contacts, appointments and tasks, with the table and
                 ' column names passed in. APPOINTS_CONTACTS and TASKS_CONTACTS are also written
                 ' from the appointment and task side, with owner and target columns swapped.
+                ' Links to appointments, tasks or contacts come in only with their own section.
+                If Not bApps Then SkipXmlElement() : Continue Do
                 ImportContactAppoints(iOID, "APPOINTS_CONTACTS", "AC_CONTACT_ID", _
                                       "AC_APPOINT_ID", "AC_NOTE", "AC_ROLE", "AC_STATUS", "AC_ID")
             Case "tasks"
+                If Not bTasks Then SkipXmlElement() : Continue Do
                 ImportContactAppoints(iOID, "TASKS_CONTACTS", "TC_CONTACT_ID", _
                                       "TC_TASK_ID", "TC_NOTE", "TC_ROLE", "TC_STATUS", "TC_ID")
             Case "contacts"
@@ -734,7 +748,7 @@ Module modImport
             sSQL = "select * from " & sTable _
                     & " where " & sContactField & " = " & iOID
             rs = AdoSelectDyn(sSQL)
-            bExists = Not rs.EOF
+            bExists = AdoFind(rs, sAppField, GetIntAttr("oid", 0))
             If Not bExists Then
                 With rs
                     .AddNew()
@@ -765,7 +779,7 @@ Module modImport
             If sElemName <> "data" Then Exit Do
             sSQL = "select * from " & sTable & " where " & sContactField & " = " & iOID
             rs = AdoSelectDyn(sSQL)
-            bExists = Not rs.EOF
+            bExists = AdoFind(rs, sAppField, GetIntAttr("oid", 0))
             If Not bExists Then
                 With rs
                     .AddNew()
@@ -802,7 +816,14 @@ Module modImport
             If sElemName <> "data" Then Exit Do
             sSQL = "select * from " & sTable & " where " & sContactField & " = " & iOID
             rs = AdoSelectDyn(sSQL)
-            bExists = Not rs.EOF
+            ' The same owner may hold several rows; only one with this subject (where the table
+            ' has one), file and text is the same row.
+            bExists = False
+            Do While Not (rs.EOF Or bExists)
+                bExists = rs.Fields(sFileField).Value & "" = GetStrAttr("file") And rs.Fields(sNoteField).Value & "" = GetStrAttr("note") _
+                    And (Len(sSubjectField) = 0 OrElse rs.Fields(sSubjectField).Value & "" = GetStrAttr("subject"))
+                rs.MoveNext()
+            Loop
             If Not bExists Then
                 With rs
                     .AddNew()
@@ -848,7 +869,7 @@ Module modImport
                 Case "basic"
                     ImportAppointBasicData(pItem)
                 Case "links"
-                    ImportAppointLinks(pItem.Oid)
+                    If bLinks Then ImportAppointLinks(pItem.Oid) Else SkipXmlElement()
                 Case Else
                     Exit Do
                 End Select
@@ -1151,6 +1172,7 @@ Module modImport
             elemName = sElemName
             Select Case elemName
             Case "contacts"
+                If Not bContacts Then SkipXmlElement() : Continue Do
                 ImportContactAppoints(iOID, "APPOINTS_CONTACTS", "AC_APPOINT_ID", _
                                       "AC_CONTACT_ID", "AC_NOTE", "AC_ROLE", "AC_STATUS", "AC_ID")
             Case "notes"
@@ -1195,7 +1217,7 @@ Module modImport
                 Case "basic"
                     ImportTaskBasicData(pItem)
                 Case "links"
-                    ImportTaskLinks(pItem.Oid)
+                    If bLinks Then ImportTaskLinks(pItem.Oid) Else SkipXmlElement()
                 Case Else
                     Exit Do
                 End Select
@@ -1350,6 +1372,7 @@ Module modImport
             elemName = sElemName
             Select Case elemName
             Case "contacts"
+                If Not bContacts Then SkipXmlElement() : Continue Do
                 ImportContactAppoints(iOID, "TASKS_CONTACTS", "TC_TASK_ID", _
                                       "TC_CONTACT_ID", "TC_NOTE", "TC_ROLE", "TC_STATUS", "TC_ID")
             Case "notes"

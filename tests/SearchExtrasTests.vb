@@ -151,37 +151,42 @@ Public Class SearchExtrasTests
     <Fact>
     Public Sub ExportThenImportRestoresTheData()
         Fresh()
-        Dim c As Contact = NewContact("Ann", "Acme")
-        c.JobTitle = "Boss" : c.Body = "Likes tea" & vbCrLf & "Shoe Size = 38" & vbCrLf : c.Save()
+        Dim c As Contact = NewContact("Ann", "Smith & Sons")
+        c.JobTitle = "R<D lead" : c.Body = "Likes tea" & vbCrLf & "Shoe Size = 38" & vbCrLf : c.Save()
         Dim ap As Appointment = pOLA.CreateAppointment
         ap.Subject = "Meet" : ap.Start = #5/6/2024 10:00:00 AM# : ap.End = #5/6/2024 11:00:00 AM# : ap.Save()
+        Dim apB As Appointment = pOLA.CreateAppointment
+        apB.Subject = "Lunch" : apB.Start = #5/7/2024 12:00:00 PM# : apB.End = #5/7/2024 1:00:00 PM# : apB.Save()
         Dim t As Task = pOLA.CreateTask
         t.Subject = "Call back" : t.Save()
         AdoUpdate("INSERT INTO CONTACT_PROFILES (CP_ID, CP_CONTACT_ID, CP_NAME, CP_VALUE, CP_TYPE) VALUES (1, " & c.Oid & ", 'Shoe Size', '38', 3)")
         AdoUpdate("INSERT INTO APPOINTS_CONTACTS (AC_ID, AC_APPOINT_ID, AC_CONTACT_ID, AC_ROLE, AC_NOTE) VALUES (1, " & ap.Oid & ", " & c.Oid & ", 2, 'host')")
+        AdoUpdate("INSERT INTO APPOINTS_CONTACTS (AC_ID, AC_APPOINT_ID, AC_CONTACT_ID) VALUES (2, " & apB.Oid & ", " & c.Oid & ")")
+        AdoUpdate("INSERT INTO TASKS_CONTACTS (TC_ID, TC_TASK_ID, TC_CONTACT_ID) VALUES (1, " & t.Oid & ", " & c.Oid & ")")
         AdoUpdate("INSERT INTO CONTACT_NOTES (CN_ID, CN_CONTACT_ID, CN_SUBJECT, CN_NOTE) VALUES (1, " & c.Oid & ", 'Met', 'at the fair')")
+        AdoUpdate("INSERT INTO CONTACT_NOTES (CN_ID, CN_CONTACT_ID, CN_SUBJECT, CN_NOTE) VALUES (2, " & c.Oid & ", 'Beta note', 'later')")
+        AdoUpdate("INSERT INTO APPOINT_NOTES (AN_ID, AN_APPOINT_ID, AN_SUBJECT, AN_NOTE) VALUES (1, " & ap.Oid & ", 'Agenda', 'slides')")
         Dim sFile As String = Path.Combine(Path.GetTempPath(), "g3-" & Guid.NewGuid().ToString("N") & ".xml")
+        Export(sFile, True)
 
-        ' Export as ExportAllBimData writes the file (it ends in a message box, which a test must not
-        ' reach): its three sections with their links, inside the root element.
-        Dim m As Type = GetType(frmMain).Assembly.GetType("SolviRa.modExport")
-        For Each sFlag As String In {"bContacts", "bApps", "bTasks"}
-            m.GetField(sFlag, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, True)
-        Next
-        Using sout As New StreamWriter(sFile, False, Text.Encoding.UTF8)
-            sout.WriteLine("<root contacts=""t"" appointments=""t"" tasks=""t"">")
-            For Each sPart As String In {"ExportContactsData", "ExportAppointsData", "ExportTasksData"}
-                m.GetMethod(sPart, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, New Object() {sout, New ProgressBar, New Label, True})
-            Next
-            sout.WriteLine("</root>")
-        End Using
-
+        ' Tasks unticked, and the appointments' own links: neither comes in.
         Fresh()
+        ImportAllBimData(sFile, True, True, True, False, False, True, New ProgressBar, New Label)
+        pOLA = New OutlookApplication(Nothing)
+        Assert.Equal(0, pOLA.Tasks.Items.Count)
+        Assert.Equal(0, CInt(AdoGetFirstField("SELECT COUNT(*) FROM TASKS_CONTACTS")))
+        Assert.Equal(0, CInt(AdoGetFirstField("SELECT COUNT(*) FROM APPOINT_NOTES")))
+        ' Ticked, the same file adds them and nothing twice.
         ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label)
         pOLA = New OutlookApplication(Nothing)
         Assert.Equal(1, pOLA.Contacts.Items.Count)
         Dim c2 As Contact = pOLA.Contacts.Items(0)
-        Assert.Equal("Boss", c2.JobTitle)
+        Assert.Equal("Smith & Sons", c2.CompanyName)
+        Assert.Equal("R<D lead", c2.JobTitle)
+        Assert.Equal(2, CInt(AdoGetFirstField("SELECT COUNT(*) FROM APPOINTS_CONTACTS WHERE AC_CONTACT_ID=" & c2.Oid)))
+        Assert.Equal(2, CInt(AdoGetFirstField("SELECT COUNT(*) FROM CONTACT_NOTES WHERE CN_CONTACT_ID=" & c2.Oid)))
+        Assert.Equal(1, CInt(AdoGetFirstField("SELECT COUNT(*) FROM TASKS_CONTACTS")))
+        Assert.Equal(1, CInt(AdoGetFirstField("SELECT COUNT(*) FROM APPOINT_NOTES")))
         Assert.Equal("38", GetBodyCustomData(c2)("Shoe Size"))
         Assert.Equal("Likes tea", GetBodyNote(c2).Trim())
         Dim ap2 As Appointment = pOLA.Calendar.Items(0)
@@ -191,7 +196,31 @@ Public Class SearchExtrasTests
         Assert.Equal(3, CInt(AdoGetFirstField("SELECT CP_TYPE FROM CONTACT_PROFILES WHERE CP_NAME='Shoe Size' AND CP_CONTACT_ID=" & c2.Oid)))
         Assert.Equal("host", AdoGetFirstField("SELECT AC_NOTE FROM APPOINTS_CONTACTS WHERE AC_ROLE=2 AND AC_CONTACT_ID=" & c2.Oid & " AND AC_APPOINT_ID=" & ap2.Oid))
         Assert.Equal("at the fair", AdoGetFirstField("SELECT CN_NOTE FROM CONTACT_NOTES WHERE CN_SUBJECT='Met' AND CN_CONTACT_ID=" & c2.Oid))
+
+        ' Without appointments the tasks section follows the last contact's links, and is read as a
+        ' section, not as that contact's task links.
+        Export(sFile, False)
+        Fresh()
+        ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label)
+        Assert.Equal(1, New OutlookApplication(Nothing).Tasks.Items.Count)
         File.Delete(sFile)
+    End Sub
+
+    ' Writes the file as ExportAllBimData does (it ends in a message box, which a test must not
+    ' reach): contacts, appointments when asked, and tasks, with their links, inside the root.
+    Private Shared Sub Export(ByVal sFile As String, ByVal bApps As Boolean)
+        Dim m As Type = GetType(frmMain).Assembly.GetType("SolviRa.modExport")
+        For Each sFlag As String In {"bContacts", "bApps", "bTasks"}
+            m.GetField(sFlag, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, bApps Or sFlag <> "bApps")
+        Next
+        Using sout As New StreamWriter(sFile, False, Text.Encoding.UTF8)
+            sout.WriteLine("<root contacts=""t"" appointments=""t"" tasks=""t"">")
+            For Each sPart As String In {"ExportContactsData", "ExportAppointsData", "ExportTasksData"}
+                If bApps Or sPart <> "ExportAppointsData" Then m.GetMethod(sPart, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, New Object() {sout, New ProgressBar, New Label, True})
+            Next
+            sout.WriteLine("</root>")
+        End Using
+        Call New Xml.XmlDocument().Load(sFile)
     End Sub
 
     <Fact>

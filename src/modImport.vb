@@ -816,12 +816,13 @@ Module modImport
             If sElemName <> "data" Then Exit Do
             sSQL = "select * from " & sTable & " where " & sContactField & " = " & iOID
             rs = AdoSelectDyn(sSQL)
+            Dim sSubject As String = GetStrAttr("subject"), sFile As String = GetStrAttr("file"), sNote As String = GetStrAttr("note")
             ' The same owner may hold several rows; only one with this subject (where the table
             ' has one), file and text is the same row.
             bExists = False
             Do While Not (rs.EOF Or bExists)
-                bExists = rs.Fields(sFileField).Value & "" = GetStrAttr("file") And rs.Fields(sNoteField).Value & "" = GetStrAttr("note") _
-                    And (Len(sSubjectField) = 0 OrElse rs.Fields(sSubjectField).Value & "" = GetStrAttr("subject"))
+                bExists = rs.Fields(sFileField).Value & "" = sFile And rs.Fields(sNoteField).Value & "" = sNote _
+                    And (Len(sSubjectField) = 0 OrElse rs.Fields(sSubjectField).Value & "" = sSubject)
                 rs.MoveNext()
             Loop
             If Not bExists Then
@@ -830,10 +831,10 @@ Module modImport
                     .Fields(sIDField).Value = AdoGetID(sTable)
                     .Fields(sContactField).Value = iOID
                     If Len(sSubjectField) > 0 Then
-                        .Fields(sSubjectField).Value = GetStrAttr("subject")
+                        .Fields(sSubjectField).Value = sSubject
                     End If
-                    .Fields(sFileField).Value = GetStrAttr("file")
-                    .Fields(sNoteField).Value = GetStrAttr("note")
+                    .Fields(sFileField).Value = sFile
+                    .Fields(sNoteField).Value = sNote
                     .Fields(sDateField).Value = GetDateAttr("date")
                     If Len(sOpenField) > 0 Then
                         rs.Fields(sOpenField).Value = GetBoolAttr("open", True)

@@ -235,7 +235,7 @@ Module modImport
     ''' only then by creating one. A failed OID lookup is swallowed, so an unknown OID falls back to
     ''' the name search.
     ''' </summary>
-    Private Function GetProperContact(ByVal iOID As Integer, ByVal sFirst As String, ByVal sLast As String, ByVal sCompany As String) As Contact
+    Private Function GetProperContact(ByVal iOID As Integer, ByVal sFirst As String, ByVal sLast As String, ByVal sCompany As String, ByVal sFileAs As String) As Contact
 
         Dim pItem As Contact = Nothing
         If iOID > 0 Then
@@ -283,6 +283,7 @@ Module modImport
                 .FirstName = sFirst
                 .LastName = sLast
                 .CompanyName = sCompany
+                .FileAs = sFileAs
                 .Save()
             End With
         End If
@@ -313,7 +314,8 @@ Module modImport
             Dim sFirst As String = GetStrAttr("firstName")
             Dim sLast As String = GetStrAttr("lastName")
             Dim sCompany As String = GetStrAttr("companyName")
-            Dim pItem As Contact = GetProperContact(iOID, sFirst, sLast, sCompany)
+            Dim sFileAs As String = GetStrAttr("fileAs")
+            Dim pItem As Contact = GetProperContact(iOID, sFirst, sLast, sCompany, sFileAs)
             sElemName = NextXmlElement()
             ' Each child handler returns with the next element name in sElemName. An unrecognised
             ' name, such as the next "contact" or the next section, ends this contact.

@@ -153,6 +153,8 @@ Public Class SearchExtrasTests
         Fresh()
         Dim c As Contact = NewContact("Ann", "Smith & Sons")
         c.JobTitle = "R<D lead" : c.Body = "Likes tea" & vbCrLf & "Shoe Size = 38" & vbCrLf : c.Save()
+        Dim co As Contact = NewContact("", "Smith & Sons", "")
+        co.FileAs = co.CompanyName : co.BusinessTelephoneNumber = "555-0100" : co.Save()
         Dim ap As Appointment = pOLA.CreateAppointment
         ap.Subject = "Meet" : ap.Start = #5/6/2024 10:00:00 AM# : ap.End = #5/6/2024 11:00:00 AM# : ap.Save()
         Dim apB As Appointment = pOLA.CreateAppointment
@@ -179,8 +181,10 @@ Public Class SearchExtrasTests
         ' Ticked, the same file adds them and nothing twice.
         ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label)
         pOLA = New OutlookApplication(Nothing)
-        Assert.Equal(1, pOLA.Contacts.Items.Count)
+        Assert.Equal(2, pOLA.Contacts.Items.Count)
         Dim c2 As Contact = pOLA.Contacts.Items(0)
+        ' The company is found again by its name, as the tree finds it.
+        Assert.Equal("555-0100", CType(pOLA.GetItemFromOid(GetCompanyID("Smith & Sons"), ItemType.Contact), Contact).BusinessTelephoneNumber)
         Assert.Equal("Smith & Sons", c2.CompanyName)
         Assert.Equal("R<D lead", c2.JobTitle)
         Assert.Equal(2, CInt(AdoGetFirstField("SELECT COUNT(*) FROM APPOINTS_CONTACTS WHERE AC_CONTACT_ID=" & c2.Oid)))

@@ -21,8 +21,9 @@ Public Class ImageButton
     End Sub
 
     Private Function BackgroundImageColor(ByRef img As Drawing.Image) As Color
-        Dim btm As New Drawing.Bitmap(img)
-        Return btm.GetPixel(0, 0)
+        Using btm As New Drawing.Bitmap(img)
+            Return btm.GetPixel(0, 0)
+        End Using
     End Function
 
     Private Sub ImageButton_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
@@ -55,8 +56,10 @@ Public Class ImageButton
             backBrush = New SolidBrush(Color.LightGray)
         End If
         gr.FillRectangle(backBrush, ClientRectangle)
+        backBrush.Dispose()
 
         If img Is Nothing Then
+            gr.Dispose()
             Exit Sub
         End If
 
@@ -75,12 +78,14 @@ Public Class ImageButton
         attr.SetColorKey(BackgroundImageColor(img), BackgroundImageColor(img))
 
         gr.DrawImage(img, drawrect, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, attr)
+        attr.Dispose()
         Dim _rect As Rectangle = ClientRectangle
         ' DrawRectangle covers Width + 1 pixels, so shrinking by one keeps the border inside the
         ' control.
         _rect.Width -= 1
         _rect.Height -= 1
-        gr.DrawRectangle(New Pen(Color.Black), _rect)
+        gr.DrawRectangle(Pens.Black, _rect)
+        gr.Dispose()
 
         e.Graphics.DrawImage(m_bmpOffscreen, 0, 0)
 

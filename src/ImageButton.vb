@@ -40,8 +40,9 @@ Public Class ImageButton
         Dim backBrush As Brush
         Dim gr As Graphics
 
-        ' The bitmap is created once at the client size of the first paint.
-        If m_bmpOffscreen Is Nothing Then
+        ' The bitmap is created at the client size, and again whenever that size has changed.
+        If m_bmpOffscreen Is Nothing OrElse m_bmpOffscreen.Size <> Me.ClientSize Then
+            If m_bmpOffscreen IsNot Nothing Then m_bmpOffscreen.Dispose()
             m_bmpOffscreen = New Drawing.Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
         End If
 
@@ -60,6 +61,7 @@ Public Class ImageButton
 
         If img Is Nothing Then
             gr.Dispose()
+            e.Graphics.DrawImage(m_bmpOffscreen, 0, 0)
             Exit Sub
         End If
 

@@ -73,11 +73,11 @@ Public Class clsLabel
         ' Created on every paint and disposed below, so no GDI object is held between paints.
         Dim f As New Drawing.Font(fntName, fntSize, fntStyle)
 
-        ' FixedSingle subtracts 1 so the right and bottom lines fall inside the control.
+        ' Both styles subtract 1 so the right and bottom lines fall inside the control.
         If BorderStyle = BorderStyle.FixedSingle Then
             g.DrawRectangle(p, 0, 0, Width - 1, Height - 1)
         ElseIf BorderStyle = BorderStyle.Fixed3D Then
-            g.DrawRectangle(p, ClientRectangle)
+            g.DrawRectangle(p, 0, 0, ClientSize.Width - 1, ClientSize.Height - 1)
         End If
 
         Dim size As Drawing.SizeF = g.MeasureString(Text, f)

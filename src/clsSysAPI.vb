@@ -314,12 +314,13 @@ Public Class clsSysAPI
                             End If
 
                         ' The eight bytes are kept as raw bits in ui64Value and are not converted
-                        ' to a Double.
+                        ' to a Double. The top byte is multiplied as a Decimal, since 0x80 * 2^56
+                        ' (the sign bit of a negative double) does not fit in a Long.
                         Case CEVT_R8
                             f.ui64Value = btBuf(iIndex + 8) + btBuf(iIndex + 9) * 256
                             f.ui64Value = f.ui64Value + (btBuf(iIndex + 10) * 256 * 256 + btBuf(iIndex + 11) * 16777216L)
                             f.ui64Value = f.ui64Value + (btBuf(iIndex + 12) * 65536L * 65536L + btBuf(iIndex + 13) * 65536L * 16777216L)
-                            f.ui64Value = f.ui64Value + (btBuf(iIndex + 14) * 16777216L * 16777216L + btBuf(iIndex + 15) * 65536L * 65536L * 16777216L)
+                            f.ui64Value = f.ui64Value + (btBuf(iIndex + 14) * 16777216L * 16777216L + btBuf(iIndex + 15) * 65536D * 65536L * 16777216L)
 
                     End Select
 

@@ -70,6 +70,7 @@ Module modOptions
                         Records.Fields("OPT_VALUE").Value = sValue
                         Records.Update()
                     End If
+                    Records.Close()
                 Else
                     htOptions.Remove(sName)
                     sSQL = "DELETE FROM OPTIONS WHERE OPT_ID = " & CStr(iID)
@@ -100,7 +101,7 @@ Module modOptions
     Public Function GetBoolContactOption(ByVal sName As String, ByVal bCompany As Boolean) As Boolean
         Dim iValue As Integer = GetIntOption(sName)
         Dim iFlag As Integer
-        If bSelItemCompany Then
+        If bCompany Then
             iFlag = 2
         Else
             iFlag = 1
@@ -123,7 +124,7 @@ Module modOptions
             iCurValue = CInt(sValue)
         End If
         Dim iFlag As Integer
-        If bSelItemCompany Then
+        If bCompany Then
             iFlag = 2
         Else
             iFlag = 1

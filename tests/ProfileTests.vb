@@ -180,6 +180,10 @@ Public Class ProfileTests
         Assert.Equal("1", AdoGetFirstField("SELECT OPT_VALUE FROM OPTIONS WHERE OPT_NAME='Job Title'"))
         Assert.True(frm.mnuAllowEditing.Checked And frm.txtDetails.Visible)
         Assert.Null(Row(frm.lstDetails, "JobTitle"))
+        ' A company's default is read and set by its own bit while a person is selected.
+        Assert.True(GetBoolContactOption("DefaultAllowEditing", True))
+        SetBoolContactOption("DefaultAllowEditing", False, True)
+        Assert.Equal("3", GetOption("DefaultAllowEditing"))
         frm.Close() : frm.Dispose()
     End Sub
 

@@ -801,7 +801,7 @@ Module modProfiles
                             If Not AdoFind(rsProf, "CP_DETAIL_ID", rsDet.Fields("CTD_ID").Value) Then
                                 rsProf.AddNew()
                                 rsProf.Fields("CP_ID").Value = AdoGetID("CONTACT_PROFILES")
-                                rsProf.Fields("CP_CONTACT_ID").Value = lSelItemOID
+                                rsProf.Fields("CP_CONTACT_ID").Value = pItem.Oid
                                 rsProf.Fields("CP_DETAIL_ID").Value = rsDet.Fields("CTD_ID").Value
                                 rsProf.Fields("CP_NAME").Value = rsDet.Fields("CTD_NAME").Value
                                 rsProf.Fields("CP_TYPE").Value = rsDet.Fields("CTD_TYPE").Value

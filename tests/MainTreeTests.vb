@@ -254,6 +254,10 @@ Public Class MainTreeTests
         ' A company gets the features of the "Common Company Profile" template.
         Assert.Equal(1, iTab)
         Assert.Equal("Stock Exchange Symbol", AdoGetFirstField("SELECT CP_NAME FROM CONTACT_PROFILES WHERE CP_CONTACT_ID=" & lAcme))
+        ' Set up for a company that is not the selected one, the rows are that company's own.
+        Dim lBolt As Integer = AddContact("", "", "Bolt", "", "Business")
+        SetupCommonProfile(pOLA.GetItemFromOid(lBolt, ItemType.Contact), True)
+        Assert.Equal("Stock Exchange Symbol", AdoGetFirstField("SELECT CP_NAME FROM CONTACT_PROFILES WHERE CP_CONTACT_ID=" & lBolt))
         frm.Close() : frm.Dispose()
     End Sub
 

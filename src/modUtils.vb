@@ -115,7 +115,7 @@ Module modUtils
     Public Function GetFormattedValue(ByVal sValue As Object, ByVal iType As Integer, ByVal vFormat As Object) As String
         Dim sRetVal As String
 
-        If sValue Is Nothing Or NullVal(sValue, "") = "" Then
+        If sValue Is Nothing Or CStr(NullVal(sValue, "")) = "" Then
             GetFormattedValue = ""
             Exit Function
         End If
@@ -128,7 +128,7 @@ Module modUtils
                     Exit Function
 
                 Case vbCurrency
-                    sRetVal = FormatCurrency(CSng(sValue), , TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
+                    sRetVal = FormatCurrency(CDec(sValue), , TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
                     GetFormattedValue = sRetVal
                     Exit Function
 

@@ -105,7 +105,7 @@ Module modLinkedDocs
                     icon_index = 9
                 End If
 
-                If IsDateOk(CDate(rs.Fields(sFldDate).Value)) Then
+                If IsDateOk(rs.Fields(sFldDate).Value) Then
                     sFields(1) = GetGeneralDate(CDate(rs.Fields(sFldDate).Value), True)
                 Else
                     sFields(1) = ""
@@ -374,7 +374,7 @@ Module modLinkedDocs
                         & " And [FileAs] <> " & sQuote & sCompanyName & sQuote
             col = pOLA.Contacts.Items.Restrict(sFilter)
             sFields = New String(2) {}
-            ' The contacts read here are not disposed one by one. Only the collection is released,
+            ' Each contact read here is disposed once its row is added. The collection is released
             ' in the Finally block.
             For Each cnt In col
                 If ShouldProcessStop(12) Then Exit For
@@ -383,6 +383,7 @@ Module modLinkedDocs
                 sFields(2) = cnt.CompanyName
                 itm = NewListViewItem(CStr(cnt.Oid), cnt.FirstName, icon_index, sFields)
                 lst.Items.Add(itm)
+                cnt.Dispose()
                 Application.DoEvents()
             Next
             itm = Nothing

@@ -221,6 +221,7 @@ Module modProfiles
                 Return 0
             Catch ex As Exception
                 MsgBox("Error finding company " & oNode.Tag)
+                Return 0
             Finally
                 If Not oResult Is Nothing Then oResult.Dispose()
                 oResult = Nothing
@@ -861,7 +862,7 @@ Module modProfiles
         If sCurCategory <> csAllCategoriesNode Then
             If sCurCategory = csNoCategoryNode Then
                 If pItem.Categories <> "" Then Return False
-            ElseIf pItem.Categories.IndexOf(sCurCategory) < 0 Then
+            ElseIf Array.IndexOf(Split(Replace(pItem.Categories, ", ", ","), ","), sCurCategory) < 0 Then
                 Return False
             End If
         End If
@@ -1242,6 +1243,7 @@ Module modProfiles
                     If IsContactShown(oCo, sPFilter) Then
                         AddSortedContactName(oCo, iSortByGrp, oSorted)
                     End If
+                    oCo.Dispose()
                 Catch ex As Exception
                 End Try
             Next
@@ -1303,12 +1305,14 @@ Module modProfiles
                 If Not oCo Is Nothing Then
                     Dim lstParentIDs As New ArrayList
                     Dim hmCoID_ParID As Hashtable = ReadCompanyParents(oCo.Oid)
+                    oCo.Dispose()
                     Dim lID As Integer
                     For Each lID In hmCoID_ParID.Keys
                         If ShouldProcessStop(1) Then Exit For
                         Try
                             oCo = pOLA.GetItemFromOid(lID, ItemType.Contact)
                             lstParentIDs.Add(oCo.CompanyName)
+                            oCo.Dispose()
                         Catch ex As Exception
                             MsgBox("Error finding company " & lID & ": " & ex.Message)
                         End Try

@@ -15,7 +15,7 @@ Module modLayout
             bRet = True
         ElseIf TypeOf comp Is Panel Then
             bRet = True
-        ElseIf TypeOf CObj(comp) Is DataView Then
+        ElseIf TypeOf comp Is DataGrid Then
             bRet = True
         End If
         Return bRet

@@ -411,16 +411,19 @@ Partial Public Class frmMain
                     ts.Delete()
                 Catch ex As Exception
                     MsgBox("Error finding task " & lOid & ": " & ex.Message)
-                    ' Whatever failed inside (loading, saving or deleting), the task's link rows
-                    ' are removed here. Running these deletes twice does nothing more.
-                    sSQL = "DELETE FROM TASK_CALLS WHERE TC_TASK_ID=" & lOid
-                    AdoUpdate(sSQL)
-                    sSQL = "DELETE FROM TASK_DOCS WHERE TD_TASK_ID=" & lOid
-                    AdoUpdate(sSQL)
-                    sSQL = "DELETE FROM TASK_NOTES WHERE TN_TASK_ID=" & lOid
-                    AdoUpdate(sSQL)
-                    sSQL = "DELETE FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lOid
-                    AdoUpdate(sSQL)
+                    ' Only when deleting a loaded task failed are its link rows removed here.
+                    ' A task that could not be loaded or completed keeps them. Running these
+                    ' deletes twice does nothing more.
+                    If Not ts Is Nothing And Not bC Then
+                        sSQL = "DELETE FROM TASK_CALLS WHERE TC_TASK_ID=" & lOid
+                        AdoUpdate(sSQL)
+                        sSQL = "DELETE FROM TASK_DOCS WHERE TD_TASK_ID=" & lOid
+                        AdoUpdate(sSQL)
+                        sSQL = "DELETE FROM TASK_NOTES WHERE TN_TASK_ID=" & lOid
+                        AdoUpdate(sSQL)
+                        sSQL = "DELETE FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lOid
+                        AdoUpdate(sSQL)
+                    End If
                 Finally
                     If Not ts Is Nothing Then ts.Dispose()
                     ts = Nothing

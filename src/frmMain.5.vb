@@ -116,15 +116,18 @@ Partial Public Class frmMain
                         rst = Nothing
 
                     Catch ex As Exception
-                        ' The parent's contact cannot be loaded. Its hierarchy rows are dropped
-                        ' both as parent and as child, and the members are left without a company.
+                        ' When the parent's contact cannot be loaded (oC is still Nothing), its
+                        ' hierarchy rows are dropped both as parent and as child, and the members
+                        ' are left without a company. A parent that was loaded keeps its rows.
                         MsgBox("Error finding parent company " & sPar & ": " & ex.Message)
-                        sCo = ""
+                        If oC Is Nothing Then
+                            sCo = ""
 
-                        sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & sPar
-                        AdoUpdate(sSQL)
-                        sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & sPar
-                        AdoUpdate(sSQL)
+                            sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & sPar
+                            AdoUpdate(sSQL)
+                            sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & sPar
+                            AdoUpdate(sSQL)
+                        End If
 
                     Finally
                         If Not oC Is Nothing Then oC.Dispose()

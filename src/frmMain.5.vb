@@ -139,8 +139,11 @@ Partial Public Class frmMain
                 End If
 
                 ' The deleted company's own row goes last, after its parent id has been read and
-                ' used.
+                ' used. Children not moved to a parent above (a top-level company's, or when the
+                ' parent was not found) lose their row and so become top-level companies.
                 sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & lSelItemOID
+                AdoUpdate(sSQL)
+                sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & lSelItemOID
                 AdoUpdate(sSQL)
 
                 'does it have other contacts with same company?

@@ -77,7 +77,7 @@ Partial Public Class frmMain
                             dtLastChangedPickedDate = Now
                         Case 1
                             m_picker2.Value = DateValue(Now)
-                        Case 3
+                        Case 2
                             m_picker3.Value = DateValue(Now)
                     End Select
                 End If

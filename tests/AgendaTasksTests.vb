@@ -85,6 +85,11 @@ Public Class AgendaTasksTests
         Assert.Equal("Running", Names(frm.lstList3))
         frm.cbTo3.CheckState = CheckState.Unchecked
         Assert.Equal("Running,Later", Names(frm.lstList3))
+        ' Left open on this tab over midnight on yesterday's range: the timer moves it to today.
+        frm.m_picker32.Value = Today.AddDays(-1)
+        GetType(frmMain).GetField("dtLastChangedPickedDate", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(frm, Today.AddDays(-1))
+        Raise(frm, "tmrHour_Tick")
+        Assert.Equal(Today, frm.m_picker3.Value)
         frm.Dispose()
     End Sub
 

@@ -167,10 +167,14 @@ Partial Public Class frmMain
                         oC = Cos.Item(iCo)
                         oC.CompanyName = sCo
                         oC.Save()
+                        oC.Dispose()
                     Next
 
                 Catch ex As Exception
-                    MsgBox("Error ")
+                    ' The company is kept when its members cannot all be renamed, so no member
+                    ' is left with the name of a deleted company.
+                    MsgBox("Error renaming company members: " & ex.Message)
+                    Exit Sub
                 Finally
                     If Not Cos Is Nothing Then Cos.Dispose()
                     Cos = Nothing

@@ -583,7 +583,7 @@ Partial Public Class frmMain
   Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSearch.Click
     Try
       ' The button stays off and Stop stays on only while PopulateSearchList runs. Both flip back
-      ' once it returns.
+      ' once it returns or fails.
       btnSearch.Enabled = False
       mnuStop4.Enabled = True
 
@@ -593,10 +593,11 @@ Partial Public Class frmMain
 
       PopulateSearchList(txtSearch.Text, lstSearch)
 
-      btnSearch.Enabled = True
-      mnuStop4.Enabled = False
     Catch ex As Exception
       MsgBox("Error performing search: " & ex.Message)
+    Finally
+      btnSearch.Enabled = True
+      mnuStop4.Enabled = False
     End Try
   End Sub
 

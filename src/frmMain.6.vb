@@ -257,7 +257,7 @@ Partial Public Class frmMain
 
             Dim lParentID As Integer
             If iTabPane = 1 Then        'appointments
-                If lstList2.SelectedIndices.Count = 0 Then Exit Sub 'None selected
+                If lstList2.SelectedIndices.Count = 0 Then frmAppointCalls.Dispose() : Exit Sub 'None selected
                 ' The selected item's key is the parent record ID and must be numeric. A failed
                 ' CInt ends in the Catch message.
                 lParentID = CInt(GetSelectedLVIKey(lstList2))
@@ -284,7 +284,7 @@ Partial Public Class frmMain
                 ' "Calls: 3".
                 mnuCalls2.Text = "Calls: " & AdoGetRowCount("SELECT * FROM APPOINT_CALLS WHERE AC_APPOINT_ID=" & lParentID)
             Else    'tasks
-                If lstList3.SelectedIndices.Count = 0 Then Exit Sub 'None selected
+                If lstList3.SelectedIndices.Count = 0 Then frmAppointCalls.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList3))
                 lSavedOID = lParentID
                 frmAppointCalls.sCallSQL = "SELECT * FROM TASK_CALLS WHERE TC_TASK_ID=" & lParentID
@@ -322,7 +322,7 @@ Partial Public Class frmMain
 
             Dim lParentID As Integer
             If iTabPane = 1 Then    'appointments
-                If lstList2.SelectedIndices.Count = 0 Then Exit Sub 'None selected
+                If lstList2.SelectedIndices.Count = 0 Then frmAppoints.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList2))
                 lSavedOID = lParentID
                 ' APPOINTS_CONTACTS and TASKS_CONTACTS are spelled in the plural, unlike the
@@ -343,7 +343,7 @@ Partial Public Class frmMain
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuContacts2.Text = "Contacts: " & AdoGetRowCount("SELECT * FROM APPOINTS_CONTACTS WHERE AC_APPOINT_ID=" & lParentID)
             Else
-                If lstList3.SelectedIndices.Count = 0 Then Exit Sub 'None selected
+                If lstList3.SelectedIndices.Count = 0 Then frmAppoints.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList3))
                 lSavedOID = lParentID
                 frmAppoints.sContactSQL = "SELECT * FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lParentID
@@ -377,7 +377,7 @@ Partial Public Class frmMain
 
             Dim lParentID As Integer
             If iTabPane = 1 Then        'appointments
-                If lstList2.SelectedIndices.Count = 0 Then Exit Sub 'None selected
+                If lstList2.SelectedIndices.Count = 0 Then frmAppointDocs.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList2))
                 lSavedOID = lParentID
                 ' Same contract as the calls view: every field name must belong to the table in
@@ -397,7 +397,7 @@ Partial Public Class frmMain
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuDocs2.Text = "Docs: " & AdoGetRowCount("SELECT * FROM APPOINT_DOCS WHERE AD_APPOINT_ID=" & lParentID)
             Else        'tasks
-                If lstList3.SelectedIndices.Count = 0 Then Exit Sub 'None selected
+                If lstList3.SelectedIndices.Count = 0 Then frmAppointDocs.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList3))
                 lSavedOID = lParentID
                 frmAppointDocs.sDocSQL = "SELECT * FROM TASK_DOCS WHERE TD_TASK_ID=" & lParentID
@@ -432,7 +432,7 @@ Partial Public Class frmMain
 
             Dim lParentID As Integer
             If iTabPane = 1 Then    'appointments
-                If lstList2.SelectedIndices.Count = 0 Then Exit Sub 'None selected
+                If lstList2.SelectedIndices.Count = 0 Then frmAppointNotes.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList2))
                 lSavedOID = lParentID
                 ' Same contract as the calls view, with the table and columns of sNoteSQL.
@@ -452,7 +452,7 @@ Partial Public Class frmMain
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuNotes2.Text = "Notes: " & AdoGetRowCount("SELECT * FROM APPOINT_NOTES WHERE AN_APPOINT_ID=" & lParentID)
             Else
-                If lstList3.SelectedIndices.Count = 0 Then Exit Sub 'None selected
+                If lstList3.SelectedIndices.Count = 0 Then frmAppointNotes.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList3))
                 lSavedOID = lParentID
                 frmAppointNotes.sNoteSQL = "SELECT * FROM TASK_NOTES WHERE TN_TASK_ID=" & lParentID

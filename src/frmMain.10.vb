@@ -31,6 +31,7 @@ Partial Public Class frmMain
             'Create BackupsForm
             Dim backupForm As New frmExportData(True)
             backupForm.ShowDialog()
+            backupForm.Dispose()
             ' Brings the main form back to the front once the modal dialog has closed.
             Me.BringToFront()
         Catch oExcept As Exception
@@ -44,6 +45,7 @@ Partial Public Class frmMain
             'Create Import Form
             Dim backupForm As New frmExportData(False)
             backupForm.ShowDialog()
+            backupForm.Dispose()
             Me.BringToFront()
             'Trick the conrols into loading information, or else they will not show any
             'This will update the database.

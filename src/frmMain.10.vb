@@ -31,6 +31,7 @@ Partial Public Class frmMain
             'Create BackupsForm
             Dim backupForm As New frmExportData(True)
             backupForm.ShowDialog()
+            backupForm.Dispose()
             ' Brings the main form back to the front once the modal dialog has closed.
             Me.BringToFront()
         Catch oExcept As Exception
@@ -44,6 +45,7 @@ Partial Public Class frmMain
             'Create Import Form
             Dim backupForm As New frmExportData(False)
             backupForm.ShowDialog()
+            backupForm.Dispose()
             Me.BringToFront()
             'Trick the conrols into loading information, or else they will not show any
             'This will update the database.
@@ -77,7 +79,7 @@ Partial Public Class frmMain
                             dtLastChangedPickedDate = Now
                         Case 1
                             m_picker2.Value = DateValue(Now)
-                        Case 3
+                        Case 2
                             m_picker3.Value = DateValue(Now)
                     End Select
                 End If

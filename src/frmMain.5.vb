@@ -116,15 +116,18 @@ Partial Public Class frmMain
                         rst = Nothing
 
                     Catch ex As Exception
-                        ' The parent's contact cannot be loaded. Its hierarchy rows are dropped
-                        ' both as parent and as child, and the members are left without a company.
+                        ' When the parent's contact cannot be loaded (oC is still Nothing), its
+                        ' hierarchy rows are dropped both as parent and as child, and the members
+                        ' are left without a company. A parent that was loaded keeps its rows.
                         MsgBox("Error finding parent company " & sPar & ": " & ex.Message)
-                        sCo = ""
+                        If oC Is Nothing Then
+                            sCo = ""
 
-                        sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & sPar
-                        AdoUpdate(sSQL)
-                        sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & sPar
-                        AdoUpdate(sSQL)
+                            sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & sPar
+                            AdoUpdate(sSQL)
+                            sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & sPar
+                            AdoUpdate(sSQL)
+                        End If
 
                     Finally
                         If Not oC Is Nothing Then oC.Dispose()
@@ -136,8 +139,11 @@ Partial Public Class frmMain
                 End If
 
                 ' The deleted company's own row goes last, after its parent id has been read and
-                ' used.
+                ' used. Children not moved to a parent above (a top-level company's, or when the
+                ' parent was not found) lose their row and so become top-level companies.
                 sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & lSelItemOID
+                AdoUpdate(sSQL)
+                sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & lSelItemOID
                 AdoUpdate(sSQL)
 
                 'does it have other contacts with same company?
@@ -161,10 +167,14 @@ Partial Public Class frmMain
                         oC = Cos.Item(iCo)
                         oC.CompanyName = sCo
                         oC.Save()
+                        oC.Dispose()
                     Next
 
                 Catch ex As Exception
-                    MsgBox("Error ")
+                    ' The company is kept when its members cannot all be renamed, so no member
+                    ' is left with the name of a deleted company.
+                    MsgBox("Error renaming company members: " & ex.Message)
+                    Exit Sub
                 Finally
                     If Not Cos Is Nothing Then Cos.Dispose()
                     Cos = Nothing
@@ -411,16 +421,19 @@ Partial Public Class frmMain
                     ts.Delete()
                 Catch ex As Exception
                     MsgBox("Error finding task " & lOid & ": " & ex.Message)
-                    ' Whatever failed inside (loading, saving or deleting), the task's link rows
-                    ' are removed here. Running these deletes twice does nothing more.
-                    sSQL = "DELETE FROM TASK_CALLS WHERE TC_TASK_ID=" & lOid
-                    AdoUpdate(sSQL)
-                    sSQL = "DELETE FROM TASK_DOCS WHERE TD_TASK_ID=" & lOid
-                    AdoUpdate(sSQL)
-                    sSQL = "DELETE FROM TASK_NOTES WHERE TN_TASK_ID=" & lOid
-                    AdoUpdate(sSQL)
-                    sSQL = "DELETE FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lOid
-                    AdoUpdate(sSQL)
+                    ' Only when deleting a loaded task failed are its link rows removed here.
+                    ' A task that could not be loaded or completed keeps them. Running these
+                    ' deletes twice does nothing more.
+                    If Not ts Is Nothing And Not bC Then
+                        sSQL = "DELETE FROM TASK_CALLS WHERE TC_TASK_ID=" & lOid
+                        AdoUpdate(sSQL)
+                        sSQL = "DELETE FROM TASK_DOCS WHERE TD_TASK_ID=" & lOid
+                        AdoUpdate(sSQL)
+                        sSQL = "DELETE FROM TASK_NOTES WHERE TN_TASK_ID=" & lOid
+                        AdoUpdate(sSQL)
+                        sSQL = "DELETE FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lOid
+                        AdoUpdate(sSQL)
+                    End If
                 Finally
                     If Not ts Is Nothing Then ts.Dispose()
                     ts = Nothing

@@ -407,6 +407,8 @@ Partial Public Class frmProfile
                         Else
                             conThis.FileAs = conThis.LastName
                         End If
+                    ElseIf conThis.LastName = "" Then
+                        conThis.FileAs = conThis.FirstName
                     Else
                         conThis.FileAs = conThis.LastName & ", " & conThis.FirstName
                     End If
@@ -420,6 +422,8 @@ Partial Public Class frmProfile
                             conThis.FileAs = conThis.FirstName
                         End If
 
+                    ElseIf conThis.FirstName = "" Then
+                        conThis.FileAs = conThis.LastName
                     Else
                         conThis.FileAs = conThis.LastName & ", " & conThis.FirstName
                     End If

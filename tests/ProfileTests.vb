@@ -85,6 +85,21 @@ Public Class ProfileTests
         Assert.Equal("Berg", c.LastName)
         Assert.Equal("Berg, Anna Maria", c.FileAs)
         Assert.Equal(New Date(1980, 5, 17), c.Birthday)
+        ' A person with only a first or only a last name is filed under that name alone.
+        Dim b As Contact = NewContact("Bob", "", "")
+        Dim z As Contact = NewContact("", "Zed", "")
+        frm = Open(b)
+        Pick(frm, frm.lstDetails, "FirstName")
+        frm.txtDetails.Text = "Bobby"
+        Pick(frm, frm.lstDetails, "JobTitle")
+        frm.Close() : frm.Dispose()
+        frm = Open(z)
+        Pick(frm, frm.lstDetails, "LastName")
+        frm.txtDetails.Text = "Zeta"
+        Pick(frm, frm.lstDetails, "JobTitle")
+        frm.Close() : frm.Dispose()
+        Assert.Equal("Bobby", Reload(b).FileAs)
+        Assert.Equal("Zeta", Reload(z).FileAs)
     End Sub
 
     <Fact>

@@ -89,7 +89,11 @@ Partial Public Class frmProfile
             alTemplateDetails.Clear()
             ml = Nothing
 
+            ' A value still being typed is saved first. Clearing the box then marks the selected
+            ' feature as edited; it may lie outside the template, so that mark is dropped.
+            SaveUpdatedProfile()
             txtDetails2.Text = ""
+            lUpdatedProfileID = 0
             cmbDetails2.Items.Clear()
             lblFeature.Text = ""
             cbLink.Checked = False

@@ -318,13 +318,18 @@ Public Class ProfileTests
     Public Sub ApplyAndRemoveTemplate()
         Fresh()
         Dim c As Contact = NewContact("Ann", "Lee", "")
+        AdoUpdate("INSERT INTO CONTACT_PROFILES(CP_ID, CP_CONTACT_ID, CP_DETAIL_ID, CP_NAME, CP_VALUE) VALUES(1, " & c.Oid & ", 0, 'Colour', 'Red')")
         Dim frm As frmProfile = OpenWithCar(c)
         Dim sCount As String = "SELECT * FROM CONTACT_PROFILES WHERE CP_DETAIL_ID>10 AND CP_CONTACT_ID=" & c.Oid
         Assert.Equal(3, AdoGetRowCount(sCount))
         frm.mnuTemplateAdd.PerformClick()
         Assert.Equal(3, AdoGetRowCount(sCount))
         Dim iRows As Integer = frm.lstProfile.Items.Count
+        ' A feature outside the template, selected while the template goes, keeps the value typed.
+        Pick(frm, frm.lstProfile, "1")
+        frm.txtDetails2.Text = "Green"
         frm.mnuTemplateDel.PerformClick()
+        Assert.Equal("Green", AdoGetFirstField("SELECT CP_VALUE FROM CONTACT_PROFILES WHERE CP_ID=1"))
         Assert.Equal(0, AdoGetRowCount(sCount))
         Assert.Equal(iRows - 3, frm.lstProfile.Items.Count)
         WhenShown(Of frmEditTemplate)(Sub(f)

@@ -107,7 +107,7 @@ Public Class frmEditTemplate
 
             If RequestProcessesStop Then Exit Sub
 
-            If txtName.Text = "" Then Exit Sub
+            If txtName.Text = "" And cmbTemplate.Items.Count > 0 Then Exit Sub
 
             lTemplateID = AdoGetID("CONTACT_TEMPLATES")
             sSQL = "INSERT INTO CONTACT_TEMPLATES(CT_ID, CT_NAME, CT_DESC, CT_DEPR) VALUES(" & lTemplateID & ", 'Noname', '', False)"

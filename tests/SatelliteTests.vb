@@ -328,5 +328,13 @@ Public Class SatelliteTests
         frm.Close()
         Assert.Equal(1, RowCount("SELECT * FROM CONTACT_TEMPLATES WHERE CT_ID=" & lID & " AND CT_NAME='Partners' AND CT_DESC='Business partners'"))
         frm.Dispose()
+        ' With no template left, the first one can still be made.
+        AdoUpdate("DELETE FROM CONTACT_TEMPLATES")
+        frm = New frmEditTemplate
+        frm.Show()
+        frm.mnuTemplateAdd.PerformClick()
+        Assert.Equal("Noname", frm.txtName.Text)
+        frm.Close()
+        frm.Dispose()
     End Sub
 End Class

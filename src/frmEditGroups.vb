@@ -195,8 +195,8 @@ Partial Public Class frmEditGroups
         Dim rs As Recordset
         Dim itemi As MyList
 
-        ' Unlike the add check, this lookup does not filter on sCurCategory.
-        sStr = "SELECT * FROM PERSONAL_GROUPS WHERE PG_NAME = '" & txtGroupName.Text & "'"
+        ' As in the add check, only a group of the same category counts as a duplicate.
+        sStr = "SELECT * FROM PERSONAL_GROUPS WHERE PG_NAME = '" & txtGroupName.Text & "' and PG_CATEGORY = '" & Replace(sCurCategory, "'", "''") & "'"
         lCnt = modAdoDb.AdoGetRowCount(sStr)
         If lCnt <> 0 Then
             ShowError("Duplicate group name!")

@@ -236,8 +236,9 @@ Partial Public Class frmProfile
 
     Private Sub txtDetails2_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDetails2.GotFocus
         ' While editing, the box shows the raw stored value; LostFocus puts the formatted text
-        ' back.
+        ' back. Showing it is no edit, so the pending mark it raised is cleared.
         txtDetails2.Text = sOrigDetail
+        lUpdatedProfileID = 0
         sipObj.Enabled = True
     End Sub
 

@@ -483,7 +483,7 @@ Partial Public Class frmProfile
         Try
             If RequestProcessesStop() Then Exit Sub
 
-            If Me.cmbTemplate.SelectedIndex < 0 Then Exit Sub
+            If Me.lstProfile.SelectedIndices.Count = 0 Then Exit Sub
             sPath = Me.txtDetails2.Text
             If Len(sPath) = 0 Then Exit Sub
 

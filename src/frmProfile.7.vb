@@ -411,6 +411,7 @@ Partial Public Class frmProfile
                         ' name when there is no parent or it could not be loaded.
                         pItem.CompanyName = sDown
                         pItem.Save()
+                        pItem.Dispose()
                     Next iTop
 
                 Catch ex As System.Exception

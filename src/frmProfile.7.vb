@@ -411,6 +411,7 @@ Partial Public Class frmProfile
                         ' name when there is no parent or it could not be loaded.
                         pItem.CompanyName = sDown
                         pItem.Save()
+                        pItem.Dispose()
                     Next iTop
 
                 Catch ex As System.Exception
@@ -483,7 +484,7 @@ Partial Public Class frmProfile
         Try
             If RequestProcessesStop() Then Exit Sub
 
-            If Me.cmbTemplate.SelectedIndex < 0 Then Exit Sub
+            If Me.lstProfile.SelectedIndices.Count = 0 Then Exit Sub
             sPath = Me.txtDetails2.Text
             If Len(sPath) = 0 Then Exit Sub
 

@@ -89,7 +89,11 @@ Partial Public Class frmProfile
             alTemplateDetails.Clear()
             ml = Nothing
 
+            ' A value still being typed is saved first. Clearing the box then marks the selected
+            ' feature as edited; it may lie outside the template, so that mark is dropped.
+            SaveUpdatedProfile()
             txtDetails2.Text = ""
+            lUpdatedProfileID = 0
             cmbDetails2.Items.Clear()
             lblFeature.Text = ""
             cbLink.Checked = False
@@ -232,8 +236,9 @@ Partial Public Class frmProfile
 
     Private Sub txtDetails2_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDetails2.GotFocus
         ' While editing, the box shows the raw stored value; LostFocus puts the formatted text
-        ' back.
+        ' back. Showing it is no edit, so the pending mark it raised is cleared.
         txtDetails2.Text = sOrigDetail
+        lUpdatedProfileID = 0
         sipObj.Enabled = True
     End Sub
 

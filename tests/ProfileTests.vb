@@ -85,6 +85,21 @@ Public Class ProfileTests
         Assert.Equal("Berg", c.LastName)
         Assert.Equal("Berg, Anna Maria", c.FileAs)
         Assert.Equal(New Date(1980, 5, 17), c.Birthday)
+        ' A person with only a first or only a last name is filed under that name alone.
+        Dim b As Contact = NewContact("Bob", "", "")
+        Dim z As Contact = NewContact("", "Zed", "")
+        frm = Open(b)
+        Pick(frm, frm.lstDetails, "FirstName")
+        frm.txtDetails.Text = "Bobby"
+        Pick(frm, frm.lstDetails, "JobTitle")
+        frm.Close() : frm.Dispose()
+        frm = Open(z)
+        Pick(frm, frm.lstDetails, "LastName")
+        frm.txtDetails.Text = "Zeta"
+        Pick(frm, frm.lstDetails, "JobTitle")
+        frm.Close() : frm.Dispose()
+        Assert.Equal("Bobby", Reload(b).FileAs)
+        Assert.Equal("Zeta", Reload(z).FileAs)
     End Sub
 
     <Fact>
@@ -307,13 +322,18 @@ Public Class ProfileTests
     Public Sub ApplyAndRemoveTemplate()
         Fresh()
         Dim c As Contact = NewContact("Ann", "Lee", "")
+        AdoUpdate("INSERT INTO CONTACT_PROFILES(CP_ID, CP_CONTACT_ID, CP_DETAIL_ID, CP_NAME, CP_VALUE) VALUES(1, " & c.Oid & ", 0, 'Colour', 'Red')")
         Dim frm As frmProfile = OpenWithCar(c)
         Dim sCount As String = "SELECT * FROM CONTACT_PROFILES WHERE CP_DETAIL_ID>10 AND CP_CONTACT_ID=" & c.Oid
         Assert.Equal(3, AdoGetRowCount(sCount))
         frm.mnuTemplateAdd.PerformClick()
         Assert.Equal(3, AdoGetRowCount(sCount))
         Dim iRows As Integer = frm.lstProfile.Items.Count
+        ' A feature outside the template, selected while the template goes, keeps the value typed.
+        Pick(frm, frm.lstProfile, "1")
+        frm.txtDetails2.Text = "Green"
         frm.mnuTemplateDel.PerformClick()
+        Assert.Equal("Green", AdoGetFirstField("SELECT CP_VALUE FROM CONTACT_PROFILES WHERE CP_ID=1"))
         Assert.Equal(0, AdoGetRowCount(sCount))
         Assert.Equal(iRows - 3, frm.lstProfile.Items.Count)
         WhenShown(Of frmEditTemplate)(Sub(f)

@@ -75,9 +75,9 @@ Public Class frmChooseFile
 
             curItem = GetSelectedLVI(lstFiles)
 
-            ' The return code follows the list selection; sChosenFile is set only when a file was
-            ' activated.
-            If (curItem IsNot Nothing) Then
+            ' A file is picked only when it was activated, which sets sChosenFile; a row that is
+            ' only selected, e.g. by a tap that stopped a listing, is no pick.
+            If (curItem IsNot Nothing) And sChosenFile <> "" Then
                 'Picked something
                 iChosenID = 1
                 sChosenText = sChosenFile

@@ -230,6 +230,13 @@ Public Class SatelliteTests
         Assert.Equal(sDir & "\sub\b.txt", sChosenText)
         Assert.Equal(sDir & "\sub", sCurDirectory)
         f.Dispose()
+        ' A row only selected, as a tap that stops a listing leaves it, is no pick.
+        f = New frmChooseFile
+        f.Show()
+        Pick(f.lstFiles, "b.txt")
+        f.Close()
+        Assert.Equal(0, iChosenID)
+        f.Dispose()
     End Sub
 
     <Fact>

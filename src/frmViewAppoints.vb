@@ -236,11 +236,11 @@ Public Class frmViewAppoints
             Try
                 appt = pOLA.CreateAppointment
                 appt.Display()
-                ' If creation fails, the message is shown and execution continues with lAppointID
-                ' unchanged. The row written below then uses that earlier ID.
+                ' If creation fails, the message is shown and no link row is written.
                 lAppointID = appt.Oid
             Catch ex As System.Exception
                 MsgBox("Error creating appointment: " & ex.Message)
+                Exit Sub
             Finally
                 If Not (appt Is Nothing) Then
                     appt.Dispose()

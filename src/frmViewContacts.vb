@@ -176,6 +176,7 @@ Public Class frmViewContacts
                 lContactID = con.Oid
             Catch ex As Exception
                 MsgBox("Error creating contact: " & ex.Message)
+                Exit Sub
             Finally
                 If Not con Is Nothing Then
                     con.Dispose()

@@ -190,6 +190,7 @@ Public Class frmViewEmployees
 
             Catch ex As Exception
                 MsgBox("Error creating employee: " & ex.Message)
+                Exit Sub
             Finally
                 If Not ci Is Nothing Then ci.Dispose()
                 ci = Nothing

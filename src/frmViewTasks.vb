@@ -256,6 +256,7 @@ Public Class frmViewTasks
                 lTaskID = tmpAppoint.Oid
             Catch ex As Exception
                 MsgBox("Error creating task: " & ex.Message)
+                Exit Sub
             Finally
                 If Not tmpAppoint Is Nothing Then tmpAppoint.Dispose()
                 tmpAppoint = Nothing

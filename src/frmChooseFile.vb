@@ -135,7 +135,7 @@ Public Class frmChooseFile
         Dim sFolderName As String
         Dim sDirName As String
         Dim sSize As String
-        Dim lSize As Integer
+        Dim lSize As Long
         Dim dtFileDate As Date
         Dim iIcon As Integer
 
@@ -237,9 +237,7 @@ Public Class frmChooseFile
                     Exit For
                 End If
 
-                ' A length above Integer.MaxValue throws here, and the Catch below ends the
-                ' listing.
-                lSize = CInt(fiNext.Length)
+                lSize = CLng(fiNext.Length)
                 sSize = CStr(lSize)
 
                 curLI = New ListViewItem(fiNext.Name)

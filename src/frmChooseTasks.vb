@@ -63,10 +63,11 @@ Public Class frmChooseTasks
 
                     lviCur = NewListViewItem(CStr(oCur.Oid), sName, itmp, asSubs)
                     lstContacts.Items.Add(lviCur)
-                    ' Lets Stop, Refresh, Filter, item clicks and Close run during the loop; they
-                    ' clear bProgress and the check at the top of the loop ends it.
-                    System.Windows.Forms.Application.DoEvents()
                 End If
+                ' Lets Stop, Refresh, Filter, item clicks and Close run during the loop, also
+                ' while tasks that the filter hides are passed; they clear bProgress and the check
+                ' at the top of the loop ends it.
+                System.Windows.Forms.Application.DoEvents()
             Next oCur
         Catch ex As System.Exception
             MsgBox("Error populating tasks list: " & ex.Message)

@@ -128,6 +128,8 @@ Public Class frmViewCalls
                         rsCu.Fields(sCallFldOpen).Value = False
                         rsCu.Update()
                     End If
+                    rsCu.Close()
+                    rsCu = Nothing
                     Dim lvi As ListViewItem
                     lvi = GetListViewItem(lstListNotes, CStr(lCallID))
 

@@ -61,10 +61,10 @@ Public Class frmViewDocs
             hTarget = clsSysAPI.GetActiveWindow
             frmChoose = New frmChooseFile
             frmChoose.ShowDialog()
-            If sChosenText = "" Then Exit Sub
-            sFile = sChosenText
             frmChoose.Dispose()
             frmChoose = Nothing
+            If sChosenText = "" Then Exit Sub
+            sFile = sChosenText
             ' The window that was active before the file dialog opened is brought back to the
             ' front.
             lterm2 = clsSysAPI.SetForegroundWindow(hTarget)

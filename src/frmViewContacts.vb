@@ -405,7 +405,7 @@ Public Class frmViewContacts
                 " WHERE " & sContactFldID & "=" & CStr(lContactID) & _
                 " AND " & sContactFldParent & "=" & CStr(lContactValParent)
             rs = AdoSelect(sSQL)
-            If Not rs.EOF And Not IsDBNull(rs.Fields(sContactFldNote).Value) Then
+            If Not rs.EOF AndAlso Not IsDBNull(rs.Fields(sContactFldNote).Value) Then
                 txtNote.Text = CStr(rs.Fields(sContactFldNote).Value)
             Else
                 txtNote.Text = ""

@@ -75,9 +75,9 @@ Public Class frmChooseFile
 
             curItem = GetSelectedLVI(lstFiles)
 
-            ' The return code follows the list selection; sChosenFile is set only when a file was
-            ' activated.
-            If (curItem IsNot Nothing) Then
+            ' A file is picked only when it was activated, which sets sChosenFile; a row that is
+            ' only selected, e.g. by a tap that stopped a listing, is no pick.
+            If (curItem IsNot Nothing) And sChosenFile <> "" Then
                 'Picked something
                 iChosenID = 1
                 sChosenText = sChosenFile
@@ -135,7 +135,7 @@ Public Class frmChooseFile
         Dim sFolderName As String
         Dim sDirName As String
         Dim sSize As String
-        Dim lSize As Integer
+        Dim lSize As Long
         Dim dtFileDate As Date
         Dim iIcon As Integer
 
@@ -237,9 +237,7 @@ Public Class frmChooseFile
                     Exit For
                 End If
 
-                ' A length above Integer.MaxValue throws here, and the Catch below ends the
-                ' listing.
-                lSize = CInt(fiNext.Length)
+                lSize = CLng(fiNext.Length)
                 sSize = CStr(lSize)
 
                 curLI = New ListViewItem(fiNext.Name)

@@ -370,14 +370,16 @@ Partial Public Class frmProfile
                         rs = Nothing
                     Catch ex As System.Exception
                         MsgBox("Error finding parent company " & sCompID & ": " & ex.Message)
-                        ' When the parent contact cannot be loaded, its CHILD_COMPANIES rows, as
-                        ' child and as parent, are removed, and employees end up with no company
-                        ' name.
-                        sDown = ""
-                        sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & sCompID
-                        AdoUpdate(sSQL)
-                        sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & sCompID
-                        AdoUpdate(sSQL)
+                        ' When the parent contact cannot be loaded (pItem is still Nothing), its
+                        ' CHILD_COMPANIES rows, as child and as parent, are removed, and employees
+                        ' end up with no company name. A parent that was loaded keeps its rows.
+                        If pItem Is Nothing Then
+                            sDown = ""
+                            sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & sCompID
+                            AdoUpdate(sSQL)
+                            sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & sCompID
+                            AdoUpdate(sSQL)
+                        End If
                     Finally
                         If Not pItem Is Nothing Then
                             pItem.Dispose()
@@ -388,8 +390,12 @@ Partial Public Class frmProfile
                     sDown = ""
                 End If
                 ' Runs whether or not a parent was found, so the company's own child row is always
-                ' gone before the contact is deleted.
+                ' gone before the contact is deleted. Children not moved to a parent above (a
+                ' top-level company's, or when the parent was not found) lose their row and so
+                ' become top-level companies.
                 sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & lSelItemOID
+                AdoUpdate(sSQL)
+                sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & lSelItemOID
                 AdoUpdate(sSQL)
 
                 colItems = Nothing

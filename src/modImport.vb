@@ -66,8 +66,8 @@ Module modImport
     End Function
 
     ''' <summary>
-    ''' Passes over the element the reader is on, with all it holds (an unticked section or its
-    ''' links), and leaves the name of the next element in sElemName.
+    ''' Passes over the element the reader is on, with all it holds (an unticked, empty or unknown
+    ''' section, or unticked links), and leaves the name of the next element in sElemName.
     ''' </summary>
     Private Sub SkipXmlElement()
         reader.Skip()
@@ -200,7 +200,7 @@ Module modImport
                 Case "tasks"
                     If bTasks Then ImportTasksData(pBar, lbl, bTLinks) Else SkipXmlElement()
                 Case Else
-                    reader.ReadInnerXml()
+                    SkipXmlElement()
                 End Select
             End While
         Catch ex As Exception
@@ -294,14 +294,14 @@ Module modImport
     Private Sub ImportContactsData(ByRef pBar As ProgressBar, ByRef lbl As Label, ByVal bLinks As Boolean)
 
         Dim iTotalContacts As Integer = GetIntAttr("count")
-        If iTotalContacts = 0 Then Exit Sub
+        If iTotalContacts = 0 Then SkipXmlElement() : Exit Sub
         lbl.Text = "Importing contacts..."
         ' DoEvents lets the label repaint before the long loop blocks the UI thread.
         Application.DoEvents()
         pBar.Minimum = 0
         ' Value rises once per contact element, and a ProgressBar throws when Value exceeds
         ' Maximum. The count attribute must therefore be at least the number of contact elements.
-        ' A missing or zero count returns before any contact is read.
+        ' A missing or zero count passes over the section before any contact is read.
         pBar.Maximum = iTotalContacts
         pBar.Value = 0
 
@@ -850,7 +850,7 @@ Module modImport
 
     Private Sub ImportAppointsData(ByRef pBar As ProgressBar, ByRef lbl As Label, ByVal bLinks As Boolean)
         Dim iTotalAppoints As Integer = GetIntAttr("count")
-        If iTotalAppoints = 0 Then Exit Sub
+        If iTotalAppoints = 0 Then SkipXmlElement() : Exit Sub
         lbl.Text = "Importing appointments..."
         Application.DoEvents()
         pBar.Minimum = 0
@@ -1196,7 +1196,7 @@ Module modImport
 
     Private Sub ImportTasksData(ByRef pBar As ProgressBar, ByRef lbl As Label, ByVal bLinks As Boolean)
         Dim iTotalAppoints As Integer = GetIntAttr("count")
-        If iTotalAppoints = 0 Then Exit Sub
+        If iTotalAppoints = 0 Then SkipXmlElement() : Exit Sub
         lbl.Text = "Importing tasks..."
         Application.DoEvents()
         pBar.Minimum = 0

@@ -207,6 +207,19 @@ Public Class SearchExtrasTests
         Fresh()
         ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label)
         Assert.Equal(1, New OutlookApplication(Nothing).Tasks.Items.Count)
+
+        ' An unknown section and empty ones (no count, count 0) are passed over, and the section
+        ' after them still comes in. The import runs aside, so that a hang fails the test; an empty
+        ' element name then ends its loop (an abort would reach its error box).
+        File.WriteAllText(sFile, "<root><extra a=""1""><x/></extra><contacts/><appointments count=""0""></appointments>" & _
+                          "<tasks count=""0""/><tasks count=""1""><task subject=""After""/></tasks></root>")
+        Fresh()
+        Dim thImport As New Threading.Thread(Sub() ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label))
+        thImport.IsBackground = True : thImport.Start()
+        Dim bEnded As Boolean = thImport.Join(30000)
+        If Not bEnded Then GetType(frmMain).Assembly.GetType("SolviRa.modImport").GetField("sElemName", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, "") : thImport.Join()
+        Assert.True(bEnded, "The import hangs")
+        Assert.Equal("After", CType(New OutlookApplication(Nothing).Tasks.Items(0), Task).Subject)
         File.Delete(sFile)
     End Sub
 

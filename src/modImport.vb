@@ -1133,7 +1133,7 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "Occurrences"
-                    If .NoEndDate AndAlso (.Occurrences <> GetIntAttr("value")) Then
+                    If Not .NoEndDate AndAlso (.Occurrences <> GetIntAttr("value")) Then
                         .Occurrences = GetIntAttr("value")
                         bNeedSave = True
                     End If

@@ -160,7 +160,7 @@ Public Class SearchExtrasTests
         Dim apB As Appointment = pOLA.CreateAppointment
         apB.Subject = "Lunch" : apB.Start = #5/7/2024 12:00:00 PM# : apB.End = #5/7/2024 1:00:00 PM# : apB.Save()
         Dim t As Task = pOLA.CreateTask
-        t.Subject = "Call back" : t.Save()
+        t.Subject = "Call back" : t.RecurrencePattern.RecurrenceType = RecurrenceType.Daily : t.RecurrencePattern.Occurrences = 5 : t.Save()
         AdoUpdate("INSERT INTO CONTACT_PROFILES (CP_ID, CP_CONTACT_ID, CP_NAME, CP_VALUE, CP_TYPE) VALUES (1, " & c.Oid & ", 'Shoe Size', '38', 3)")
         AdoUpdate("INSERT INTO APPOINTS_CONTACTS (AC_ID, AC_APPOINT_ID, AC_CONTACT_ID, AC_ROLE, AC_NOTE) VALUES (1, " & ap.Oid & ", " & c.Oid & ", 2, 'host')")
         AdoUpdate("INSERT INTO APPOINTS_CONTACTS (AC_ID, AC_APPOINT_ID, AC_CONTACT_ID) VALUES (2, " & apB.Oid & ", " & c.Oid & ")")
@@ -197,6 +197,7 @@ Public Class SearchExtrasTests
         Assert.Equal("Meet", ap2.Subject)
         Assert.Equal(#5/6/2024 10:00:00 AM#, ap2.Start)
         Assert.Equal("Call back", CType(pOLA.Tasks.Items(0), Task).Subject)
+        Assert.Equal(5, CType(pOLA.Tasks.Items(0), Task).RecurrencePattern.Occurrences)
         Assert.Equal(3, CInt(AdoGetFirstField("SELECT CP_TYPE FROM CONTACT_PROFILES WHERE CP_NAME='Shoe Size' AND CP_CONTACT_ID=" & c2.Oid)))
         Assert.Equal("host", AdoGetFirstField("SELECT AC_NOTE FROM APPOINTS_CONTACTS WHERE AC_ROLE=2 AND AC_CONTACT_ID=" & c2.Oid & " AND AC_APPOINT_ID=" & ap2.Oid))
         Assert.Equal("at the fair", AdoGetFirstField("SELECT CN_NOTE FROM CONTACT_NOTES WHERE CN_SUBJECT='Met' AND CN_CONTACT_ID=" & c2.Oid))

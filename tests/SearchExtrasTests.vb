@@ -155,6 +155,7 @@ Public Class SearchExtrasTests
         c.JobTitle = "R<D lead" : c.Body = "Likes tea" & vbCrLf & "Shoe Size = 38" & vbCrLf : c.Save()
         Dim co As Contact = NewContact("", "Smith & Sons", "")
         co.FileAs = co.CompanyName : co.BusinessTelephoneNumber = "555-0100" : co.Save()
+        Dim cB As Contact = NewContact("Bob", "Smith & Sons")
         Dim ap As Appointment = pOLA.CreateAppointment
         ap.Subject = "Meet" : ap.Start = #5/6/2024 10:00:00 AM# : ap.End = #5/6/2024 11:00:00 AM# : ap.Save()
         Dim apB As Appointment = pOLA.CreateAppointment
@@ -165,6 +166,8 @@ Public Class SearchExtrasTests
         AdoUpdate("INSERT INTO APPOINTS_CONTACTS (AC_ID, AC_APPOINT_ID, AC_CONTACT_ID, AC_ROLE, AC_NOTE) VALUES (1, " & ap.Oid & ", " & c.Oid & ", 2, 'host')")
         AdoUpdate("INSERT INTO APPOINTS_CONTACTS (AC_ID, AC_APPOINT_ID, AC_CONTACT_ID) VALUES (2, " & apB.Oid & ", " & c.Oid & ")")
         AdoUpdate("INSERT INTO TASKS_CONTACTS (TC_ID, TC_TASK_ID, TC_CONTACT_ID) VALUES (1, " & t.Oid & ", " & c.Oid & ")")
+        AdoUpdate("INSERT INTO CONTACTS_CONTACTS (CC_ID, CC_CONTACT_ID, CC_CONTACT2_ID) VALUES (1, " & c.Oid & ", " & co.Oid & ")")
+        AdoUpdate("INSERT INTO CONTACTS_CONTACTS (CC_ID, CC_CONTACT_ID, CC_CONTACT2_ID) VALUES (2, " & c.Oid & ", " & cB.Oid & ")")
         AdoUpdate("INSERT INTO CONTACT_NOTES (CN_ID, CN_CONTACT_ID, CN_SUBJECT, CN_NOTE) VALUES (1, " & c.Oid & ", 'Met', 'at the fair')")
         AdoUpdate("INSERT INTO CONTACT_NOTES (CN_ID, CN_CONTACT_ID, CN_SUBJECT, CN_NOTE) VALUES (2, " & c.Oid & ", 'Beta note', 'later')")
         AdoUpdate("INSERT INTO APPOINT_NOTES (AN_ID, AN_APPOINT_ID, AN_SUBJECT, AN_NOTE) VALUES (1, " & ap.Oid & ", 'Agenda', 'slides')")
@@ -181,7 +184,7 @@ Public Class SearchExtrasTests
         ' Ticked, the same file adds them and nothing twice.
         ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label)
         pOLA = New OutlookApplication(Nothing)
-        Assert.Equal(2, pOLA.Contacts.Items.Count)
+        Assert.Equal(3, pOLA.Contacts.Items.Count)
         Dim c2 As Contact = pOLA.Contacts.Items(0)
         ' The company is found again by its name, as the tree finds it.
         Assert.Equal("555-0100", CType(pOLA.GetItemFromOid(GetCompanyID("Smith & Sons"), ItemType.Contact), Contact).BusinessTelephoneNumber)
@@ -189,6 +192,7 @@ Public Class SearchExtrasTests
         Assert.Equal("R<D lead", c2.JobTitle)
         Assert.Equal(2, CInt(AdoGetFirstField("SELECT COUNT(*) FROM APPOINTS_CONTACTS WHERE AC_CONTACT_ID=" & c2.Oid)))
         Assert.Equal(2, CInt(AdoGetFirstField("SELECT COUNT(*) FROM CONTACT_NOTES WHERE CN_CONTACT_ID=" & c2.Oid)))
+        Assert.Equal(2, CInt(AdoGetFirstField("SELECT COUNT(*) FROM CONTACTS_CONTACTS WHERE CC_CONTACT_ID=" & c2.Oid)))
         Assert.Equal(1, CInt(AdoGetFirstField("SELECT COUNT(*) FROM TASKS_CONTACTS")))
         Assert.Equal(1, CInt(AdoGetFirstField("SELECT COUNT(*) FROM APPOINT_NOTES")))
         Assert.Equal("38", GetBodyCustomData(c2)("Shoe Size"))

@@ -81,6 +81,8 @@ Module modExport
             sout.WriteLine("<?xml version=""1.0"" encoding=""UTF-8""?>")
             sout.WriteLine()
 
+            ' An export that failed partway left its indent behind, so each one starts from none.
+            iIndent = 0
             'write header
             Dim sAttrs As String = GetAttrStr("contacts", IIf(bContacts, "t", "f")) & GetAttrStr("appointments", IIf(bApps, "t", "f")) & GetAttrStr("tasks", IIf(bTasks, "t", "f"))
             ' The header flags are always "t" or "f", so all three attributes are always present.

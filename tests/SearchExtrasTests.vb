@@ -155,16 +155,19 @@ Public Class SearchExtrasTests
         c.JobTitle = "R<D lead" : c.Body = "Likes tea" & vbCrLf & "Shoe Size = 38" & vbCrLf : c.Save()
         Dim co As Contact = NewContact("", "Smith & Sons", "")
         co.FileAs = co.CompanyName : co.BusinessTelephoneNumber = "555-0100" : co.Save()
+        Dim cB As Contact = NewContact("Bob", "Smith & Sons")
         Dim ap As Appointment = pOLA.CreateAppointment
         ap.Subject = "Meet" : ap.Start = #5/6/2024 10:00:00 AM# : ap.End = #5/6/2024 11:00:00 AM# : ap.Save()
         Dim apB As Appointment = pOLA.CreateAppointment
         apB.Subject = "Lunch" : apB.Start = #5/7/2024 12:00:00 PM# : apB.End = #5/7/2024 1:00:00 PM# : apB.Save()
         Dim t As Task = pOLA.CreateTask
-        t.Subject = "Call back" : t.Save()
+        t.Subject = "Call back" : t.RecurrencePattern.RecurrenceType = RecurrenceType.Daily : t.RecurrencePattern.Occurrences = 5 : t.Save()
         AdoUpdate("INSERT INTO CONTACT_PROFILES (CP_ID, CP_CONTACT_ID, CP_NAME, CP_VALUE, CP_TYPE) VALUES (1, " & c.Oid & ", 'Shoe Size', '38', 3)")
         AdoUpdate("INSERT INTO APPOINTS_CONTACTS (AC_ID, AC_APPOINT_ID, AC_CONTACT_ID, AC_ROLE, AC_NOTE) VALUES (1, " & ap.Oid & ", " & c.Oid & ", 2, 'host')")
         AdoUpdate("INSERT INTO APPOINTS_CONTACTS (AC_ID, AC_APPOINT_ID, AC_CONTACT_ID) VALUES (2, " & apB.Oid & ", " & c.Oid & ")")
         AdoUpdate("INSERT INTO TASKS_CONTACTS (TC_ID, TC_TASK_ID, TC_CONTACT_ID) VALUES (1, " & t.Oid & ", " & c.Oid & ")")
+        AdoUpdate("INSERT INTO CONTACTS_CONTACTS (CC_ID, CC_CONTACT_ID, CC_CONTACT2_ID) VALUES (1, " & c.Oid & ", " & co.Oid & ")")
+        AdoUpdate("INSERT INTO CONTACTS_CONTACTS (CC_ID, CC_CONTACT_ID, CC_CONTACT2_ID) VALUES (2, " & c.Oid & ", " & cB.Oid & ")")
         AdoUpdate("INSERT INTO CONTACT_NOTES (CN_ID, CN_CONTACT_ID, CN_SUBJECT, CN_NOTE) VALUES (1, " & c.Oid & ", 'Met', 'at the fair')")
         AdoUpdate("INSERT INTO CONTACT_NOTES (CN_ID, CN_CONTACT_ID, CN_SUBJECT, CN_NOTE) VALUES (2, " & c.Oid & ", 'Beta note', 'later')")
         AdoUpdate("INSERT INTO APPOINT_NOTES (AN_ID, AN_APPOINT_ID, AN_SUBJECT, AN_NOTE) VALUES (1, " & ap.Oid & ", 'Agenda', 'slides')")
@@ -181,7 +184,7 @@ Public Class SearchExtrasTests
         ' Ticked, the same file adds them and nothing twice.
         ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label)
         pOLA = New OutlookApplication(Nothing)
-        Assert.Equal(2, pOLA.Contacts.Items.Count)
+        Assert.Equal(3, pOLA.Contacts.Items.Count)
         Dim c2 As Contact = pOLA.Contacts.Items(0)
         ' The company is found again by its name, as the tree finds it.
         Assert.Equal("555-0100", CType(pOLA.GetItemFromOid(GetCompanyID("Smith & Sons"), ItemType.Contact), Contact).BusinessTelephoneNumber)
@@ -189,6 +192,7 @@ Public Class SearchExtrasTests
         Assert.Equal("R<D lead", c2.JobTitle)
         Assert.Equal(2, CInt(AdoGetFirstField("SELECT COUNT(*) FROM APPOINTS_CONTACTS WHERE AC_CONTACT_ID=" & c2.Oid)))
         Assert.Equal(2, CInt(AdoGetFirstField("SELECT COUNT(*) FROM CONTACT_NOTES WHERE CN_CONTACT_ID=" & c2.Oid)))
+        Assert.Equal(2, CInt(AdoGetFirstField("SELECT COUNT(*) FROM CONTACTS_CONTACTS WHERE CC_CONTACT_ID=" & c2.Oid)))
         Assert.Equal(1, CInt(AdoGetFirstField("SELECT COUNT(*) FROM TASKS_CONTACTS")))
         Assert.Equal(1, CInt(AdoGetFirstField("SELECT COUNT(*) FROM APPOINT_NOTES")))
         Assert.Equal("38", GetBodyCustomData(c2)("Shoe Size"))
@@ -197,6 +201,7 @@ Public Class SearchExtrasTests
         Assert.Equal("Meet", ap2.Subject)
         Assert.Equal(#5/6/2024 10:00:00 AM#, ap2.Start)
         Assert.Equal("Call back", CType(pOLA.Tasks.Items(0), Task).Subject)
+        Assert.Equal(5, CType(pOLA.Tasks.Items(0), Task).RecurrencePattern.Occurrences)
         Assert.Equal(3, CInt(AdoGetFirstField("SELECT CP_TYPE FROM CONTACT_PROFILES WHERE CP_NAME='Shoe Size' AND CP_CONTACT_ID=" & c2.Oid)))
         Assert.Equal("host", AdoGetFirstField("SELECT AC_NOTE FROM APPOINTS_CONTACTS WHERE AC_ROLE=2 AND AC_CONTACT_ID=" & c2.Oid & " AND AC_APPOINT_ID=" & ap2.Oid))
         Assert.Equal("at the fair", AdoGetFirstField("SELECT CN_NOTE FROM CONTACT_NOTES WHERE CN_SUBJECT='Met' AND CN_CONTACT_ID=" & c2.Oid))
@@ -207,6 +212,19 @@ Public Class SearchExtrasTests
         Fresh()
         ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label)
         Assert.Equal(1, New OutlookApplication(Nothing).Tasks.Items.Count)
+
+        ' An unknown section and empty ones (no count, count 0) are passed over, and the section
+        ' after them still comes in. The import runs aside, so that a hang fails the test; an empty
+        ' element name then ends its loop (an abort would reach its error box).
+        File.WriteAllText(sFile, "<root><extra a=""1""><x/></extra><contacts/><appointments count=""0""></appointments>" & _
+                          "<tasks count=""0""/><tasks count=""1""><task subject=""After""/></tasks></root>")
+        Fresh()
+        Dim thImport As New Threading.Thread(Sub() ImportAllBimData(sFile, True, True, True, True, True, True, New ProgressBar, New Label))
+        thImport.IsBackground = True : thImport.Start()
+        Dim bEnded As Boolean = thImport.Join(30000)
+        If Not bEnded Then GetType(frmMain).Assembly.GetType("SolviRa.modImport").GetField("sElemName", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, "") : thImport.Join()
+        Assert.True(bEnded, "The import hangs")
+        Assert.Equal("After", CType(New OutlookApplication(Nothing).Tasks.Items(0), Task).Subject)
         File.Delete(sFile)
     End Sub
 

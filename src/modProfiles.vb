@@ -862,7 +862,7 @@ Module modProfiles
         If sCurCategory <> csAllCategoriesNode Then
             If sCurCategory = csNoCategoryNode Then
                 If pItem.Categories <> "" Then Return False
-            ElseIf Array.IndexOf(Split(Replace(pItem.Categories, ", ", ","), ","), sCurCategory) < 0 Then
+            ElseIf Len(sCurCategory) > 0 And Array.IndexOf(Split(Replace(pItem.Categories, ", ", ","), ","), sCurCategory) < 0 Then
                 Return False
             End If
         End If

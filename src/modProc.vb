@@ -129,8 +129,7 @@ Module modProc
     End Function
 
     Public Function TermProcesses() As Boolean
-        Dim result As Boolean = RequestProcessesStop()
-        TermProcesses = result
+        TermProcesses = RequestProcessesStop()
     End Function
 
 

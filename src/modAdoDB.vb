@@ -139,8 +139,7 @@ Module modAdoDb
     End Function
 
     Public Function AdoCreateRS() As Recordset
-        Dim rsNew As New Recordset
-        Return rsNew
+        Return New Recordset
     End Function
 
     Public Function AdoGetID(ByRef sTblName As String) As Integer
@@ -300,7 +299,7 @@ Module modAdoDb
     Private Sub CopyAdoDllAsNeeded()
 
         Try
-            Const sSystemPath As String = "\Windows\adocedb30.dll"
+            Const sDestPath As String = "\Windows\adocedb30.dll"
 
             ' The PPC (ARM) version of the original adocedb30.dll is only 72,279 bytes.
             ' The device install copies a newer one of about 253k
@@ -327,8 +326,6 @@ Module modAdoDb
             If Not File.Exists(sSourcePath) Then
                 Exit Sub ' We can only possibly copy from source if it is in the executing directory
             End If
-
-            Const sDestPath As String = sSystemPath
 
             If File.Exists(sDestPath) Then
                 Dim fiOriginal As New FileInfo(sSourcePath)

@@ -31,7 +31,7 @@ Module modLinkedDocs
                                 ByVal sFldDate As String, ByVal sFldFile As String)
         ' If BegProcess refuses, the sub returns before the list is cleared, so the old rows stay
         ' on screen.
-        If Not BegProcess(9) Then Exit Sub
+        If Not BegProcess(ciProcNotesList) Then Exit Sub
         Try
             lst.Items.Clear()
             ' sSQL must not already end in an ORDER BY. The field names are joined into the SQL
@@ -45,7 +45,7 @@ Module modLinkedDocs
             ' Only index 1 and up are filled, and the subject is passed in as the item text.
             Dim sFields(1) As String
             While Not rs.EOF
-                If ShouldProcessStop(9) Then Exit While
+                If ShouldProcessStop(ciProcNotesList) Then Exit While
                 ' Icon 8 means the note has no file and icon 9 means it has one.
                 If IsDBNull(rs.Fields(sFldFile).Value) Then
                     icon_index = 8
@@ -72,7 +72,7 @@ Module modLinkedDocs
         Catch excep As Exception
             MsgBox("Error populating notes list: " & excep.Message)
         Finally
-            EndProcess(9)
+            EndProcess(ciProcNotesList)
         End Try
 
     End Sub
@@ -81,7 +81,7 @@ Module modLinkedDocs
                                 ByVal sFldID As String, ByVal sFldSubject As String, _
                                 ByVal sFldDate As String, ByVal sFldOpen As String, _
                                 ByVal sFldFile As String)
-        If Not BegProcess(10) Then Exit Sub
+        If Not BegProcess(ciProcCallsList) Then Exit Sub
         Try
             lst.Items.Clear()
             ' Rows are grouped by the open flag first and then sorted by subject within each
@@ -92,7 +92,7 @@ Module modLinkedDocs
             Dim itm As ListViewItem
             Dim sFields(2) As String
             While Not rs.EOF
-                If ShouldProcessStop(10) Then Exit While
+                If ShouldProcessStop(ciProcCallsList) Then Exit While
                 ' An attached file always gets icon 9. Without a file, icon 10 means the call is
                 ' open and icon 11 means it is closed.
                 If IsDBNull(rs.Fields(sFldFile).Value) Then
@@ -128,14 +128,14 @@ Module modLinkedDocs
         Catch excep As Exception
             MsgBox("Error populating calls list: " & excep.Message)
         Finally
-            EndProcess(10)
+            EndProcess(ciProcCallsList)
         End Try
     End Sub
 
     Public Sub PopulateAppointsList(ByRef lst As ListView, ByVal sSQL As String, _
                                     ByVal sFldID As String, ByVal sTable As String, _
                                     ByVal sFldPK As String)
-        If Not BegProcess(7) Then Exit Sub
+        If Not BegProcess(ciProcAppointsList) Then Exit Sub
         Try
             lst.Items.Clear()
             ' No ORDER BY is added here, so rows come back in whatever order sSQL itself gives.
@@ -147,7 +147,7 @@ Module modLinkedDocs
             Dim sFields(2) As String
             Dim app As InTheHand.PocketOutlook.Appointment
             While Not rs.EOF
-                If ShouldProcessStop(7) Then Exit While
+                If ShouldProcessStop(ciProcAppointsList) Then Exit While
                 If Not IsDBNull(rs.Fields(sFldID).Value) Then
                     oid = CInt(rs.Fields(sFldID).Value)
                 Else
@@ -194,14 +194,14 @@ Module modLinkedDocs
         Catch excep As Exception
             MsgBox("Error populating appointments list: " & excep.Message)
         Finally
-            EndProcess(7)
+            EndProcess(ciProcAppointsList)
         End Try
     End Sub
 
     Public Sub PopulateDocsList(ByRef lst As ListView, ByVal sSQL As String, _
                                 ByVal sFldID As String, ByVal sFldURL As String, _
                                 ByVal sFldDate As String, ByVal sFldDesc As String)
-        If Not BegProcess(13) Then Exit Sub
+        If Not BegProcess(ciProcDocsList) Then Exit Sub
         Try
             lst.Items.Clear()
             Dim rs As InTheHand.Data.Adoce.Recordset = AdoSelect(sSQL & " ORDER BY " & sFldURL)
@@ -210,7 +210,7 @@ Module modLinkedDocs
             Dim itm As ListViewItem
             Dim sFields(1) As String
             While Not rs.EOF
-                If ShouldProcessStop(13) Then Exit While
+                If ShouldProcessStop(ciProcDocsList) Then Exit While
                 ' Every document uses the same icon.
                 icon_index = 15
                 If IsDateOk(rs.Fields(sFldDate).Value) Then
@@ -230,14 +230,14 @@ Module modLinkedDocs
         Catch excep As Exception
             MsgBox("Error populating documents list: " & excep.Message)
         Finally
-            EndProcess(13)
+            EndProcess(ciProcDocsList)
         End Try
     End Sub
 
     Public Sub PopulateTasksList(ByRef lst As ListView, ByVal sSQL As String, _
                                     ByVal sFldID As String, ByVal sTable As String, _
                                     ByVal sFldPK As String)
-        If Not BegProcess(8) Then Exit Sub
+        If Not BegProcess(ciProcTasksList) Then Exit Sub
         Try
             lst.Items.Clear()
             Dim rs As InTheHand.Data.Adoce.Recordset = AdoSelect(sSQL)
@@ -248,7 +248,7 @@ Module modLinkedDocs
             Dim sFields(2) As String
             Dim tsk As InTheHand.PocketOutlook.Task
             While Not rs.EOF
-                If ShouldProcessStop(8) Then Exit While
+                If ShouldProcessStop(ciProcTasksList) Then Exit While
                 If Not IsDBNull(rs.Fields(sFldID).Value) Then
                     oid = CInt(rs.Fields(sFldID).Value)
                 Else
@@ -293,14 +293,14 @@ Module modLinkedDocs
         Catch excep As Exception
             MsgBox("Error populating tasks list: " & excep.Message)
         Finally
-            EndProcess(8)
+            EndProcess(ciProcTasksList)
         End Try
     End Sub
 
     Public Sub PopulateContactsList(ByRef lst As ListView, ByVal sSQL As String, _
                                         ByVal sFldID As String, ByVal sTable As String, _
                                         ByVal sFldPK As String)
-        If Not BegProcess(11) Then Exit Sub
+        If Not BegProcess(ciProcContactsList) Then Exit Sub
         Try
             lst.Items.Clear()
             Dim rs As InTheHand.Data.Adoce.Recordset = AdoSelect(sSQL)
@@ -311,7 +311,7 @@ Module modLinkedDocs
             Dim sFields(2) As String
             Dim cnt As InTheHand.PocketOutlook.Contact
             While Not rs.EOF
-                If ShouldProcessStop(11) Then Exit While
+                If ShouldProcessStop(ciProcContactsList) Then Exit While
                 If Not IsDBNull(rs.Fields(sFldID).Value) Then
                     oid = CInt(rs.Fields(sFldID).Value)
                 Else
@@ -348,7 +348,7 @@ Module modLinkedDocs
         Catch excep As Exception
             MsgBox("Error populating contacts list: " & excep.Message)
         Finally
-            EndProcess(11)
+            EndProcess(ciProcContactsList)
         End Try
     End Sub
 
@@ -361,7 +361,7 @@ Module modLinkedDocs
         Dim sQuote As String
         Dim sFields() As String
         ' The locals are declared before this check so the Finally block can test col safely.
-        If Not BegProcess(12) Then Exit Sub
+        If Not BegProcess(ciProcEmployeesList) Then Exit Sub
         col = Nothing
         cnt = Nothing
         Try
@@ -377,7 +377,7 @@ Module modLinkedDocs
             ' Each contact read here is disposed once its row is added. The collection is released
             ' in the Finally block.
             For Each cnt In col
-                If ShouldProcessStop(12) Then Exit For
+                If ShouldProcessStop(ciProcEmployeesList) Then Exit For
                 icon_index = 3
                 sFields(1) = cnt.LastName
                 sFields(2) = cnt.CompanyName
@@ -395,7 +395,7 @@ Module modLinkedDocs
             ' error.
             If Not col Is Nothing Then col.Dispose()
             col = Nothing
-            EndProcess(12)
+            EndProcess(ciProcEmployeesList)
         End Try
     End Sub
 End Module

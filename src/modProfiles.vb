@@ -236,7 +236,7 @@ Module modProfiles
                                    ByVal lContactID As Integer, _
                                    ByVal bShowAll As Boolean, _
                                    ByVal bEditable As Boolean)
-        If Not BegProcess(5) Then Exit Sub
+        If Not BegProcess(ciProcProfileList) Then Exit Sub
         Try
             listProfiles.Items.Clear()
             Dim rs As Recordset = AdoSelect("SELECT * FROM CONTACT_PROFILES " & _
@@ -246,7 +246,7 @@ Module modProfiles
             Dim oItem As ListViewItem
             Dim sSubItems(1) As String
             Do While Not rs.EOF
-                If ShouldProcessStop(5) Then Exit Do
+                If ShouldProcessStop(ciProcProfileList) Then Exit Do
                 iIcon = GetImportanceIcon(rs.Fields("CP_IMPORTANCE").Value)
                 sSubItems(1) = NullVal(rs.Fields("CP_VALUE").Value, "")
                 If bShowAll Or bEditable Or Len(sSubItems(1)) > 0 Then
@@ -264,13 +264,13 @@ Module modProfiles
         Catch ex As Exception
             MsgBox("Error populating custom data list: " & ex.Message)
         Finally
-            EndProcess(5)
+            EndProcess(ciProcProfileList)
         End Try
     End Sub
 
     Public Sub PopulateTemplateDetails(ByRef listProfiles As ListView, _
                                        ByVal lTemplateID As Integer)
-        If Not BegProcess(6) Then Exit Sub
+        If Not BegProcess(ciProcTemplateDetails) Then Exit Sub
         Try
             listProfiles.Items.Clear()
             Dim rs As Recordset = AdoSelect("SELECT * FROM CONTACT_TEMPLATE_DETAILS " & _
@@ -281,7 +281,7 @@ Module modProfiles
             Dim oItem As ListViewItem
             Dim sSubItems(1) As String
             Do While Not rs.EOF
-                If ShouldProcessStop(6) Then Exit Do
+                If ShouldProcessStop(ciProcTemplateDetails) Then Exit Do
                 iIcon = GetImportanceIcon(rs.Fields("CTD_IMPORTANCE").Value)
                 sSubItems(1) = GetImportanceText(rs.Fields("CTD_IMPORTANCE").Value)
                 oItem = NewListViewItem(rs.Fields("CTD_ID").Value, _
@@ -297,7 +297,7 @@ Module modProfiles
         Catch ex As Exception
             MsgBox("Error populating features list: " & ex.Message)
         Finally
-            EndProcess(6)
+            EndProcess(ciProcTemplateDetails)
         End Try
     End Sub
 
@@ -330,13 +330,13 @@ Module modProfiles
         Dim sName As String
         Dim sSubItems() As String
 
-        If Not BegProcess(2) Then Exit Sub
+        If Not BegProcess(ciProcDateAppointsList) Then Exit Sub
         pItem = Nothing
         Try
             lst.Items.Clear()
             ReDim sSubItems(2)
             For Each pItem In pOLA.Calendar.Items
-                If ShouldProcessStop(2) Then Exit For
+                If ShouldProcessStop(ciProcDateAppointsList) Then Exit For
                 sName = GetAppointName(pItem)
                 iIcon = GetAppointIcon(pItem)
                 bShow = True
@@ -376,7 +376,7 @@ Module modProfiles
         Catch ex As Exception
             MsgBox("Error populating appointments list: " & ex.Message)
         Finally
-            EndProcess(2)
+            EndProcess(ciProcDateAppointsList)
         End Try
     End Sub
 
@@ -409,13 +409,13 @@ Module modProfiles
         Dim sName As String
         Dim sSubItems() As String
 
-        If Not BegProcess(3) Then Exit Sub
+        If Not BegProcess(ciProcDateTasksList) Then Exit Sub
         pItem = Nothing
         Try
             lst.Items.Clear()
             ReDim sSubItems(2)
             For Each pItem In pOLA.Tasks.Items
-                If ShouldProcessStop(3) Then Exit For
+                If ShouldProcessStop(ciProcDateTasksList) Then Exit For
                 sName = GetTaskName(pItem)
                 iIcon = GetTaskIcon(pItem)
                 bShow = True
@@ -455,7 +455,7 @@ Module modProfiles
         Catch ex As Exception
             MsgBox("Error populating tasks list: " & ex.Message)
         Finally
-            EndProcess(3)
+            EndProcess(ciProcDateTasksList)
         End Try
     End Sub
 
@@ -545,7 +545,7 @@ Module modProfiles
                                    ByVal bCompany As Boolean, _
                                    ByVal bShowAll As Boolean, _
                                    ByVal bEditable As Boolean)
-        If Not BegProcess(4) Then Exit Sub
+        If Not BegProcess(ciProcDetailsList) Then Exit Sub
         Try
             Dim sValue As String
             Dim oParent As Object
@@ -553,11 +553,11 @@ Module modProfiles
             lst.Items.Clear()
             If Not bCompany Then
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "FirstName", "First Name", pItem.FirstName)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "LastName", "Last Name", pItem.LastName)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Categories", "Category", pItem.Categories)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 Dim lGrID As Integer = GetContactGroup(pItem.Oid, sCurCategory)
                 If lGrID <> 0 Then
                     sValue = GetGroupName(lGrID)
@@ -565,24 +565,24 @@ Module modProfiles
                     sValue = ""
                 End If
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "PersonalGroup", "Group", sValue)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 sValue = IIf(IsDateOk(pItem.Birthday), Format(pItem.Birthday, "Short Date"), "")
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Birthday", "Birthday", sValue)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "JobTitle", "Job Title", pItem.JobTitle)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Department", "Department", pItem.Department)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             End If
             SetDetailsItem(lst, bCompany, bShowAll, bEditable, "CompanyName", "Company Name", pItem.CompanyName)
-            If ShouldProcessStop(4) Then Exit Try
+            If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             If bCompany Then
                 oParent = GetParentCompany(pItem.CompanyName)
                 If oParent = "_Root_" Then oParent = ""
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "ParentCompany", "Parent Company", oParent)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Categories", "Category", pItem.Categories)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 Dim lGrID As Integer = GetContactGroup(pItem.Oid, sCurCategory)
                 If lGrID <> 0 Then
                     sValue = GetGroupName(lGrID)
@@ -590,64 +590,64 @@ Module modProfiles
                     sValue = ""
                 End If
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "PersonalGroup", "Group", sValue)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             End If
             SetDetailsItem(lst, bCompany, bShowAll, bEditable, "BusinessTelephoneNumber", "Phone Number", pItem.BusinessTelephoneNumber)
-            If ShouldProcessStop(4) Then Exit Try
+            If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             SetDetailsItem(lst, bCompany, bShowAll, bEditable, "BusinessFaxNumber", "Fax Number", pItem.BusinessFaxNumber)
-            If ShouldProcessStop(4) Then Exit Try
+            If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Email1Address", "Email Address", pItem.Email1Address)
-            If ShouldProcessStop(4) Then Exit Try
+            If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             SetDetailsItem(lst, bCompany, bShowAll, bEditable, "BusinessAddressStreet", "Street", pItem.BusinessAddressStreet)
-            If ShouldProcessStop(4) Then Exit Try
+            If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             SetDetailsItem(lst, bCompany, bShowAll, bEditable, "BusinessAddressCity", "City", pItem.BusinessAddressCity)
-            If ShouldProcessStop(4) Then Exit Try
+            If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             SetDetailsItem(lst, bCompany, bShowAll, bEditable, "BusinessAddressPostalCode", "Postal Code", pItem.BusinessAddressPostalCode)
-            If ShouldProcessStop(4) Then Exit Try
+            If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             SetDetailsItem(lst, bCompany, bShowAll, bEditable, "BusinessAddressState", "State", pItem.BusinessAddressState)
-            If ShouldProcessStop(4) Then Exit Try
+            If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             If bCompany Then
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "HomeTelephoneNumber", "Second Phone", pItem.HomeTelephoneNumber)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "HomeFaxNumber", "Second Fax", pItem.HomeFaxNumber)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Email2Address", "Second Email", pItem.Email2Address)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             Else
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "HomeTelephoneNumber", "Home Phone", pItem.HomeTelephoneNumber)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "HomeFaxNumber", "Home Fax", pItem.HomeFaxNumber)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Email2Address", "Home Email", pItem.Email2Address)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             End If
             If Not bCompany Then
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "MobileTelephoneNumber", "Mobile Phone", pItem.MobileTelephoneNumber)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "CarTelephoneNumber", "Car Phone", pItem.CarTelephoneNumber)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "PagerNumber", "Pager", pItem.PagerNumber)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Spouse", "Spouse", pItem.Spouse)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Children", "Children", pItem.Children)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 sValue = IIf(IsDateOk(pItem.Anniversary), Format(pItem.Anniversary, "Short Date"), "")
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "Anniversary", "Anniversary", sValue)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "HomeAddressStreet", "Home Street", pItem.HomeAddressStreet)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "HomeAddressCity", "Home City", pItem.HomeAddressCity)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "HomeAddressPostalCode", "Home Postal Code", pItem.HomeAddressPostalCode)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
                 SetDetailsItem(lst, bCompany, bShowAll, bEditable, "HomeAddressState", "Home State", pItem.HomeAddressState)
-                If ShouldProcessStop(4) Then Exit Try
+                If ShouldProcessStop(ciProcDetailsList) Then Exit Try
             End If
         Catch ex As Exception
             MsgBox("Error populating details list: " & ex.Message)
         Finally
-            EndProcess(4)
+            EndProcess(ciProcDetailsList)
         End Try
     End Sub
 
@@ -684,90 +684,90 @@ Module modProfiles
     End Sub
 
     Public Sub PopulateOptionsList(ByRef lst As ListView, ByVal bCompany As Boolean)
-        If Not BegProcess(15) Then Exit Sub
+        If Not BegProcess(ciProcOptionsList) Then Exit Sub
         Try
             lst.Items.Clear()
             If Not bCompany Then
                 SetOptionItem(lst, bCompany, "FirstName", "First Name")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "LastName", "Last Name")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "Categories", "Category")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "PersonalGroup", "Group")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "Birthday", "Birthday")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "JobTitle", "Job Title")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "Department", "Department")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             End If
             SetOptionItem(lst, bCompany, "CompanyName", "Company Name")
-            If ShouldProcessStop(15) Then Exit Try
+            If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             If bCompany Then
                 SetOptionItem(lst, bCompany, "ParentCompany", "Parent Company")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "Categories", "Category")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "PersonalGroup", "Group")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             End If
             SetOptionItem(lst, bCompany, "BusinessTelephoneNumber", "Phone Number")
-            If ShouldProcessStop(15) Then Exit Try
+            If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             SetOptionItem(lst, bCompany, "BusinessFaxNumber", "Fax Number")
-            If ShouldProcessStop(15) Then Exit Try
+            If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             SetOptionItem(lst, bCompany, "Email1Address", "Email Address")
-            If ShouldProcessStop(15) Then Exit Try
+            If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             SetOptionItem(lst, bCompany, "BusinessAddressStreet", "Street")
-            If ShouldProcessStop(15) Then Exit Try
+            If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             SetOptionItem(lst, bCompany, "BusinessAddressCity", "City")
-            If ShouldProcessStop(15) Then Exit Try
+            If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             SetOptionItem(lst, bCompany, "BusinessAddressPostalCode", "Postal Code")
-            If ShouldProcessStop(15) Then Exit Try
+            If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             SetOptionItem(lst, bCompany, "BusinessAddressState", "State")
-            If ShouldProcessStop(15) Then Exit Try
+            If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             If bCompany Then
                 SetOptionItem(lst, bCompany, "HomeTelephoneNumber", "Second Phone")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "HomeFaxNumber", "Second Fax")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "Email2Address", "Second Email")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             Else
                 SetOptionItem(lst, bCompany, "HomeTelephoneNumber", "Home Phone")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "HomeFaxNumber", "Home Fax")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "Email2Address", "Home Email")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             End If
             If Not bCompany Then
                 SetOptionItem(lst, bCompany, "MobileTelephoneNumber", "Mobile Phone")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "CarTelephoneNumber", "Car Phone")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "PagerNumber", "Pager")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "Spouse", "Spouse")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "Children", "Children")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "Anniversary", "Anniversary")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "HomeAddressStreet", "Home Street")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "HomeAddressCity", "Home City")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "HomeAddressPostalCode", "Home Postal Code")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
                 SetOptionItem(lst, bCompany, "HomeAddressState", "Home State")
-                If ShouldProcessStop(15) Then Exit Try
+                If ShouldProcessStop(ciProcOptionsList) Then Exit Try
             End If
         Catch ex As Exception
             MsgBox("Error populating options list: " & ex.Message)
         Finally
-            EndProcess(15)
+            EndProcess(ciProcOptionsList)
         End Try
     End Sub
 
@@ -964,7 +964,7 @@ Module modProfiles
         Try
             oItems = pOLA.Contacts.Items
             For Each oCo In oItems
-                If ShouldProcessStop(1) Then Exit For
+                If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                 sCats = Split(oCo.Categories, ",")
                 For i = LBound(sCats) To UBound(sCats)
                     sCats(i) = Trim(sCats(i))
@@ -999,7 +999,7 @@ Module modProfiles
         End If
         rs = AdoSelect(sSQL)
         Do While Not rs.EOF
-            If ShouldProcessStop(1) Then Exit Do
+            If ShouldProcessStop(ciProcTreeProfile) Then Exit Do
             lCoID = rs.Fields("CCO_COMPANY_ID").Value
             lParentID = rs.Fields("CCO_PARENT_ID").Value
             If Not hmResult.ContainsKey(lCoID) Then
@@ -1168,7 +1168,7 @@ Module modProfiles
         '
         'Populate profiles tree
         '
-        If Not BegProcess(1) Then Exit Sub
+        If Not BegProcess(ciProcTreeProfile) Then Exit Sub
         Try
             oTree = oTreeCtl
             Cursor.Current = Cursors.WaitCursor
@@ -1212,7 +1212,7 @@ Module modProfiles
         Catch ex As Exception
             MsgBox("Error populating categories: " & ex.Message)
         Finally
-            EndProcess(1)
+            EndProcess(ciProcTreeProfile)
         End Try
     End Sub
 
@@ -1225,7 +1225,7 @@ Module modProfiles
         Dim oCo As Contact
         Dim lstSorted As ArrayList
 
-        If Not BegProcess(1) Then Exit Sub
+        If Not BegProcess(ciProcTreeProfile) Then Exit Sub
         lCnt = 0
         oCo = Nothing
 
@@ -1237,7 +1237,7 @@ Module modProfiles
             Dim oSorted As New Hashtable
             Dim lCoID As Integer
             For Each lCoID In hmCoID_GrID.Keys
-                If ShouldProcessStop(1) Then Exit For
+                If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                 Try
                     oCo = pOLA.GetItemFromOid(lCoID, ItemType.Contact)
                     If IsContactShown(oCo, sPFilter) Then
@@ -1271,7 +1271,7 @@ Module modProfiles
         Catch ex As Exception
             MsgBox("Error populating group: " & ex.Message)
         Finally
-            EndProcess(1)
+            EndProcess(ciProcTreeProfile)
         End Try
     End Sub
 
@@ -1279,7 +1279,7 @@ Module modProfiles
         '
         'Populate company/department expanded company node
         '
-        If Not BegProcess(1) Then Exit Sub
+        If Not BegProcess(ciProcTreeProfile) Then Exit Sub
         Dim lCnt As Integer = 0
         Dim oCo As Contact = Nothing
         Dim oResults As OutlookItemCollection = Nothing
@@ -1308,7 +1308,7 @@ Module modProfiles
                     oCo.Dispose()
                     Dim lID As Integer
                     For Each lID In hmCoID_ParID.Keys
-                        If ShouldProcessStop(1) Then Exit For
+                        If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                         Try
                             oCo = pOLA.GetItemFromOid(lID, ItemType.Contact)
                             lstParentIDs.Add(oCo.CompanyName)
@@ -1345,7 +1345,7 @@ Module modProfiles
             Dim sText As String
             Dim bToShow As Boolean
             For Each oCo In oResults
-                If ShouldProcessStop(1) Then Exit For
+                If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                 If oNode.Tag <> csCompanyUnknownNode Or _
                    oCo.CompanyName = "" Then
                     If bFilterGroup Then
@@ -1400,7 +1400,7 @@ Module modProfiles
                 If Not oResults Is Nothing Then oResults.Dispose()
                 oResults = Nothing
             End If
-            EndProcess(1)
+            EndProcess(ciProcTreeProfile)
         End Try
     End Sub
 
@@ -1408,7 +1408,7 @@ Module modProfiles
         '
         'Populate company/department expanded department node
         '
-        If Not BegProcess(1) Then Exit Sub
+        If Not BegProcess(ciProcTreeProfile) Then Exit Sub
         Dim lCnt As Integer = 0
         Dim oCo As Contact = Nothing
         Dim oResults As OutlookItemCollection = Nothing
@@ -1441,7 +1441,7 @@ Module modProfiles
             Dim sText As String
             Dim bToShow As Boolean
             For Each oCo In oResults
-                If ShouldProcessStop(1) Then Exit For
+                If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                 If oNode.Tag <> csCompanyUnknownNode Or _
                    oCo.CompanyName = "" Then
                     If bFilterGroup Then
@@ -1481,7 +1481,7 @@ Module modProfiles
         Finally
             If Not oResults Is Nothing Then oResults.Dispose()
             oResults = Nothing
-            EndProcess(1)
+            EndProcess(ciProcTreeProfile)
         End Try
     End Sub
 
@@ -1489,7 +1489,7 @@ Module modProfiles
         '
         'Populate profile category node
         '
-        If Not BegProcess(1) Then Exit Sub
+        If Not BegProcess(ciProcTreeProfile) Then Exit Sub
         Dim lCnt As Integer = 0
         Dim oContact As Contact = Nothing
 
@@ -1521,10 +1521,10 @@ Module modProfiles
                 Dim lGrID As Integer
                 Dim lCoID As Integer
                 For Each lGrID In hmIDName.Keys
-                    If ShouldProcessStop(1) Then Exit For
+                    If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                     Dim hmCoID_GrID As Hashtable = ReadContactGroups(lGrID)
                     For Each lCoID In hmCoID_GrID.Keys
-                        If ShouldProcessStop(1) Then Exit For
+                        If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                         Dim bToShow As Boolean = False
                         Try
                             oContact = pOLA.GetItemFromOid(lCoID, ItemType.Contact)
@@ -1592,7 +1592,7 @@ Module modProfiles
             lstSorted.Sort()
             Dim sKey As String
             For Each sKey In lstSorted
-                If ShouldProcessStop(1) Then Exit For
+                If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                 If iSortByCat = ciSortByCompany Then
                     AddTreeNode(oNode, 0, htResult.Item(sKey), sKey)
                 Else
@@ -1611,7 +1611,7 @@ Module modProfiles
         Catch ex As Exception
             MsgBox("Error populating category: " & ex.Message)
         Finally
-            EndProcess(1)
+            EndProcess(ciProcTreeProfile)
         End Try
     End Sub
 

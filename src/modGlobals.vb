@@ -97,10 +97,10 @@ Public Sub Main()
     End Sub
 
     Public Function GetImportanceIcon(ByVal iImp As Integer)
-        If iImp >= 0 And iImp <= 2 Then
+        If iImp >= ciImpLow And iImp <= ciImpHigh Then
             ' This relies on importance 0..2 matching ciIconImpLow..ciIconImpHigh (5..7) in the
             ' same order, e.g. ciImpHigh 2 gives icon 7.
-            Return iImp + 5
+            Return iImp + ciIconImpLow
         Else
             ' Any importance outside 0..2 shows the normal icon instead of an out-of-range
             ' position.

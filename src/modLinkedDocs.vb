@@ -48,9 +48,9 @@ Module modLinkedDocs
                 If ShouldProcessStop(ciProcNotesList) Then Exit While
                 ' Icon 8 means the note has no file and icon 9 means it has one.
                 If IsDBNull(rs.Fields(sFldFile).Value) Then
-                    icon_index = 8
+                    icon_index = ciIconNoteMemo
                 Else
-                    icon_index = 9
+                    icon_index = ciIconNoteFile
                 End If
                 If IsDateOk(rs.Fields(sFldDate).Value) Then
                     sFields(1) = GetGeneralDate(CDate(rs.Fields(sFldDate).Value), True)
@@ -97,12 +97,12 @@ Module modLinkedDocs
                 ' open and icon 11 means it is closed.
                 If IsDBNull(rs.Fields(sFldFile).Value) Then
                     If CBool(rs.Fields(sFldOpen).Value) Then
-                        icon_index = 10
+                        icon_index = ciIconCallOpen
                     Else
-                        icon_index = 11
+                        icon_index = ciIconCallClosed
                     End If
                 Else
-                    icon_index = 9
+                    icon_index = ciIconNoteFile
                 End If
 
                 If IsDateOk(rs.Fields(sFldDate).Value) Then
@@ -212,7 +212,7 @@ Module modLinkedDocs
             While Not rs.EOF
                 If ShouldProcessStop(ciProcDocsList) Then Exit While
                 ' Every document uses the same icon.
-                icon_index = 15
+                icon_index = ciIconFileFile
                 If IsDateOk(rs.Fields(sFldDate).Value) Then
                     sFields(1) = GetGeneralDate(CDate(rs.Fields(sFldDate).Value), True)
                 Else
@@ -322,7 +322,7 @@ Module modLinkedDocs
                     cnt = CType(pOLA.GetItemFromOid(oid, InTheHand.PocketOutlook.ItemType.Contact), InTheHand.PocketOutlook.Contact)
                     ' The first name becomes the item text, and the last name and company fill
                     ' columns 1 and 2.
-                    icon_index = 3
+                    icon_index = ciIconTypePerson
                     sFields(1) = cnt.LastName
                     sFields(2) = cnt.CompanyName
 
@@ -378,7 +378,7 @@ Module modLinkedDocs
             ' in the Finally block.
             For Each cnt In col
                 If ShouldProcessStop(ciProcEmployeesList) Then Exit For
-                icon_index = 3
+                icon_index = ciIconTypePerson
                 sFields(1) = cnt.LastName
                 sFields(2) = cnt.CompanyName
                 itm = NewListViewItem(CStr(cnt.Oid), cnt.FirstName, icon_index, sFields)

@@ -70,16 +70,16 @@ Module modPimUtils
         ' An appointment is upcoming only if its end date is valid and later than now; all others
         ' get 12. Among upcoming ones, all-day beats recurring, and recurring beats private.
         If modUtils.IsDateOk(pItem.End) And pItem.End > Now Then
-            iResult = 13
+            iResult = ciIconAppointOn
             If pItem.AllDayEvent Then
-                iResult = 18
+                iResult = ciIconAppointAllday
             ElseIf pItem.IsRecurring Then
-                iResult = 19
+                iResult = ciIconAppointRecurring
             ElseIf pItem.Sensitivity = InTheHand.PocketOutlook.Sensitivity.Private Then
-                iResult = 20
+                iResult = ciIconAppointPrivate
             End If
         Else
-            iResult = 12
+            iResult = ciIconAppointOff
         End If
         GetAppointIcon = iResult
     End Function
@@ -149,15 +149,15 @@ Module modPimUtils
         Dim iResult As Integer
         ' Completion takes precedence over importance, and importance over privacy.
         If pItem.Complete Then
-            iResult = 16
+            iResult = ciIconTaskOff
         ElseIf pItem.Importance = InTheHand.PocketOutlook.Importance.High Then
-            iResult = 7
+            iResult = ciIconImpHigh
         ElseIf pItem.Importance = InTheHand.PocketOutlook.Importance.Low Then
-            iResult = 5
+            iResult = ciIconImpLow
         ElseIf pItem.Sensitivity = InTheHand.PocketOutlook.Sensitivity.Private Then
-            iResult = 20
+            iResult = ciIconAppointPrivate
         Else
-            iResult = 17
+            iResult = ciIconTaskOn
         End If
         GetTaskIcon = iResult
     End Function

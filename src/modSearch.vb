@@ -36,10 +36,10 @@ Module modSearch
                     ' Icon index doubles as the item kind: 0 company, 3 contact.
                     ' ShowSearchItemDetails branches on these same numbers.
                     If IsCompany(oContact) = True Then
-                        lType = 0
+                        lType = ciIconTypeCompany
                         sName = oContact.CompanyName
                     Else
-                        lType = 3
+                        lType = ciIconTypePerson
                         sName = GetContactName(oContact)
                     End If
                     aText(1) = oContact.CompanyName
@@ -81,9 +81,9 @@ Module modSearch
                     sName = GetTaskName(oTask)
                     ' 16 is a completed task, 17 an open one; both open the task viewer.
                     If oTask.Complete = True Then
-                        lType = 16
+                        lType = ciIconTaskOff
                     Else
-                        lType = 17
+                        lType = ciIconTaskOn
                     End If
                     If IsDateOk(oTask.StartDate) Then
                         aText(1) = GetGeneralDate(oTask.StartDate, False)
@@ -134,10 +134,10 @@ Module modSearch
             ' The OID is read from the last subitem, so that column must stay last.
             lOID = lvi.SubItems(lC).Text
             Select Case lType
-                Case 0, 3
+                Case ciIconTypeCompany, ciIconTypePerson
                     ' frmProfile takes no arguments, so the selection goes through these shared
                     ' values, set before it is created.
-                    If lType = 0 Then
+                    If lType = ciIconTypeCompany Then
                         bSelItemCompany = True
                     Else
                         bSelItemCompany = False
@@ -149,10 +149,10 @@ Module modSearch
                     frm.ShowDialog()
                     frm.Dispose()
                     frm = Nothing
-                Case 12, 13, 18, 19, 20
+                Case ciIconAppointOff, ciIconAppointOn, ciIconAppointAllday, ciIconAppointRecurring, ciIconAppointPrivate
                     oAppoint = pOLA.GetItemFromOid(lOID, ItemType.Appointment)
                     oAppoint.Display()
-                Case 16, 17
+                Case ciIconTaskOff, ciIconTaskOn
                     oTask = pOLA.GetItemFromOid(lOID, ItemType.Task)
                     oTask.Display()
             End Select

@@ -43,7 +43,7 @@ Module modUtils
         Dim stKey As String = ""
 
         Do
-            If oNode.ImageIndex = 0 Then
+            If oNode.ImageIndex = ciIconTypeCompany Then
                 stKey = oNode.Tag
                 Exit Do
             End If

@@ -94,7 +94,7 @@ Module modProfiles
         If sParentCompany = "_Root_" Then Exit Sub
 
         Dim oParentNode As TreeNode = FindTreeNode(oRootNode, _
-                                                   0, _
+                                                   ciIconTypeCompany, _
                                                    sParentCompany)
         If oParentNode Is Nothing Then
             Dim oNode2 As TreeNode
@@ -104,9 +104,9 @@ Module modProfiles
             If sParent = "_Root_" Then
                 oNode2 = oRootNode
             Else
-                oNode2 = FindTreeNode(oRootNode, 0, sParent)
+                oNode2 = FindTreeNode(oRootNode, ciIconTypeCompany, sParent)
             End If
-            oParentNode = AddTreeNode(oNode2, 0, sParentCompany, _
+            oParentNode = AddTreeNode(oNode2, ciIconTypeCompany, sParentCompany, _
                                                  sParentCompany)
         End If
         oParentNode = Nothing
@@ -189,16 +189,16 @@ Module modProfiles
     Public Function GetContactID(ByRef oNode As TreeNode) As Integer
 
         Dim imgIdx As Integer = oNode.ImageIndex
-        If imgIdx = 1 Or _
-            imgIdx = 24 Or _
-            imgIdx = 25 Or _
-            imgIdx = 2 Or _
-            imgIdx = 4 Or _
+        If imgIdx = ciIconTypePersonal Or _
+            imgIdx = ciIconTypePersGroup Or _
+            imgIdx = ciIconTypeCategory Or _
+            imgIdx = ciIconTypeDepartment Or _
+            imgIdx = ciIconTypeMyprofiles Or _
             Mid(oNode.Text, 1, 1) = "<" Then
             Return -1
         End If
 
-        If imgIdx = 0 Then
+        If imgIdx = ciIconTypeCompany Then
             '
             'Verify we have a NEW company, retrieve it when exists
             '
@@ -1177,20 +1177,20 @@ Module modProfiles
 
             oRootNode = New TreeNode
             oRootNode.Text = "My Profiles"
-            oRootNode.ImageIndex = 4
-            oRootNode.SelectedImageIndex = 4
+            oRootNode.ImageIndex = ciIconTypeMyprofiles
+            oRootNode.SelectedImageIndex = ciIconTypeMyprofiles
             oRootNode.Tag = "_Root_"
             oTree.Nodes.Add(oRootNode)
             Application.DoEvents()
 
             Dim lstCats As ArrayList = GetAvailableCategories(sFilter)
 
-            AddTreeNode(oRootNode, 25, csAllCategoriesNode, csAllCategoriesNode)
-            AddTreeNode(oRootNode, 25, csNoCategoryNode, csNoCategoryNode)
+            AddTreeNode(oRootNode, ciIconTypeCategory, csAllCategoriesNode, csAllCategoriesNode)
+            AddTreeNode(oRootNode, ciIconTypeCategory, csNoCategoryNode, csNoCategoryNode)
             Dim sCat As String
             For Each sCat In lstCats
                 If Len(sCat) > 0 Then
-                    AddTreeNode(oRootNode, 25, sCat, sCat)
+                    AddTreeNode(oRootNode, ciIconTypeCategory, sCat, sCat)
                 End If
             Next
             lstCats.Clear()
@@ -1253,9 +1253,9 @@ Module modProfiles
             Dim sText As String
             For Each sText In lstSorted
                 If iSortByGrp = ciSortByCompany Then
-                    AddTreeNode(oNode, 0, oSorted.Item(sText), sText)
+                    AddTreeNode(oNode, ciIconTypeCompany, oSorted.Item(sText), sText)
                 Else
-                    AddTreeNode(oNode, 3, _
+                    AddTreeNode(oNode, ciIconTypePerson, _
                         oNode.Tag & " " & oSorted.Item(sText), sText)
                 End If
                 lCnt = lCnt + 1
@@ -1290,7 +1290,7 @@ Module modProfiles
             Cursor.Current = Cursors.WaitCursor
             If Not oNode.Parent Is Nothing Then
                 Dim oParent As TreeNode = oNode.Parent
-                If oParent.ImageIndex = 24 Then
+                If oParent.ImageIndex = ciIconTypePersGroup Then
                     bFilterGroup = True
                     Dim lGrID As Integer = oParent.Tag
                     hmCoID_GrIDFlt = ReadContactGroups(lGrID)
@@ -1320,7 +1320,7 @@ Module modProfiles
                     Dim sTextAdded As String
                     lstParentIDs.Sort()
                     For Each sTextAdded In lstParentIDs
-                        AddTreeNode(oNode, 0, sTextAdded, sTextAdded)
+                        AddTreeNode(oNode, ciIconTypeCompany, sTextAdded, sTextAdded)
                         lCnt = lCnt + 1
                         System.Windows.Forms.Application.DoEvents()
                     Next
@@ -1373,7 +1373,7 @@ Module modProfiles
             Next
             lstDept.Sort()
             For Each sText In lstDept
-                AddTreeNode(oNode, 2, sText, sText)
+                AddTreeNode(oNode, ciIconTypeDepartment, sText, sText)
                 System.Windows.Forms.Application.DoEvents()
             Next
 
@@ -1381,7 +1381,7 @@ Module modProfiles
             lstSorted.AddRange(oSorted.Keys)
             lstSorted.Sort()
             For Each sText In lstSorted
-                AddTreeNode(oNode, 3, oNode.Tag & _
+                AddTreeNode(oNode, ciIconTypePerson, oNode.Tag & _
                     " " & oSorted.Item(sText), sText)
                 lCnt = lCnt + 1
                 System.Windows.Forms.Application.DoEvents()
@@ -1420,7 +1420,7 @@ Module modProfiles
             If Not oNode.Parent Is Nothing AndAlso _
                Not oNode.Parent.Parent Is Nothing Then
                 Dim oGrp As TreeNode = oNode.Parent.Parent
-                If oGrp.ImageIndex = 24 Then
+                If oGrp.ImageIndex = ciIconTypePersGroup Then
                     bFilterGroup = True
                     Dim lGrID As Integer = oGrp.Tag
                     hmCoID_GrIDFlt = ReadContactGroups(lGrID)
@@ -1465,7 +1465,7 @@ Module modProfiles
             lstSorted.AddRange(oSorted.Keys)
             lstSorted.Sort()
             For Each sText In lstSorted
-                AddTreeNode(oNode, 3, oNode.Tag & _
+                AddTreeNode(oNode, ciIconTypePerson, oNode.Tag & _
                     " " & oSorted.Item(sText), sText)
                 lCnt = lCnt + 1
                 System.Windows.Forms.Application.DoEvents()
@@ -1554,7 +1554,7 @@ Module modProfiles
 
             Dim sName As String
             For Each sName In oResultLst
-                AddTreeNode(oNode, 24, CStr(hmGroupNames.Item(sName)), sName)
+                AddTreeNode(oNode, ciIconTypePersGroup, CStr(hmGroupNames.Item(sName)), sName)
                 System.Windows.Forms.Application.DoEvents()
             Next
             oResultLst.Clear()
@@ -1594,10 +1594,10 @@ Module modProfiles
             For Each sKey In lstSorted
                 If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                 If iSortByCat = ciSortByCompany Then
-                    AddTreeNode(oNode, 0, htResult.Item(sKey), sKey)
+                    AddTreeNode(oNode, ciIconTypeCompany, htResult.Item(sKey), sKey)
                 Else
                     'contact item type
-                    AddTreeNode(oNode, 3, oNode.Tag & _
+                    AddTreeNode(oNode, ciIconTypePerson, oNode.Tag & _
                         " " & htResult.Item(sKey), sKey)
                 End If
                 lCnt = lCnt + 1
@@ -1714,8 +1714,8 @@ Module modProfiles
 
         Dim iCnt As Integer = 0
         For Each oChild In oNode.Nodes
-            If oChild.ImageIndex = 0 Or _
-                oChild.ImageIndex = 3 Then
+            If oChild.ImageIndex = ciIconTypeCompany Or _
+                oChild.ImageIndex = ciIconTypePerson Then
                 iCnt = iCnt + 1
             End If
         Next

@@ -117,7 +117,7 @@ Module modSearch
         Dim hActive As IntPtr
         Dim ret As Integer
         Dim lType As Integer
-        Dim lC As Integer
+        Dim lCol As Integer
         Dim lOID As Integer
         Dim oAppoint As Appointment
         Dim oTask As Task
@@ -130,9 +130,9 @@ Module modSearch
         Try
 
             lType = lvi.ImageIndex
-            lC = lvi.SubItems.Count - 1
+            lCol = lvi.SubItems.Count - 1
             ' The OID is read from the last subitem, so that column must stay last.
-            lOID = lvi.SubItems(lC).Text
+            lOID = lvi.SubItems(lCol).Text
             Select Case lType
                 Case ciIconTypeCompany, ciIconTypePerson
                     ' frmProfile takes no arguments, so the selection goes through these shared

@@ -229,9 +229,8 @@ Public Class clsSysAPI
         Dim i As Integer
         Dim iIndex As Integer
         Dim f As New FieldInfo
-        Dim m As Integer
-        Dim lRawHigh As Integer
-        Dim lRawLow As Integer
+        Dim iFlags As Integer
+        Dim lByteCount As Integer
         Dim lAbsVal As Integer
 
         iIndex = 0
@@ -245,9 +244,9 @@ Public Class clsSysAPI
                 f.iType = btBuf(iIndex) + btBuf(iIndex + 1) * 256
                 f.iFieldID = btBuf(iIndex + 2) + btBuf(iIndex + 3) * 256
 
-                m = btBuf(iIndex + 6) + btBuf(iIndex + 7) * 256
+                iFlags = btBuf(iIndex + 6) + btBuf(iIndex + 7) * 256
                 ' A flags word of 256 marks the field as null, and its value bytes are not read.
-                If m = 256 Then
+                If iFlags = 256 Then
                     f.bIsNull = True
                 Else
 
@@ -298,12 +297,11 @@ Public Class clsSysAPI
                         ' Bytes 8-11 hold the byte count and bytes 12-15 the data pointer. A count
                         ' of zero gives ReDim btVal(-1), an empty array.
                         Case CEVT_BLOB
-                            lRawHigh = (btBuf(iIndex + 8) + btBuf(iIndex + 9) * 256 + btBuf(iIndex + 10) * 256 * 256 + (btBuf(iIndex + 11) And &H7F) * 256 * 256 * 256)
-                            lRawLow = (btBuf(iIndex + 8) + btBuf(iIndex + 9) * 256 + btBuf(iIndex + 10) * 256 * 256 + (btBuf(iIndex + 11) And &H7F) * 256 * 256 * 256)
+                            lByteCount = (btBuf(iIndex + 8) + btBuf(iIndex + 9) * 256 + btBuf(iIndex + 10) * 256 * 256 + (btBuf(iIndex + 11) And &H7F) * 256 * 256 * 256)
                             lAbsVal = btBuf(iIndex + 12) + btBuf(iIndex + 13) * 256 + btBuf(iIndex + 14) * 256 * 256 + (btBuf(iIndex + 15) And &H7F) * 256 * 256 * 256
                             lAbsVal = lAbsVal - iBufAddress
-                            ReDim f.btVal(lRawLow - 1)
-                            Array.Copy(btBuf, lAbsVal, f.btVal, 0, lRawLow)
+                            ReDim f.btVal(lByteCount - 1)
+                            Array.Copy(btBuf, lAbsVal, f.btVal, 0, lByteCount)
 
                         ' Setting the high bit adds 0x8000, so the result is 0 to 65535 and never
                         ' negative. Any non-zero value means true.

@@ -97,16 +97,16 @@ Module modProfiles
                                                    ciIconTypeCompany, _
                                                    sParentCompany)
         If oParentNode Is Nothing Then
-            Dim oNode2 As TreeNode
+            Dim oGrandParentNode As TreeNode
             Dim sParent As String
             sParent = GetParentCompany(sParentCompany)
             EnsureParentInTree(sParent)
             If sParent = "_Root_" Then
-                oNode2 = oRootNode
+                oGrandParentNode = oRootNode
             Else
-                oNode2 = FindTreeNode(oRootNode, ciIconTypeCompany, sParent)
+                oGrandParentNode = FindTreeNode(oRootNode, ciIconTypeCompany, sParent)
             End If
-            oParentNode = AddTreeNode(oNode2, ciIconTypeCompany, sParentCompany, _
+            oParentNode = AddTreeNode(oGrandParentNode, ciIconTypeCompany, sParentCompany, _
                                                  sParentCompany)
         End If
         oParentNode = Nothing
@@ -137,11 +137,11 @@ Module modProfiles
         GetCompanyID = 0
 
         Try
-            Dim sName2 As String = GetStringNoNumber(sName)
+            Dim sCompanyName As String = GetStringNoNumber(sName)
             Dim sRestrict As String
             Dim sQt As String = Chr(34)
-            sRestrict = "[CompanyName] = " & sQt & sName2 & sQt & _
-                      " And [FileAs]=" & sQt & sName2 & sQt
+            sRestrict = "[CompanyName] = " & sQt & sCompanyName & sQt & _
+                      " And [FileAs]=" & sQt & sCompanyName & sQt
             oCo = pOLA.Contacts.Items.Find(sRestrict)
             If Not oCo Is Nothing Then
                 GetCompanyID = oCo.Oid
@@ -1303,7 +1303,7 @@ Module modProfiles
                     "[CompanyName] = " & Chr(34) & oNode.Tag & Chr(34) & _
                     " and [FileAs] = " & Chr(34) & oNode.Tag & Chr(34))
                 If Not oCo Is Nothing Then
-                    Dim lstParentIDs As New ArrayList
+                    Dim lstChildNames As New ArrayList
                     Dim hmCoID_ParID As Hashtable = ReadCompanyParents(oCo.Oid)
                     oCo.Dispose()
                     Dim lID As Integer
@@ -1311,30 +1311,30 @@ Module modProfiles
                         If ShouldProcessStop(ciProcTreeProfile) Then Exit For
                         Try
                             oCo = pOLA.GetItemFromOid(lID, ItemType.Contact)
-                            lstParentIDs.Add(oCo.CompanyName)
+                            lstChildNames.Add(oCo.CompanyName)
                             oCo.Dispose()
                         Catch ex As Exception
                             MsgBox("Error finding company " & lID & ": " & ex.Message)
                         End Try
                     Next
                     Dim sTextAdded As String
-                    lstParentIDs.Sort()
-                    For Each sTextAdded In lstParentIDs
+                    lstChildNames.Sort()
+                    For Each sTextAdded In lstChildNames
                         AddTreeNode(oNode, ciIconTypeCompany, sTextAdded, sTextAdded)
                         lCnt = lCnt + 1
                         System.Windows.Forms.Application.DoEvents()
                     Next
-                    lstParentIDs.Clear()
+                    lstChildNames.Clear()
                     hmCoID_ParID.Clear()
                 End If
             End If
             '
             'Create arraylist from contacts
             '
-            Dim sCoFilt As String = Chr(34)
+            Dim sQt As String = Chr(34)
             If oNode.Tag <> csCompanyUnknownNode Then
                 Dim sCoFilter As String
-                sCoFilter = "[CompanyName] = " & sCoFilt & oNode.Tag & sCoFilt
+                sCoFilter = "[CompanyName] = " & sQt & oNode.Tag & sQt
                 oResults = pOLA.Contacts.Items.Restrict(sCoFilter)
             Else
                 oResults = pOLA.Contacts.Items
@@ -1564,7 +1564,7 @@ Module modProfiles
             '
             'Then lines that group by company or department
             '
-            Dim sFormatA As String = Chr(34)
+            Dim sQt As String = Chr(34)
             Dim sFilter As String = ""
             ' Select And format a filter based on the current
             ' category being viewed
@@ -1578,8 +1578,8 @@ Module modProfiles
                 Case Else
                     ' Format a filter that selects all items having at
                     ' least this category in its category list
-                    sFilter = "[Categories] = " & sFormatA & _
-                              oNode.Tag & sFormatA
+                    sFilter = "[Categories] = " & sQt & _
+                              oNode.Tag & sQt
             End Select
 
             Dim htResult As Hashtable = GetRestrictedContacts( _

@@ -414,7 +414,7 @@ Module modUtils
         Dim i, j, t As Integer
         Dim sCompCats() As String
         Dim sArrCats() As String
-        Dim sCompArr() As String
+        Dim sContactCats() As String
         Dim sCategories As String
 
         pItem = Nothing
@@ -442,12 +442,12 @@ Module modUtils
                 ' Missing company categories are appended with ", " after the existing ones.
                 ' Example: contact "Work, VIP" and company "VIP, Sales" give "Work, VIP, Sales".
                 ' Matching is case-sensitive, and an empty company list adds nothing.
-                sCompArr = Split(pItem.Categories, ",")
+                sContactCats = Split(pItem.Categories, ",")
                 sCategories = pItem.Categories
 
-                For j = LBound(sCompArr) To UBound(sCompArr)
+                For j = LBound(sContactCats) To UBound(sContactCats)
                     For t = LBound(sArrCats) To UBound(sArrCats)
-                        If Trim(sCompArr(j)) = sArrCats(t) Then
+                        If Trim(sContactCats(j)) = sArrCats(t) Then
                             sArrCats(t) = ""
                             Exit For
                         End If
@@ -476,7 +476,7 @@ Module modUtils
     Public Sub SetCategoriesForContact(ByRef pItem As InTheHand.PocketOutlook.Contact, ByVal sCompanyCats As String)
         Dim i, j, t As Integer
         Dim sCompCats() As String
-        Dim sCompArr() As String
+        Dim sContactCats() As String
         Dim sCategories As String
 
         sCompCats = Split(sCompanyCats, ",")
@@ -486,12 +486,12 @@ Module modUtils
 
 
         Try
-            sCompArr = Split(pItem.Categories, ",")
+            sContactCats = Split(pItem.Categories, ",")
             sCategories = pItem.Categories
 
-            For j = LBound(sCompArr) To UBound(sCompArr)
+            For j = LBound(sContactCats) To UBound(sContactCats)
                 For t = LBound(sCompCats) To UBound(sCompCats)
-                    If Trim(sCompArr(j)) = sCompCats(t) Then
+                    If Trim(sContactCats(j)) = sCompCats(t) Then
                         sCompCats(t) = ""
                         Exit For
                     End If
@@ -782,10 +782,10 @@ Module modUtils
                 sForm &= sPart
             End If
 
-            Dim oStr As String = System.Reflection.Assembly.GetExecutingAssembly.Location
-            oStr = System.IO.Path.GetDirectoryName(oStr)
-            If Not oStr.EndsWith("\") Then oStr &= "\"
-            sFile = oStr & sForm & ".html"
+            Dim sDir As String = System.Reflection.Assembly.GetExecutingAssembly.Location
+            sDir = System.IO.Path.GetDirectoryName(sDir)
+            If Not sDir.EndsWith("\") Then sDir &= "\"
+            sFile = sDir & sForm & ".html"
 
             Call clsSysAPI.OpenDocument("open", sFile)
         Catch ex As Exception

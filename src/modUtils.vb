@@ -272,12 +272,9 @@ Module modUtils
     End Function
 
     Public Function IsPersonal(ByRef pItem As InTheHand.PocketOutlook.Contact) As Object
-        Dim bRes As Boolean
-
         ' This is a case-insensitive substring test, so any category containing "Personal"
         ' matches.
-        bRes = InStr(1, pItem.Categories, "Personal", CompareMethod.Text) > 0
-        IsPersonal = bRes
+        IsPersonal = InStr(1, pItem.Categories, "Personal", CompareMethod.Text) > 0
     End Function
 
     Public Function AddTreeNode(ByRef oParent As System.Windows.Forms.TreeNode, ByVal iIcon As Integer, ByRef sKey As String, ByRef sText As String) As System.Windows.Forms.TreeNode
@@ -552,10 +549,8 @@ Module modUtils
     Public Function GetGroupName(ByVal iGroupID As Integer) As String
         Try
             Dim sSql As String = "SELECT PG_NAME FROM PERSONAL_GROUPS WHERE PG_ID=" & CStr(iGroupID)
-            Dim oVal As Object
-            oVal = AdoGetFirstField(sSql)
             ' On failure the function returns Nothing.
-            GetGroupName = oVal
+            GetGroupName = AdoGetFirstField(sSql)
         Catch ex As Exception
             MsgBox("Error getting group name: " & ex.Message)
         End Try
@@ -643,7 +638,6 @@ Module modUtils
         Dim sSql As String
         Dim oRs As InTheHand.Data.Adoce.Recordset
         Dim lID As Integer
-        Dim sTName As String
 
         AddGroupAsNeeded = 0
 
@@ -663,8 +657,7 @@ Module modUtils
                 Exit Function
             End If
             'no item - must create
-            sTName = "PERSONAL_GROUPS"
-            lID = AdoGetID(sTName)
+            lID = AdoGetID("PERSONAL_GROUPS")
             ' The new row is added through the same recordset that found no match, so it must come
             ' from AdoSelectDyn, which can add rows; the ID comes from AdoGetID for
             ' PERSONAL_GROUPS.

@@ -84,26 +84,25 @@ Public Class clsSysAPI
     Public Shared Sub OpenDocument(ByVal sVerb As String, ByVal sDocName As String)
 
         Dim iRetVal As Integer
-        Dim iLen1 As Integer
-        Dim iLen2 As Integer
+        Dim iVerbLen As Integer
+        Dim iDocLen As Integer
         Dim lpV As IntPtr
         Dim lpD As IntPtr
         Dim exInfo As SHELLEXECUTEINFO
-        Dim s As String
 
         ' For example, "open" gives 4 * 2 + 2 = 10 bytes. Eight bytes are copied, and the last two
         ' stay zero as the terminator.
-        iLen1 = Len(sVerb) * 2 + 2
-        iLen2 = sDocName.Length * 2 + 2
+        iVerbLen = Len(sVerb) * 2 + 2
+        iDocLen = sDocName.Length * 2 + 2
 
-        lpV = LocalAlloc(LMEM_ZEROINIT, iLen1)
-        lpD = LocalAlloc(LMEM_ZEROINIT, iLen2)
+        lpV = LocalAlloc(LMEM_ZEROINIT, iVerbLen)
+        lpD = LocalAlloc(LMEM_ZEROINIT, iDocLen)
 
         ' Note: because this should not take any parameters, 
         ' there are no filling lpParameters
         ' ie, ' it does not have to have to be "NSZ", but leave it as "SZ".
-        System.Runtime.InteropServices.Marshal.Copy(System.Text.Encoding.Unicode.GetBytes(sVerb), 0, lpV, iLen1 - 2)
-        System.Runtime.InteropServices.Marshal.Copy(System.Text.Encoding.Unicode.GetBytes(sDocName), 0, lpD, iLen2 - 2)
+        System.Runtime.InteropServices.Marshal.Copy(System.Text.Encoding.Unicode.GetBytes(sVerb), 0, lpV, iVerbLen - 2)
+        System.Runtime.InteropServices.Marshal.Copy(System.Text.Encoding.Unicode.GetBytes(sDocName), 0, lpD, iDocLen - 2)
 
         exInfo = New SHELLEXECUTEINFO
 
@@ -125,8 +124,7 @@ Public Class clsSysAPI
 
         iRetVal = ShellExecuteEx(exInfo)
         If iRetVal = 0 Then
-            s = "Error opening document '" & sDocName & "' Error code: 0x" & Hex(Marshal.GetLastWin32Error())
-            MsgBox(s)
+            MsgBox("Error opening document '" & sDocName & "' Error code: 0x" & Hex(Marshal.GetLastWin32Error()))
         End If
 
         ' Freed only after the call returns, since exInfo points into both buffers.

@@ -11,7 +11,6 @@ Module modLinkedDocs
         Try
             RequestProcessesStop()
 
-            Dim sOp As String = "open"
             ' sParams is ByRef, so the caller's variable is cleared here, and any arguments passed
             ' in never reach the opened document.
             sParams = ""
@@ -19,7 +18,7 @@ Module modLinkedDocs
             sDir = System.Reflection.Assembly.GetExecutingAssembly().GetName.CodeBase
             sDir = System.IO.Path.GetDirectoryName(sDir)
 
-            clsSysAPI.OpenDocument(sOp, sFileName)
+            clsSysAPI.OpenDocument("open", sFileName)
 
         Catch excep As Exception
             MsgBox("Error executing '" & sFileName & "': " & excep.Message)

@@ -307,7 +307,6 @@ Module modImport
 
         sElemName = NextXmlElement()
         Dim cnt As Integer = 0
-        Dim elemName As String
         Do While sElemName = "contact"
 
             Dim iOID As Integer = GetIntAttr("oid")
@@ -320,8 +319,7 @@ Module modImport
             ' Each child handler returns with the next element name in sElemName. An unrecognised
             ' name, such as the next "contact" or the next section, ends this contact.
             Do While Len(sElemName) > 0
-                elemName = sElemName
-                Select Case elemName
+                Select Case sElemName
                 Case "basic"
                     ImportContactBasicData(pItem)
                 Case "custom"
@@ -346,7 +344,6 @@ Module modImport
         Dim sName, sData, sOldText, sNewText As String
         Dim dtVal As DateTime
         Dim hProps As Hashtable
-        Dim elemName As String
         Do
             sElemName = NextXmlElement()
             If sElemName <> "data" Then Exit Do
@@ -355,11 +352,10 @@ Module modImport
             sData = GetStrAttr("value")
             sName = GetStrAttr("name")
             With pItem
-                elemName = sName
                 ' Values are only filled in, never overwritten. A field is written when the
                 ' contact's own value is empty and the imported one is not. Unknown names are
                 ' ignored.
-                Select Case elemName
+                Select Case sName
                 Case "Anniversary"
                     dtVal = GetDateAttr("value")
                     If (.Anniversary = New DateTime(0)) And (dtVal <> New DateTime(0)) Then
@@ -688,7 +684,6 @@ Module modImport
 
     Private Sub ImportContactLinks(ByVal iOID As Integer)
 
-        Dim elemName As String
         Dim iDepth As Integer = reader.Depth
         sElemName = NextXmlElement()
         ' Each link handler returns with the next element name. A name not listed here, or one
@@ -696,8 +691,7 @@ Module modImport
         ' links and is handed back to ImportContactsData.
         Do While sElemName <> "" And reader.Depth > iDepth
 
-            elemName = sElemName
-            Select Case elemName
+            Select Case sElemName
             Case "apps"
                 ' The same helpers serve contacts, appointments and tasks, with the table and
                 ' column names passed in. APPOINTS_CONTACTS and TASKS_CONTACTS are also written
@@ -944,7 +938,6 @@ Module modImport
         Dim lVal As Long
         Dim sp As TimeSpan
         Dim sp2 As TimeSpan
-        Dim elemName As String
         Do
             sElemName = NextXmlElement()
             If sElemName <> "data" Then
@@ -963,8 +956,7 @@ Module modImport
             sData = GetStrAttr("value")
             sName = GetStrAttr("name")
             With pItem
-                elemName = sName
-                Select Case elemName
+                Select Case sName
                 Case "AllDayEvent"
                     b1 = GetBoolAttr("value", False)
                     If .AllDayEvent <> b1 Then
@@ -1169,11 +1161,9 @@ Module modImport
     ''' </summary>
     Private Sub ImportAppointLinks(ByVal iOID As Integer)
         sElemName = NextXmlElement()
-        Dim elemName As String
         Do Until sElemName = ""
 
-            elemName = sElemName
-            Select Case elemName
+            Select Case sElemName
             Case "contacts"
                 If Not bContacts Then SkipXmlElement() : Continue Do
                 ImportContactAppoints(iOID, "APPOINTS_CONTACTS", "AC_APPOINT_ID", _
@@ -1205,7 +1195,6 @@ Module modImport
 
         sElemName = NextXmlElement()
         Dim cnt As Integer = 0
-        Dim elemName As String
         Do While sElemName = "task"
 
             Dim iOID As Integer = GetIntAttr("oid")
@@ -1215,8 +1204,7 @@ Module modImport
             Dim pItem As Task = GetProperTask(iOID, sSubject, dtStarts, dtEnds)
             sElemName = NextXmlElement()
             Do While Len(sElemName) > 0
-                elemName = sElemName
-                Select Case elemName
+                Select Case sElemName
                 Case "basic"
                     ImportTaskBasicData(pItem)
                 Case "links"
@@ -1291,7 +1279,6 @@ Module modImport
         Dim sName, sData As String
         Dim b1 As Boolean
         Dim dtVal As DateTime
-        Dim elemName As String
         Do
             sElemName = NextXmlElement()
             If sElemName <> "data" Then
@@ -1304,8 +1291,7 @@ Module modImport
             sData = GetStrAttr("value")
             sName = GetStrAttr("name")
             With pItem
-                elemName = sName
-                Select Case elemName
+                Select Case sName
                 Case "Body"
                     If (.Body = "") And (sData <> "") Then
                         .Body = sData
@@ -1370,10 +1356,8 @@ Module modImport
 
     Private Sub ImportTaskLinks(ByVal iOID As Integer)
         sElemName = NextXmlElement()
-        Dim elemName As String
         Do Until sElemName = ""
-            elemName = sElemName
-            Select Case elemName
+            Select Case sElemName
             Case "contacts"
                 If Not bContacts Then SkipXmlElement() : Continue Do
                 ImportContactAppoints(iOID, "TASKS_CONTACTS", "TC_TASK_ID", _

@@ -1185,12 +1185,12 @@ Module modImport
     End Sub
 
     Private Sub ImportTasksData(ByRef pBar As ProgressBar, ByRef lbl As Label, ByVal bLinks As Boolean)
-        Dim iTotalAppoints As Integer = GetIntAttr("count")
-        If iTotalAppoints = 0 Then SkipXmlElement() : Exit Sub
+        Dim iTotalTasks As Integer = GetIntAttr("count")
+        If iTotalTasks = 0 Then SkipXmlElement() : Exit Sub
         lbl.Text = "Importing tasks..."
         Application.DoEvents()
         pBar.Minimum = 0
-        pBar.Maximum = iTotalAppoints
+        pBar.Maximum = iTotalTasks
         pBar.Value = 0
 
         sElemName = NextXmlElement()

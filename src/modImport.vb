@@ -936,8 +936,6 @@ Module modImport
         Dim sName, sData As String
         Dim b1 As Boolean
         Dim lVal As Long
-        Dim sp As TimeSpan
-        Dim sp2 As TimeSpan
         Do
             sElemName = NextXmlElement()
             If sElemName <> "data" Then
@@ -984,13 +982,11 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "ReminderMinutesBeforeStart"
-                    sp = .ReminderMinutesBeforeStart
                     lVal = GetLongAttr("value")
                     ' The value is a TimeSpan tick count, not minutes. For example, 15 minutes is
                     ' 15 × 60 × 10,000,000 = 9,000,000,000 ticks.
-                    If CType(sp.Ticks, Long) <> lVal Then
-                        sp2 = New TimeSpan(lVal)
-                        .ReminderMinutesBeforeStart = sp2
+                    If .ReminderMinutesBeforeStart.Ticks <> lVal Then
+                        .ReminderMinutesBeforeStart = New TimeSpan(lVal)
                         bNeedSave = True
                     End If
                 Case "ReminderOptions"

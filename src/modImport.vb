@@ -934,7 +934,7 @@ Module modImport
 
         Dim bNeedSave As Boolean = False
         Dim sName, sData As String
-        Dim b1 As Boolean
+        Dim bVal As Boolean
         Dim lVal As Long
         Do
             sElemName = NextXmlElement()
@@ -956,9 +956,9 @@ Module modImport
             With pItem
                 Select Case sName
                 Case "AllDayEvent"
-                    b1 = GetBoolAttr("value", False)
-                    If .AllDayEvent <> b1 Then
-                        .AllDayEvent = b1
+                    bVal = GetBoolAttr("value", False)
+                    If .AllDayEvent <> bVal Then
+                        .AllDayEvent = bVal
                         bNeedSave = True
                     End If
                 Case "Body"
@@ -995,9 +995,9 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "ReminderSet"
-                    b1 = GetBoolAttr("value", False)
-                    If .ReminderSet <> b1 Then
-                        .ReminderSet = b1
+                    bVal = GetBoolAttr("value", False)
+                    If .ReminderSet <> bVal Then
+                        .ReminderSet = bVal
                         bNeedSave = True
                     End If
                 Case "ReminderSoundFile"
@@ -1115,9 +1115,9 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "NoEndDate"
-                    Dim b1 As Boolean = GetBoolAttr("value", False)
-                    If .NoEndDate <> b1 Then
-                        .NoEndDate = b1
+                    Dim bVal As Boolean = GetBoolAttr("value", False)
+                    If .NoEndDate <> bVal Then
+                        .NoEndDate = bVal
                         bNeedSave = True
                     End If
                 Case "Occurrences"
@@ -1273,7 +1273,7 @@ Module modImport
 
         Dim bNeedSave As Boolean = False
         Dim sName, sData As String
-        Dim b1 As Boolean
+        Dim bVal As Boolean
         Dim dtVal As DateTime
         Do
             sElemName = NextXmlElement()
@@ -1299,9 +1299,9 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "Complete"
-                    b1 = GetBoolAttr("value", False)
-                    If .Complete <> b1 Then
-                        .Complete = b1
+                    bVal = GetBoolAttr("value", False)
+                    If .Complete <> bVal Then
+                        .Complete = bVal
                         bNeedSave = True
                     End If
                 Case "Importance"
@@ -1315,9 +1315,9 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "ReminderSet"
-                    b1 = GetBoolAttr("value", False)
-                    If .ReminderSet <> b1 Then
-                        .ReminderSet = b1
+                    bVal = GetBoolAttr("value", False)
+                    If .ReminderSet <> bVal Then
+                        .ReminderSet = bVal
                         bNeedSave = True
                     End If
                 Case "ReminderSoundFile"

@@ -75,10 +75,10 @@ Module modImport
     End Sub
 
     ''' <summary>
-    ''' CStr of a missing attribute gives "", so absent and empty attributes read the same.
+    ''' A missing attribute gives "", so absent and empty attributes read the same.
     ''' </summary>
     Private Function GetStrAttr(ByVal sAttrName As String) As String
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
             GetStrAttr = ""
         Else
@@ -89,7 +89,7 @@ Module modImport
     End Function
 
     Private Function GetIntAttr(ByVal sAttrName As String) As Integer
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
             GetIntAttr = 0
         Else
@@ -114,9 +114,9 @@ Module modImport
     End Function
 
     Private Function GetLongAttr(ByVal sAttrName As String) As Long
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
-            GetLongAttr = CLng(0)
+            GetLongAttr = 0
         Else
             Try
                 GetLongAttr = Long.Parse(sVal)
@@ -129,7 +129,7 @@ Module modImport
     End Function
 
     Private Function GetDateAttr(ByVal sAttrName As String) As DateTime
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
             ' DateTime(0) means "no date" here. The fill-in code below treats an item date equal
             ' to it as unset and never copies an imported DateTime(0) into an item date.
@@ -148,7 +148,7 @@ Module modImport
     End Function
 
     Private Function GetBoolAttr(ByVal sAttrName As String, ByVal bDefVal As Boolean) As Boolean
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
             GetBoolAttr = bDefVal
         ElseIf sVal.Chars(0) = "t"c Then
@@ -611,7 +611,7 @@ Module modImport
         Do
             sElemName = NextXmlElement()
             If sElemName <> "data" Then Exit Do
-            sName = CStr(reader.GetAttribute("name"))
+            sName = reader.GetAttribute("name")
             sValue = GetStrAttr("value")
             If Len(sName) > 0 Then
                 hProps(sName) = sValue

@@ -301,7 +301,7 @@ Module modExport
                 ' With no profile row, s stays "" and the field is written with name and value
                 ' only.
                 If Not rst.EOF Then
-                    Dim nFldType As Integer = NullVal(rst.Fields("CP_TYPE").Value, 1), sFldFormat As String = NullVal(rst.Fields("CP_FORMAT").Value, ""), nImportance As Integer = NullVal(rst.Fields("CP_IMPORTANCE").Value, 1), nFlagURL As Integer = NullVal(rst.Fields("CP_URL").Value, 0), nFlagCfg As Integer = NullVal(rst.Fields("CP_FLAGS").Value, 0)
+                    Dim nFldType As Integer = NullVal(rst.Fields("CP_TYPE").Value, 1), sFldFormat As String = NullVal(rst.Fields("CP_FORMAT").Value, ""), nImportance As Integer = NullVal(rst.Fields("CP_IMPORTANCE").Value, ciImpNormal), nFlagURL As Integer = NullVal(rst.Fields("CP_URL").Value, 0), nFlagCfg As Integer = NullVal(rst.Fields("CP_FLAGS").Value, 0)
                     s = GetAttrStr("type", nFldType) & GetAttrStr("format", sFldFormat) & GetAttrStr("imp", nImportance) & GetAttrStr("url", nFlagURL) & GetAttrStr("flags", nFlagCfg)
                 End If
 

@@ -617,7 +617,7 @@ Module modImport
                 hProps(sName) = sValue
                 ' The field's type attributes are kept with it: by the inserts below the reader has
                 ' moved past the entries.
-                hAttrs(sName) = New Object() {GetIntAttr("type", 8), GetStrAttr("format"), GetIntAttr("imp", 1), GetIntAttr("url", 0), GetIntAttr("flags", 0)}
+                hAttrs(sName) = New Object() {GetIntAttr("type", vbString), GetStrAttr("format"), GetIntAttr("imp", ciImpNormal), GetIntAttr("url", 0), GetIntAttr("flags", 0)}
             End If
         Loop
         ' Sorted so entries are processed in name order. A repeated name keeps its last value, and

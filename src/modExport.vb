@@ -15,8 +15,7 @@ Module modExport
         ' Double quotes are dropped so a value can't end its attribute early, &, < and > become
         ' their entities, and each CRLF becomes the four characters \r\n so every element stays on
         ' one line. For example, a"b, CRLF, c becomes ab\r\nc, and R<D becomes R&lt;D.
-        Dim sRet As String = s.Replace(Chr(34), "").Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace(vbCrLf, "\r\n")
-        Return sRet
+        Return s.Replace(Chr(34), "").Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace(vbCrLf, "\r\n")
     End Function
 
     Private Function GetAttrStr(ByVal sAttrName As String, ByVal sAttrValue As String) As String
@@ -363,8 +362,7 @@ Module modExport
             ' Numeric attributes always appear, so each row carries oid and id even when they are
             ' 0.
             Dim sAttrs As String = GetAttrStr("oid", nAppointOID) & GetAttrStr("note", sNote) & GetAttrStr("role", nRole) & GetAttrStr("status", nStatus) & GetAttrStr("id", nID)
-            Dim s As String = "<data " & sAttrs & " />"
-            sout.WriteLine(GetIndentStr() & s)
+            sout.WriteLine(GetIndentStr() & "<data " & sAttrs & " />")
 
             rst.MoveNext()
         Loop
@@ -392,8 +390,7 @@ Module modExport
             Dim nID As Integer = NullVal(rst.Fields(sIDField).Value, 0)
 
             Dim sAttrs As String = GetAttrStr("oid", nContactOID) & GetAttrStr("note", sNote) & GetAttrStr("id", nID)
-            Dim s As String = "<data " & sAttrs & " />"
-            sout.WriteLine(GetIndentStr() & s)
+            sout.WriteLine(GetIndentStr() & "<data " & sAttrs & " />")
 
             rst.MoveNext()
         Loop
@@ -434,8 +431,7 @@ Module modExport
             Dim nID As Integer = NullVal(rst.Fields(sIDField).Value, 0)
 
             Dim sAttrs As String = GetAttrStr("subject", sSubject) & GetAttrStr("file", sFile) & GetAttrStr("note", sNote) & GetAttrStr("date", sDateUS) & GetAttrStr("open", sOpen) & GetAttrStr("id", nID)
-            Dim s As String = "<data " & sAttrs & " />"
-            sout.WriteLine(GetIndentStr() & s)
+            sout.WriteLine(GetIndentStr() & "<data " & sAttrs & " />")
 
             rst.MoveNext()
         Loop
@@ -467,8 +463,7 @@ Module modExport
                 sout.WriteLine(GetIndentStr() & "<recepients>")
                 For Each pRec As InTheHand.PocketOutlook.Recipient In .Recipients
                     Dim sAttrs As String = GetAttrStr("name", pRec.Name) & GetAttrStr("address", pRec.Address)
-                    Dim s As String = "<data " & sAttrs & " />"
-                    sout.WriteLine(GetIndentStr() & s)
+                    sout.WriteLine(GetIndentStr() & "<data " & sAttrs & " />")
                 Next
                 sout.WriteLine(GetIndentStr() & "</recepients>")
             End If

@@ -75,10 +75,10 @@ Module modImport
     End Sub
 
     ''' <summary>
-    ''' CStr of a missing attribute gives "", so absent and empty attributes read the same.
+    ''' A missing attribute gives "", so absent and empty attributes read the same.
     ''' </summary>
     Private Function GetStrAttr(ByVal sAttrName As String) As String
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
             GetStrAttr = ""
         Else
@@ -89,7 +89,7 @@ Module modImport
     End Function
 
     Private Function GetIntAttr(ByVal sAttrName As String) As Integer
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
             GetIntAttr = 0
         Else
@@ -114,9 +114,9 @@ Module modImport
     End Function
 
     Private Function GetLongAttr(ByVal sAttrName As String) As Long
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
-            GetLongAttr = CLng(0)
+            GetLongAttr = 0
         Else
             Try
                 GetLongAttr = Long.Parse(sVal)
@@ -129,7 +129,7 @@ Module modImport
     End Function
 
     Private Function GetDateAttr(ByVal sAttrName As String) As DateTime
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
             ' DateTime(0) means "no date" here. The fill-in code below treats an item date equal
             ' to it as unset and never copies an imported DateTime(0) into an item date.
@@ -148,7 +148,7 @@ Module modImport
     End Function
 
     Private Function GetBoolAttr(ByVal sAttrName As String, ByVal bDefVal As Boolean) As Boolean
-        Dim sVal As String = CStr(reader.GetAttribute(sAttrName))
+        Dim sVal As String = reader.GetAttribute(sAttrName)
         If Len(sVal) = 0 Then
             GetBoolAttr = bDefVal
         ElseIf sVal.Chars(0) = "t"c Then
@@ -307,7 +307,6 @@ Module modImport
 
         sElemName = NextXmlElement()
         Dim cnt As Integer = 0
-        Dim elemName As String
         Do While sElemName = "contact"
 
             Dim iOID As Integer = GetIntAttr("oid")
@@ -320,8 +319,7 @@ Module modImport
             ' Each child handler returns with the next element name in sElemName. An unrecognised
             ' name, such as the next "contact" or the next section, ends this contact.
             Do While Len(sElemName) > 0
-                elemName = sElemName
-                Select Case elemName
+                Select Case sElemName
                 Case "basic"
                     ImportContactBasicData(pItem)
                 Case "custom"
@@ -346,7 +344,6 @@ Module modImport
         Dim sName, sData, sOldText, sNewText As String
         Dim dtVal As DateTime
         Dim hProps As Hashtable
-        Dim elemName As String
         Do
             sElemName = NextXmlElement()
             If sElemName <> "data" Then Exit Do
@@ -355,11 +352,10 @@ Module modImport
             sData = GetStrAttr("value")
             sName = GetStrAttr("name")
             With pItem
-                elemName = sName
                 ' Values are only filled in, never overwritten. A field is written when the
                 ' contact's own value is empty and the imported one is not. Unknown names are
                 ' ignored.
-                Select Case elemName
+                Select Case sName
                 Case "Anniversary"
                     dtVal = GetDateAttr("value")
                     If (.Anniversary = New DateTime(0)) And (dtVal <> New DateTime(0)) Then
@@ -615,13 +611,13 @@ Module modImport
         Do
             sElemName = NextXmlElement()
             If sElemName <> "data" Then Exit Do
-            sName = CStr(reader.GetAttribute("name"))
+            sName = reader.GetAttribute("name")
             sValue = GetStrAttr("value")
             If Len(sName) > 0 Then
                 hProps(sName) = sValue
                 ' The field's type attributes are kept with it: by the inserts below the reader has
                 ' moved past the entries.
-                hAttrs(sName) = New Object() {GetIntAttr("type", 8), GetStrAttr("format"), GetIntAttr("imp", 1), GetIntAttr("url", 0), GetIntAttr("flags", 0)}
+                hAttrs(sName) = New Object() {GetIntAttr("type", vbString), GetStrAttr("format"), GetIntAttr("imp", ciImpNormal), GetIntAttr("url", 0), GetIntAttr("flags", 0)}
             End If
         Loop
         ' Sorted so entries are processed in name order. A repeated name keeps its last value, and
@@ -688,7 +684,6 @@ Module modImport
 
     Private Sub ImportContactLinks(ByVal iOID As Integer)
 
-        Dim elemName As String
         Dim iDepth As Integer = reader.Depth
         sElemName = NextXmlElement()
         ' Each link handler returns with the next element name. A name not listed here, or one
@@ -696,8 +691,7 @@ Module modImport
         ' links and is handed back to ImportContactsData.
         Do While sElemName <> "" And reader.Depth > iDepth
 
-            elemName = sElemName
-            Select Case elemName
+            Select Case sElemName
             Case "apps"
                 ' The same helpers serve contacts, appointments and tasks, with the table and
                 ' column names passed in. APPOINTS_CONTACTS and TASKS_CONTACTS are also written
@@ -940,11 +934,8 @@ Module modImport
 
         Dim bNeedSave As Boolean = False
         Dim sName, sData As String
-        Dim b1 As Boolean
+        Dim bVal As Boolean
         Dim lVal As Long
-        Dim sp As TimeSpan
-        Dim sp2 As TimeSpan
-        Dim elemName As String
         Do
             sElemName = NextXmlElement()
             If sElemName <> "data" Then
@@ -963,12 +954,11 @@ Module modImport
             sData = GetStrAttr("value")
             sName = GetStrAttr("name")
             With pItem
-                elemName = sName
-                Select Case elemName
+                Select Case sName
                 Case "AllDayEvent"
-                    b1 = GetBoolAttr("value", False)
-                    If .AllDayEvent <> b1 Then
-                        .AllDayEvent = b1
+                    bVal = GetBoolAttr("value", False)
+                    If .AllDayEvent <> bVal Then
+                        .AllDayEvent = bVal
                         bNeedSave = True
                     End If
                 Case "Body"
@@ -992,13 +982,11 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "ReminderMinutesBeforeStart"
-                    sp = .ReminderMinutesBeforeStart
                     lVal = GetLongAttr("value")
                     ' The value is a TimeSpan tick count, not minutes. For example, 15 minutes is
                     ' 15 × 60 × 10,000,000 = 9,000,000,000 ticks.
-                    If CType(sp.Ticks, Long) <> lVal Then
-                        sp2 = New TimeSpan(lVal)
-                        .ReminderMinutesBeforeStart = sp2
+                    If .ReminderMinutesBeforeStart.Ticks <> lVal Then
+                        .ReminderMinutesBeforeStart = New TimeSpan(lVal)
                         bNeedSave = True
                     End If
                 Case "ReminderOptions"
@@ -1007,9 +995,9 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "ReminderSet"
-                    b1 = GetBoolAttr("value", False)
-                    If .ReminderSet <> b1 Then
-                        .ReminderSet = b1
+                    bVal = GetBoolAttr("value", False)
+                    If .ReminderSet <> bVal Then
+                        .ReminderSet = bVal
                         bNeedSave = True
                     End If
                 Case "ReminderSoundFile"
@@ -1127,9 +1115,9 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "NoEndDate"
-                    Dim b1 As Boolean = GetBoolAttr("value", False)
-                    If .NoEndDate <> b1 Then
-                        .NoEndDate = b1
+                    Dim bVal As Boolean = GetBoolAttr("value", False)
+                    If .NoEndDate <> bVal Then
+                        .NoEndDate = bVal
                         bNeedSave = True
                     End If
                 Case "Occurrences"
@@ -1169,11 +1157,9 @@ Module modImport
     ''' </summary>
     Private Sub ImportAppointLinks(ByVal iOID As Integer)
         sElemName = NextXmlElement()
-        Dim elemName As String
         Do Until sElemName = ""
 
-            elemName = sElemName
-            Select Case elemName
+            Select Case sElemName
             Case "contacts"
                 If Not bContacts Then SkipXmlElement() : Continue Do
                 ImportContactAppoints(iOID, "APPOINTS_CONTACTS", "AC_APPOINT_ID", _
@@ -1195,17 +1181,16 @@ Module modImport
     End Sub
 
     Private Sub ImportTasksData(ByRef pBar As ProgressBar, ByRef lbl As Label, ByVal bLinks As Boolean)
-        Dim iTotalAppoints As Integer = GetIntAttr("count")
-        If iTotalAppoints = 0 Then SkipXmlElement() : Exit Sub
+        Dim iTotalTasks As Integer = GetIntAttr("count")
+        If iTotalTasks = 0 Then SkipXmlElement() : Exit Sub
         lbl.Text = "Importing tasks..."
         Application.DoEvents()
         pBar.Minimum = 0
-        pBar.Maximum = iTotalAppoints
+        pBar.Maximum = iTotalTasks
         pBar.Value = 0
 
         sElemName = NextXmlElement()
         Dim cnt As Integer = 0
-        Dim elemName As String
         Do While sElemName = "task"
 
             Dim iOID As Integer = GetIntAttr("oid")
@@ -1215,8 +1200,7 @@ Module modImport
             Dim pItem As Task = GetProperTask(iOID, sSubject, dtStarts, dtEnds)
             sElemName = NextXmlElement()
             Do While Len(sElemName) > 0
-                elemName = sElemName
-                Select Case elemName
+                Select Case sElemName
                 Case "basic"
                     ImportTaskBasicData(pItem)
                 Case "links"
@@ -1289,9 +1273,8 @@ Module modImport
 
         Dim bNeedSave As Boolean = False
         Dim sName, sData As String
-        Dim b1 As Boolean
+        Dim bVal As Boolean
         Dim dtVal As DateTime
-        Dim elemName As String
         Do
             sElemName = NextXmlElement()
             If sElemName <> "data" Then
@@ -1304,8 +1287,7 @@ Module modImport
             sData = GetStrAttr("value")
             sName = GetStrAttr("name")
             With pItem
-                elemName = sName
-                Select Case elemName
+                Select Case sName
                 Case "Body"
                     If (.Body = "") And (sData <> "") Then
                         .Body = sData
@@ -1317,9 +1299,9 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "Complete"
-                    b1 = GetBoolAttr("value", False)
-                    If .Complete <> b1 Then
-                        .Complete = b1
+                    bVal = GetBoolAttr("value", False)
+                    If .Complete <> bVal Then
+                        .Complete = bVal
                         bNeedSave = True
                     End If
                 Case "Importance"
@@ -1333,9 +1315,9 @@ Module modImport
                         bNeedSave = True
                     End If
                 Case "ReminderSet"
-                    b1 = GetBoolAttr("value", False)
-                    If .ReminderSet <> b1 Then
-                        .ReminderSet = b1
+                    bVal = GetBoolAttr("value", False)
+                    If .ReminderSet <> bVal Then
+                        .ReminderSet = bVal
                         bNeedSave = True
                     End If
                 Case "ReminderSoundFile"
@@ -1370,10 +1352,8 @@ Module modImport
 
     Private Sub ImportTaskLinks(ByVal iOID As Integer)
         sElemName = NextXmlElement()
-        Dim elemName As String
         Do Until sElemName = ""
-            elemName = sElemName
-            Select Case elemName
+            Select Case sElemName
             Case "contacts"
                 If Not bContacts Then SkipXmlElement() : Continue Do
                 ImportContactAppoints(iOID, "TASKS_CONTACTS", "TC_TASK_ID", _

@@ -21,9 +21,9 @@ Partial Public Class frmMain
 
             '------------------------------------------------------------------------------
             If treeProfiles.SelectedNode Is Nothing Then Exit Sub
-            If treeProfiles.SelectedNode.ImageIndex = 0 Then
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany Then
                 bSelItemCompany = True
-            ElseIf treeProfiles.SelectedNode.ImageIndex = 3 Then
+            ElseIf treeProfiles.SelectedNode.ImageIndex = ciIconTypePerson Then
                 bSelItemCompany = False
             Else
                 ShowError("Please select a company or person!")

@@ -23,7 +23,7 @@ Partial Public Class frmMain
 
             ' An image index of 0 marks a company node. Any other index is treated as an
             ' individual.
-            If treeProfiles.SelectedNode.ImageIndex = 0 Then
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany Then
                 bSelItemCompany = True
             Else
                 bSelItemCompany = False

@@ -26,7 +26,7 @@ Partial Public Class frmMain
       If treeProfiles.SelectedNode Is Nothing = True Then Exit Sub
 
       ' Nothing opens for a company node tagged "<No Company>".
-      If treeProfiles.SelectedNode.ImageIndex = 0 And _
+      If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And _
          treeProfiles.SelectedNode.Tag = "<No Company>" = True Then Exit Sub
 
       ' Must run before lSelItemOID is read below. The query and the parent value both come from
@@ -80,7 +80,7 @@ Partial Public Class frmMain
 
       If treeProfiles.SelectedNode Is Nothing = True Then Exit Sub
 
-      If treeProfiles.SelectedNode.ImageIndex = 0 And _
+      If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And _
          treeProfiles.SelectedNode.Tag = "<No Company>" = True Then Exit Sub
 
       SetSelNodeID(treeProfiles.SelectedNode)
@@ -126,7 +126,7 @@ Partial Public Class frmMain
 
         If treeProfiles.SelectedNode Is Nothing = True Then Exit Sub
 
-        If treeProfiles.SelectedNode.ImageIndex = 0 And _
+        If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And _
            treeProfiles.SelectedNode.Tag = "<No Company>" = True Then Exit Sub
 
         SetSelNodeID(treeProfiles.SelectedNode)

@@ -119,7 +119,7 @@ Partial Public Class frmMain
             '   Department
             '   Groups
             'Note: don't expand a person and not a blank node.
-            If e.Node.Nodes.Count = 0 And e.Node.ImageIndex <> 3 Then
+            If e.Node.Nodes.Count = 0 And e.Node.ImageIndex <> ciIconTypePerson Then
                 ' Only a node with no loaded children is expanded, so a filled node is not
                 ' reloaded. Selections that are not made by mouse exit early, which means setting
                 ' SelectedNode in code never triggers an expansion.
@@ -131,7 +131,7 @@ Partial Public Class frmMain
 
             'Display selection (if we have an actual selection)
             'Note: node image index of 3 = new, 0 = old.
-            If e.Node.ImageIndex = 3 Or (e.Node.ImageIndex = 0 And e.Node.Nodes.Count = 0) Then
+            If e.Node.ImageIndex = ciIconTypePerson Or (e.Node.ImageIndex = ciIconTypeCompany And e.Node.Nodes.Count = 0) Then
 
                 'Let the tree process its tasks before clicking the show event.
                 Application.DoEvents()
@@ -216,12 +216,12 @@ Partial Public Class frmMain
         'Expand node if it is a company or category or a group or department.
         'REFERENCE: 2=dept, 24=groups, 25=category, 0 = company.
 
-        If oNode.ImageIndex = 0 Then
+        If oNode.ImageIndex = ciIconTypeCompany Then
             treeProfiles.BeginUpdate()
             ProfilesTreeExpandCompany(oNode, txtProfileFilter.Text)
             oNode.Expand()
             treeProfiles.EndUpdate()
-        ElseIf oNode.ImageIndex = 25 Then
+        ElseIf oNode.ImageIndex = ciIconTypeCategory Then
             treeProfiles.BeginUpdate()
             ' This is set before the expand call, so it already holds this category's tag while
             ' the category loads.
@@ -229,19 +229,19 @@ Partial Public Class frmMain
             ProfilesTreeExpandCategory(oNode, txtProfileFilter.Text)
             oNode.Expand()
             treeProfiles.EndUpdate()
-        ElseIf oNode.ImageIndex = 24 Then
+        ElseIf oNode.ImageIndex = ciIconTypePersGroup Then
             treeProfiles.BeginUpdate()
             ProfilesTreeExpandPersGroup(oNode, txtProfileFilter.Text)
             oNode.Expand()
             treeProfiles.EndUpdate()
-        ElseIf oNode.ImageIndex = 2 Then
+        ElseIf oNode.ImageIndex = ciIconTypeDepartment Then
             treeProfiles.BeginUpdate()
             ProfilesTreeExpandDept(oNode, txtProfileFilter.Text)
             oNode.Expand()
             treeProfiles.EndUpdate()
 
             'Expand everything to first level if node is "all" organizations.
-        ElseIf oNode.ImageIndex = 4 Then
+        ElseIf oNode.ImageIndex = ciIconTypeMyprofiles Then
             treeProfiles.BeginUpdate()
             ' Image 4 reloads the whole tree from the filter, like the refresh menu, instead of
             ' adding children under oNode. That is why no Expand call follows.
@@ -271,7 +271,7 @@ Partial Public Class frmMain
         Try
             lTempID = oNode.ImageIndex
             Dim tempString As String = oNode.Tag
-            If oNode.ImageIndex = 0 Then
+            If oNode.ImageIndex = ciIconTypeCompany Then
                 ' The "<No Company>" node has no contact behind it, so it is never renamed.
                 If oNode.Tag <> "<No Company>" Then
                     ' The id comes from lSelItemOID, not from oNode. It must already identify this
@@ -281,7 +281,7 @@ Partial Public Class frmMain
                     oNode.Tag = CONTACT.CompanyName
                     oNode.Text = CONTACT.CompanyName
                 End If
-            ElseIf oNode.ImageIndex = 3 Then
+            ElseIf oNode.ImageIndex = ciIconTypePerson Then
                 ' For a person only the text changes. The Tag keeps the value that SetSelNodeID
                 ' reads the id from.
                 CONTACT = pOLA.GetItemFromOid(lSelItemOID, InTheHand.PocketOutlook.ItemType.Contact)
@@ -505,10 +505,10 @@ Partial Public Class frmMain
         '   24=groups
 
         Select Case oNode.ImageIndex
-            Case 4
+            Case ciIconTypeMyprofiles
                 'Reference contact_profiles.bmp file (all organizations)
                 treeProfiles.ContextMenu = Nothing
-            Case 25
+            Case ciIconTypeCategory
                 'Reference contact_profiles.bmp file (organization by category)
                 Me.mnuNew1.Enabled = True
                 Me.mnuNewCompany.Enabled = True
@@ -516,7 +516,7 @@ Partial Public Class frmMain
 
                 'Select category by category
                 treeProfiles.ContextMenu = menuCategory
-            Case 24
+            Case ciIconTypePersGroup
                 'Group menu
                 Me.mnuNew1.Enabled = True
                 Me.mnuNewCompany.Enabled = True
@@ -526,7 +526,7 @@ Partial Public Class frmMain
                 treeProfiles.ContextMenu = menuGroup
 
             ' A department allows a new person but not a new company.
-            Case 2
+            Case ciIconTypeDepartment
                 'Department menu 1
                 Me.mnuNew1.Enabled = True
                 Me.mnuNewPerson.Enabled = True
@@ -535,7 +535,7 @@ Partial Public Class frmMain
                 treeProfiles.ContextMenu = menuDept
 
             ' A company is the only type that enables Employees.
-            Case 0
+            Case ciIconTypeCompany
                 'Company menu
                 Me.mnuView1.Enabled = True
                 Me.mnuNew1.Enabled = True
@@ -555,7 +555,7 @@ Partial Public Class frmMain
                 treeProfiles.ContextMenu = menuCompany
 
             ' A person enables no New items and no Employees.
-            Case 3
+            Case ciIconTypePerson
                 'Person menu
                 Me.mnuView1.Enabled = True
                 Me.mnuDelete1.Enabled = True
@@ -591,7 +591,7 @@ Partial Public Class frmMain
         'Must have a company name, so use the text of the node itself.
         'Get the primary id.
         '---------------------------------------------------------------------
-        If oNode.ImageIndex = 0 Then
+        If oNode.ImageIndex = ciIconTypeCompany Then
             ' bSelItemCompany and lSelItemOID are the shared selection that the dialogs opened
             ' next read. For any image other than 0 or 3, both keep their previous values.
             bSelItemCompany = True
@@ -627,7 +627,7 @@ Partial Public Class frmMain
             End If
 
             'CONTACT NODE: If contact node (has already been saved), get the primary id.
-        ElseIf oNode.ImageIndex = 3 Then
+        ElseIf oNode.ImageIndex = ciIconTypePerson Then
             bSelItemCompany = False
             ' A person's id is taken from the trailing number in its tag, so the tag must end with
             ' the contact id.
@@ -654,7 +654,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -716,7 +716,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -779,7 +779,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -841,7 +841,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -887,7 +887,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)

@@ -604,10 +604,10 @@ Partial Public Class frmMain
 #End Region
 
   Private Sub lstSearch_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstSearch.ItemActivate
-    ' While process 16 is running, activating a result only asks it to stop. Details open only
+    ' While the search is running, activating a result only asks it to stop. Details open only
     ' once it is idle. mnuStop4 and mnuClear4 check the same id.
-    If IsProcessRunning(16) = True Then
-      SetProcessStop(16)
+    If IsProcessRunning(ciProcSearchList) = True Then
+      SetProcessStop(ciProcSearchList)
     Else
       SetAllCategoriesMode()
       Dim lvi As ListViewItem
@@ -619,7 +619,7 @@ Partial Public Class frmMain
   End Sub
 
   Private Sub mnuStop4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuStop4.Click
-    If IsProcessRunning(16) = True Then SetProcessStop(16)
+    If IsProcessRunning(ciProcSearchList) = True Then SetProcessStop(ciProcSearchList)
   End Sub
 
   Private Sub lstSearch_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lstSearch.ColumnClick
@@ -649,10 +649,10 @@ Partial Public Class frmMain
   End Sub
 
   Private Sub mnuClear4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuClear4.Click
-    ' A running process 16 is stopped first, so the list is not cleared while it may still be
+    ' A running search is stopped first, so the list is not cleared while it may still be
     ' filling it.
-    If IsProcessRunning(16) = True Then
-      SetProcessStop(16)
+    If IsProcessRunning(ciProcSearchList) = True Then
+      SetProcessStop(ciProcSearchList)
     Else
       lstSearch.Items.Clear()
       txtSearch.Text = ""

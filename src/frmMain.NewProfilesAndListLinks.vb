@@ -95,7 +95,7 @@ Partial Public Class frmMain
             frmpro.ShowDialog()
             frmpro.Dispose()
             frmpro = Nothing
-			Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+			clsSysAPI.SetForegroundWindow(lHWndCurrent)
 			clsSysAPI.SetActiveWindow(lHWndCurrent)
 
             ' When bSelItemDelete is set after the dialog, tnCompanyNew is left alone and the
@@ -220,7 +220,7 @@ Partial Public Class frmMain
             frmOwner.ShowDialog()
             frmOwner.Dispose()
             frmOwner = Nothing
-            Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+            clsSysAPI.SetForegroundWindow(lHWndCurrent)
             clsSysAPI.SetActiveWindow(lHWndCurrent)
 
             If Not bSelItemDelete Then
@@ -278,7 +278,7 @@ Partial Public Class frmMain
                 frmAppointCalls.ShowDialog()
                 frmAppointCalls.Dispose()
                 frmAppointCalls = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 ' The caption is rebuilt from a fresh row count after the dialog closes, e.g.
                 ' "Calls: 3".
@@ -300,7 +300,7 @@ Partial Public Class frmMain
                 frmAppointCalls.ShowDialog()
                 frmAppointCalls.Dispose()
                 frmAppointCalls = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuCalls2.Text = "Calls: " & AdoGetRowCount("SELECT * FROM TASK_CALLS WHERE TC_TASK_ID=" & lParentID)
             End If
@@ -339,7 +339,7 @@ Partial Public Class frmMain
                 frmAppoints.ShowDialog()
                 frmAppoints.Dispose()
                 frmAppoints = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuContacts2.Text = "Contacts: " & AdoGetRowCount("SELECT * FROM APPOINTS_CONTACTS WHERE AC_APPOINT_ID=" & lParentID)
             Else
@@ -356,7 +356,7 @@ Partial Public Class frmMain
                 frmAppoints.ShowDialog()
                 frmAppoints.Dispose()
                 frmAppoints = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuContacts2.Text = "Contacts: " & AdoGetRowCount("SELECT * FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lParentID)
             End If
@@ -393,7 +393,7 @@ Partial Public Class frmMain
                 frmAppointDocs.ShowDialog()
                 frmAppointDocs.Dispose()
                 frmAppointDocs = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuDocs2.Text = "Docs: " & AdoGetRowCount("SELECT * FROM APPOINT_DOCS WHERE AD_APPOINT_ID=" & lParentID)
             Else        'tasks
@@ -411,7 +411,7 @@ Partial Public Class frmMain
                 frmAppointDocs.ShowDialog()
                 frmAppointDocs.Dispose()
                 frmAppointDocs = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuDocs2.Text = "Docs: " & AdoGetRowCount("SELECT * FROM TASK_DOCS WHERE TD_TASK_ID=" & lParentID)
             End If
@@ -448,7 +448,7 @@ Partial Public Class frmMain
                 frmAppointNotes.ShowDialog()
                 frmAppointNotes.Dispose()
                 frmAppointNotes = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuNotes2.Text = "Notes: " & AdoGetRowCount("SELECT * FROM APPOINT_NOTES WHERE AN_APPOINT_ID=" & lParentID)
             Else
@@ -467,7 +467,7 @@ Partial Public Class frmMain
                 frmAppointNotes.ShowDialog()
                 frmAppointNotes.Dispose()
                 frmAppointNotes = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuNotes2.Text = "Notes: " & AdoGetRowCount("SELECT * FROM TASK_NOTES WHERE TN_TASK_ID=" & lParentID)
             End If

@@ -257,7 +257,6 @@ Partial Public Class frmMain
         'After putting up a FORM_NEW of type COMPANY, we should have a new company entry.
         'Posts oNode as current node.
 
-        Dim lTempID As Integer
         Dim CONTACT As InTheHand.PocketOutlook.Contact
 
         'Add new company
@@ -269,8 +268,6 @@ Partial Public Class frmMain
         CONTACT = Nothing
 
         Try
-            lTempID = oNode.ImageIndex
-            Dim tempString As String = oNode.Tag
             If oNode.ImageIndex = ciIconTypeCompany Then
                 ' The "<No Company>" node has no contact behind it, so it is never renamed.
                 If oNode.Tag <> "<No Company>" Then

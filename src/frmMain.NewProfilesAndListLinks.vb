@@ -177,10 +177,10 @@ Partial Public Class frmMain
             Else
                 Dim oItem As Contact = CType(pOLA.GetItemFromOid(lID, ItemType.Contact), Contact)
                 ' Categories are read before the company item is disposed.
-                Dim sCatOrig As Object = oItem.Categories
+                Dim sCatOrig As String = oItem.Categories
                 oItem.Dispose()
                 oItem = Nothing
-                SetCategoriesForContact(oCont, CStr(sCatOrig))
+                SetCategoriesForContact(oCont, sCatOrig)
             End If
 
             Dim sFirst As String = "Noname"

@@ -389,7 +389,7 @@ Partial Public Class frmMain
             If RequestProcessesStop() = True Then Exit Sub
 
             'Save the second filter date
-            g_sMyPickedDate2 = CDate(Me.m_picker22.Value)
+            g_sMyPickedDate2 = Me.m_picker22.Value
             ' Pickers 22 and 32 both write the same g_sMyPickedDate2, so the last end date picked
             ' applies to whichever list reloads next.
             dtLastChangedPickedDate = Now()
@@ -438,7 +438,7 @@ Partial Public Class frmMain
             If RequestProcessesStop() = True Then Exit Sub
 
             'Save the second filter date
-            g_sMyPickedDate2 = CDate(Me.m_picker32.Value)
+            g_sMyPickedDate2 = Me.m_picker32.Value
             dtLastChangedPickedDate = Now()
 
             'Check if date is less than other date

@@ -686,14 +686,14 @@ Partial Public Class frmMain
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
-      Dim frmVB As frmViewAnniversaries, hWin As IntPtr, lRes As Integer
+      Dim frmVA As frmViewAnniversaries, hWin As IntPtr, lRes As Integer
 
       hWin = GetActiveWindow()
 
-      frmVB = New frmViewAnniversaries()
-      frmVB.ShowDialog()
-      frmVB.Dispose()
-      frmVB = Nothing
+      frmVA = New frmViewAnniversaries()
+      frmVA.ShowDialog()
+      frmVA.Dispose()
+      frmVA = Nothing
 
       lRes = SetForegroundWindow(hWin)
       SetActiveWindow(hWin)

@@ -215,11 +215,11 @@ Partial Public Class frmMain
             ' Mark as New
             bSelItemNew = True
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-            Dim frmOwner As New frmProfile
+            Dim frmPro As New frmProfile
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
-            frmOwner.ShowDialog()
-            frmOwner.Dispose()
-            frmOwner = Nothing
+            frmPro.ShowDialog()
+            frmPro.Dispose()
+            frmPro = Nothing
             clsSysAPI.SetForegroundWindow(lHWndCurrent)
             clsSysAPI.SetActiveWindow(lHWndCurrent)
 
@@ -317,45 +317,45 @@ Partial Public Class frmMain
             If RequestProcessesStop() Then Exit Sub
             Dim lHWndCurrent As IntPtr = clsSysAPI.GetActiveWindow()
 
-            Dim frmAppoints As New frmViewContacts
-            frmAppoints.ResetInited()
+            Dim frmAppointContacts As New frmViewContacts
+            frmAppointContacts.ResetInited()
 
             Dim lParentID As Integer
             If iTabPane = 1 Then    'appointments
-                If lstList2.SelectedIndices.Count = 0 Then frmAppoints.Dispose() : Exit Sub 'None selected
+                If lstList2.SelectedIndices.Count = 0 Then frmAppointContacts.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList2))
                 lSavedOID = lParentID
                 ' APPOINTS_CONTACTS and TASKS_CONTACTS are spelled in the plural, unlike the
                 ' calls, docs and notes tables.
-                frmAppoints.sContactSQL = "SELECT * FROM APPOINTS_CONTACTS WHERE AC_APPOINT_ID=" & lParentID
-                frmAppoints.sContactTable = "APPOINTS_CONTACTS"
+                frmAppointContacts.sContactSQL = "SELECT * FROM APPOINTS_CONTACTS WHERE AC_APPOINT_ID=" & lParentID
+                frmAppointContacts.sContactTable = "APPOINTS_CONTACTS"
                 ' Here sContactFldID names the linked contact column and sContactFldPK the row
                 ' key. The calls, docs and notes views pass the row key as their FldID.
-                frmAppoints.sContactFldID = "AC_CONTACT_ID"
-                frmAppoints.sContactFldPK = "AC_ID"
-                frmAppoints.sContactFldNote = "AC_NOTE"
-                frmAppoints.sContactFldParent = "AC_APPOINT_ID"
-                frmAppoints.lContactValParent = lParentID
-                frmAppoints.ShowDialog()
-                frmAppoints.Dispose()
-                frmAppoints = Nothing
+                frmAppointContacts.sContactFldID = "AC_CONTACT_ID"
+                frmAppointContacts.sContactFldPK = "AC_ID"
+                frmAppointContacts.sContactFldNote = "AC_NOTE"
+                frmAppointContacts.sContactFldParent = "AC_APPOINT_ID"
+                frmAppointContacts.lContactValParent = lParentID
+                frmAppointContacts.ShowDialog()
+                frmAppointContacts.Dispose()
+                frmAppointContacts = Nothing
                 clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuContacts2.Text = "Contacts: " & AdoGetRowCount("SELECT * FROM APPOINTS_CONTACTS WHERE AC_APPOINT_ID=" & lParentID)
             Else
-                If lstList3.SelectedIndices.Count = 0 Then frmAppoints.Dispose() : Exit Sub 'None selected
+                If lstList3.SelectedIndices.Count = 0 Then frmAppointContacts.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList3))
                 lSavedOID = lParentID
-                frmAppoints.sContactSQL = "SELECT * FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lParentID
-                frmAppoints.sContactTable = "TASKS_CONTACTS"
-                frmAppoints.sContactFldID = "TC_CONTACT_ID"
-                frmAppoints.sContactFldPK = "TC_ID"
-                frmAppoints.sContactFldNote = "TC_NOTE"
-                frmAppoints.sContactFldParent = "TC_TASK_ID"
-                frmAppoints.lContactValParent = lParentID
-                frmAppoints.ShowDialog()
-                frmAppoints.Dispose()
-                frmAppoints = Nothing
+                frmAppointContacts.sContactSQL = "SELECT * FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lParentID
+                frmAppointContacts.sContactTable = "TASKS_CONTACTS"
+                frmAppointContacts.sContactFldID = "TC_CONTACT_ID"
+                frmAppointContacts.sContactFldPK = "TC_ID"
+                frmAppointContacts.sContactFldNote = "TC_NOTE"
+                frmAppointContacts.sContactFldParent = "TC_TASK_ID"
+                frmAppointContacts.lContactValParent = lParentID
+                frmAppointContacts.ShowDialog()
+                frmAppointContacts.Dispose()
+                frmAppointContacts = Nothing
                 clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuContacts2.Text = "Contacts: " & AdoGetRowCount("SELECT * FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lParentID)

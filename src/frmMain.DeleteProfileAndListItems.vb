@@ -12,7 +12,7 @@ Partial Public Class frmMain
         Dim Cos As InTheHand.PocketOutlook.OutlookItemCollection
         Dim sPar As String
         Dim sFilter As String
-        Dim msaMultEx() As String
+        Dim saFilterParts() As String
         Dim tn As TreeNode
         Dim rst As Recordset
 
@@ -154,11 +154,11 @@ Partial Public Class frmMain
                     ' sPar holds a double quote here, so for Tag Acme the filter is [CompanyName]
                     ' = "Acme" And [FileAs] <> "Acme". Contacts filed under the company name
                     ' itself are left out of the renaming.
-                    msaMultEx = New String(7) { _
+                    saFilterParts = New String(7) { _
                         "[CompanyName] = ", sPar, sSQL, sPar, _
                         " And [FileAs] <> ", sPar, sSQL, sPar _
                     }
-                    sFilter = String.Concat(msaMultEx)
+                    sFilter = String.Concat(saFilterParts)
                     Cos = pOLA.Contacts.Items.Restrict(sFilter)
                     ' Count down, because saving a new CompanyName can drop the contact out of the
                     ' restricted collection; going backwards keeps the indexes of contacts not yet

@@ -35,10 +35,10 @@ Public Class frmSplash
         ' Startup runs on the UI thread, so this lets the bar and text repaint between steps.
         Application.DoEvents()
     End Sub
-    Private Sub SetupLabel(ByRef lbl1 As clsLabel, ByRef lblOrig As Label, ByVal foreColor As Color)
-        Me.Controls.Add(lbl1)
+    Private Sub SetupLabel(ByRef lblNew As clsLabel, ByRef lblOrig As Label, ByVal foreColor As Color)
+        Me.Controls.Add(lblNew)
         lblOrig.Visible = False
-        With lbl1
+        With lblNew
             .Left = lblOrig.Left
             .Top = lblOrig.Top
             .Width = lblOrig.Width

@@ -1,5 +1,4 @@
 Imports System.ComponentModel
-Imports CustomDialog.Classes
 
 Imports InTheHand.PocketOutlook
 

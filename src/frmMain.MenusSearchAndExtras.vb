@@ -1,7 +1,5 @@
 #Region "Imports"
 
-Imports SolviRa.clsConstants
-Imports SolviRa.clsSorter
 Imports SolviRa.clsSysAPI
 
 Imports InTheHand.PocketOutlook

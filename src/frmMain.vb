@@ -1,5 +1,4 @@
 Imports InTheHand.Data.Adoce
-Imports InTheHand.Interop
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 

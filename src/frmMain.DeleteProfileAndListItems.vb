@@ -243,7 +243,7 @@ Partial Public Class frmMain
                     oAp = Nothing
                 End Try
                 '-----------------------------------------------------
-                PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+                PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
                 SetListViewSelection(lstList2, CStr(lOid))
 
             ElseIf iTabPane = 2 Then
@@ -265,7 +265,7 @@ Partial Public Class frmMain
                     ts = Nothing
                 End Try
                 '-----------------------------------------------------
-                PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
                 SetListViewSelection(lstList3, CStr(lOid))
             End If
 
@@ -302,7 +302,7 @@ Partial Public Class frmMain
                     oAp.Dispose() : oAp = Nothing
                     lR = clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
-                    PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+                    PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
                     SetListViewSelection(lstList2, CStr(lOid))
                 Catch ex As Exception
                     MsgBox("Error creating appointment: " & ex.Message)
@@ -320,7 +320,7 @@ Partial Public Class frmMain
                     ts.Dispose() : ts = Nothing
                     lR = clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
-                    PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                    PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
                     SetListViewSelection(lstList3, CStr(lOid))
                 Catch ex As Exception
                     MsgBox("Error creating task: " & ex.Message)
@@ -376,7 +376,7 @@ Partial Public Class frmMain
                     oAp = Nothing
                 End Try
                 '-------------------------------------
-                PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+                PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
 
             ElseIf iTabPane = 2 Then
                 'delete
@@ -402,7 +402,7 @@ Partial Public Class frmMain
                         'complete
                         ts.Complete = True
                         ts.Save()
-                        PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                        PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
                         SetListViewSelection(lstList3, CStr(lOid))
                         ' This leaves before the shared refresh at the end, so the list is
                         ' refreshed and the task reselected here.
@@ -439,7 +439,7 @@ Partial Public Class frmMain
                     ts = Nothing
                 End Try
                 '-------------------------------------
-                PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
             End If
 
         Catch ex As Exception

@@ -67,13 +67,13 @@ Partial Public Class frmMain
         If DateValue(Now) <> DateValue(dtLastChangedPickedDate) Then
             ' The rollover only happens if the user has not picked another day, meaning both
             ' stored dates still equal the recorded day.
-            If g_sMyPickedDate = g_sMyPickedDate2 Then
-                If g_sMyPickedDate = DateValue(dtLastChangedPickedDate) Then
+            If dtMyPickedDate = dtMyPickedDate2 Then
+                If dtMyPickedDate = DateValue(dtLastChangedPickedDate) Then
                     'Day has change, and user hasn't changed the picked day, update the day.
                     Select Case tabPane.SelectedIndex
                         Case 0
-                            g_sMyPickedDate = DateValue(Now)
-                            g_sMyPickedDate2 = g_sMyPickedDate
+                            dtMyPickedDate = DateValue(Now)
+                            dtMyPickedDate2 = dtMyPickedDate
                             ' Recording Now means later ticks on the same day find no change and
                             ' do nothing.
                             dtLastChangedPickedDate = Now

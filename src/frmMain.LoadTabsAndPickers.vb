@@ -157,8 +157,8 @@ Partial Public Class frmMain
             iTabHeight = tabPane.Height()
 
             'set up date picker control
-            g_sMyPickedDate = DateValue(Now)
-            g_sMyPickedDate2 = DateValue(Now)
+            dtMyPickedDate = DateValue(Now)
+            dtMyPickedDate2 = DateValue(Now)
             dtLastChangedPickedDate = Now
             InitDatePickers()
 
@@ -341,14 +341,14 @@ Partial Public Class frmMain
             Me.mnuRefresh1.Enabled = True
         ElseIf iTabPane = 1 Then
             'refresh appointments list
-            Call PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+            Call PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
             txtDetails2.Text = ""
 
             SetupLinksMenu()
             Call SetListViewSelection(lstList2, CStr(lSavedOID))
         ElseIf iTabPane = 2 Then
             'refresh tasks list
-            Call PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+            Call PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
             txtDetails3.Text = ""
 
             SetupLinksMenu()
@@ -396,12 +396,12 @@ Partial Public Class frmMain
                     ' pickers are synced to the shared dates. A changed date clears bShownPane so
                     ' the list is rebuilt below.
                     bMyAction = True
-                    If m_picker2.Value <> g_sMyPickedDate Then
-                        m_picker2.Value = g_sMyPickedDate
+                    If m_picker2.Value <> dtMyPickedDate Then
+                        m_picker2.Value = dtMyPickedDate
                         bShownPane(iTabPane) = False
                     End If
-                    If m_picker22.Value <> g_sMyPickedDate2 Then
-                        m_picker22.Value = g_sMyPickedDate2
+                    If m_picker22.Value <> dtMyPickedDate2 Then
+                        m_picker22.Value = dtMyPickedDate2
                         bShownPane(iTabPane) = False
                     End If
                     bMyAction = False
@@ -414,12 +414,12 @@ Partial Public Class frmMain
                     End If
 
                     bMyAction = True
-                    If m_picker3.Value <> g_sMyPickedDate Then
-                        m_picker3.Value = g_sMyPickedDate
+                    If m_picker3.Value <> dtMyPickedDate Then
+                        m_picker3.Value = dtMyPickedDate
                         bShownPane(iTabPane) = False
                     End If
-                    If m_picker32.Value <> g_sMyPickedDate2 Then
-                        m_picker32.Value = g_sMyPickedDate2
+                    If m_picker32.Value <> dtMyPickedDate2 Then
+                        m_picker32.Value = dtMyPickedDate2
                         bShownPane(iTabPane) = False
                     End If
                     bMyAction = False
@@ -547,18 +547,18 @@ Partial Public Class frmMain
                 Exit Sub
             End If
 
-            g_sMyPickedDate = m_picker2.Value
+            dtMyPickedDate = m_picker2.Value
             dtLastChangedPickedDate = Now
 
             ' When the start date passes the end date, the end picker is moved to the same day so
             ' the range is never inverted. For example, a start of the 12th with an end of the
             ' 10th makes both the 12th. This handler then returns without repopulating.
-            If g_sMyPickedDate > g_sMyPickedDate2 Then
-                m_picker22.Value = g_sMyPickedDate
+            If dtMyPickedDate > dtMyPickedDate2 Then
+                m_picker22.Value = dtMyPickedDate
                 Exit Sub
             End If
 
-            PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+            PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
             txtDetails2.Text = ""
             SetupLinksMenu()
             Call SetListViewSelection(lstList2, CStr(lSavedOID))
@@ -579,15 +579,15 @@ Partial Public Class frmMain
 
             ' The tasks picker writes the same shared start date as the appointments picker, so
             ' the other tab resyncs on its next switch.
-            g_sMyPickedDate = m_picker3.Value
+            dtMyPickedDate = m_picker3.Value
             dtLastChangedPickedDate = Now
 
-            If g_sMyPickedDate > g_sMyPickedDate2 Then
-                m_picker32.Value = g_sMyPickedDate
+            If dtMyPickedDate > dtMyPickedDate2 Then
+                m_picker32.Value = dtMyPickedDate
                 Exit Sub
             End If
 
-            PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+            PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
             txtDetails3.Text = ""
             SetupLinksMenu()
             Call SetListViewSelection(lstList3, CStr(lSavedOID))

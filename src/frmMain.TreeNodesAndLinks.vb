@@ -389,24 +389,24 @@ Partial Public Class frmMain
             If RequestProcessesStop() = True Then Exit Sub
 
             'Save the second filter date
-            g_sMyPickedDate2 = Me.m_picker22.Value
-            ' Pickers 22 and 32 both write the same g_sMyPickedDate2, so the last end date picked
+            dtMyPickedDate2 = Me.m_picker22.Value
+            ' Pickers 22 and 32 both write the same dtMyPickedDate2, so the last end date picked
             ' applies to whichever list reloads next.
             dtLastChangedPickedDate = Now()
 
             'Check if date is less than other date
             'If so, change other date - and then it'll auto set itself.
-            If g_sMyPickedDate > g_sMyPickedDate2 Then
+            If dtMyPickedDate > dtMyPickedDate2 Then
                 ' When the start date is later than the new end date, the start picker is moved to
                 ' the end date. For example, a start of the 10th with a picked end of the 5th
                 ' gives the 5th to the 5th. No list is reloaded on this path.
-                m_picker2.Value = g_sMyPickedDate2
+                m_picker2.Value = dtMyPickedDate2
 
                 'Else, both dates are ok.  Re-get both lists.
             Else
                 ' Both dates and both From/To checkbox states go to the list load, so the range
                 ' follows those checkboxes.
-                PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+                PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
 
                 'Clear the details box and setup links
                 txtDetails2.Text = ""
@@ -438,19 +438,19 @@ Partial Public Class frmMain
             If RequestProcessesStop() = True Then Exit Sub
 
             'Save the second filter date
-            g_sMyPickedDate2 = Me.m_picker32.Value
+            dtMyPickedDate2 = Me.m_picker32.Value
             dtLastChangedPickedDate = Now()
 
             'Check if date is less than other date
             'If so, change other date - and then it'll auto set itself.
-            If g_sMyPickedDate > g_sMyPickedDate2 Then
+            If dtMyPickedDate > dtMyPickedDate2 Then
                 ' Same rule as picker 22, applied to the task list's start picker.
-                m_picker3.Value = g_sMyPickedDate2
+                m_picker3.Value = dtMyPickedDate2
 
                 'Else, both dates are ok.  Re-get both lists.
             Else
                 ' Same as the appointment list, using the task filter and checkboxes.
-                PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
 
                 'Clear the details box and setup links
                 txtDetails3.Text = ""

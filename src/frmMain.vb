@@ -161,8 +161,8 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Date fields that have not been assigned hold Date.MinValue.
     ''' </summary>
-    Private g_sMyPickedDate As Date
-    Private g_sMyPickedDate2 As Date
+    Private dtMyPickedDate As Date
+    Private dtMyPickedDate2 As Date
     ''' <summary>
     ''' Field initializers run when the form is constructed, after MyBase.New and before
     ''' InitializeComponent. So this holds the creation time of the form, not the time a date is

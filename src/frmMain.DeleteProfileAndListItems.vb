@@ -215,7 +215,6 @@ Partial Public Class frmMain
         Dim H As IntPtr
 
         Dim oAp As InTheHand.PocketOutlook.Appointment
-        Dim lR As Integer
         Dim ts As InTheHand.PocketOutlook.Task
 
         Try
@@ -234,7 +233,7 @@ Partial Public Class frmMain
                 Try
                     oAp = pOLA.GetItemFromOid(lOid, InTheHand.PocketOutlook.ItemType.Appointment)
                     oAp.Display()
-                    lR = clsSysAPI.SetForegroundWindow(H)
+                    clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
                 Catch ex As Exception
                     MsgBox("Error finding appointment " & lOid & ": " & ex.Message)
@@ -256,7 +255,7 @@ Partial Public Class frmMain
                 Try
                     ts = pOLA.GetItemFromOid(lOid, InTheHand.PocketOutlook.ItemType.Task)
                     ts.Display()
-                    lR = clsSysAPI.SetForegroundWindow(H)
+                    clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
                 Catch ex As Exception
                     MsgBox("Error finding task " & lOid & ": " & ex.Message)
@@ -280,7 +279,6 @@ Partial Public Class frmMain
         Dim H As IntPtr
 
         Dim oAp As InTheHand.PocketOutlook.Appointment
-        Dim lR As Integer
         Dim ts As InTheHand.PocketOutlook.Task
 
         Try
@@ -300,7 +298,7 @@ Partial Public Class frmMain
                     ' Disposed here so the item is released before the list is rebuilt. Finally
                     ' then finds Nothing.
                     oAp.Dispose() : oAp = Nothing
-                    lR = clsSysAPI.SetForegroundWindow(H)
+                    clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
                     PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
                     SetListViewSelection(lstList2, CStr(lOid))
@@ -318,7 +316,7 @@ Partial Public Class frmMain
                     ts.Display()
                     lOid = ts.Oid
                     ts.Dispose() : ts = Nothing
-                    lR = clsSysAPI.SetForegroundWindow(H)
+                    clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
                     PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
                     SetListViewSelection(lstList3, CStr(lOid))

@@ -12,7 +12,6 @@ Partial Public Class frmMain
         Try
             Dim fForm As frmProfile
             Dim lHWnd As IntPtr
-            Dim lRet As Integer
             Dim oContact As Contact
 
             If RequestProcessesStop = True Then
@@ -85,7 +84,7 @@ Partial Public Class frmMain
             fForm.Dispose()
             fForm = Nothing
 
-            lRet = clsSysAPI.SetForegroundWindow(lHWnd)
+            clsSysAPI.SetForegroundWindow(lHWnd)
             clsSysAPI.SetActiveWindow(lHWnd)
 
             'update node if contact still there...

@@ -16,7 +16,6 @@ Partial Public Class frmMain
   Private Sub btnViewCalls1_Click()
     Dim frm As frmViewCalls
     Dim hWin As IntPtr
-    Dim lRes As Integer
     Try
       ' When RequestProcessesStop returns True, nothing opens.
       If RequestProcessesStop() = True Then Exit Sub
@@ -57,9 +56,8 @@ Partial Public Class frmMain
       frm.Dispose()
       frm = Nothing
 
-      ' Restores the saved window after the dialog. SetForegroundWindow's result is kept in lRes
-      ' and not checked.
-      lRes = SetForegroundWindow(hWin)
+      ' Restores the saved window after the dialog. SetForegroundWindow's result is not checked.
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -72,7 +70,6 @@ Partial Public Class frmMain
   Private Sub btnViewDocs1_Click()
     Dim frmVD As frmViewDocs
     Dim hWin As IntPtr
-    Dim lRes As Integer
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
@@ -102,7 +99,7 @@ Partial Public Class frmMain
       frmVD.Dispose()
       frmVD = Nothing
 
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -118,7 +115,7 @@ Partial Public Class frmMain
 
     Try
       Dim frmProf As frmProfile
-      Dim hWin As IntPtr, lRes As Integer
+      Dim hWin As IntPtr
       Try
         If RequestProcessesStop() = True Then Exit Sub
 
@@ -143,7 +140,7 @@ Partial Public Class frmMain
         frmProf.ShowDialog()
         frmProf.Dispose()
         frmProf = Nothing
-        lRes = SetForegroundWindow(hWin)
+        SetForegroundWindow(hWin)
         SetActiveWindow(hWin)
 
         FocusTreeAsNeeded()
@@ -502,7 +499,7 @@ Partial Public Class frmMain
   ''' Runs no RequestProcessesStop check and has no error handler of its own.
   ''' </summary>
   Private Sub btnEditGroups_Click()
-    Dim hWin As IntPtr, lRes As Integer
+    Dim hWin As IntPtr
     Dim frmEG As frmEditGroups
 
     hWin = GetActiveWindow()
@@ -512,7 +509,7 @@ Partial Public Class frmMain
     frmEG.Dispose()
     frmEG = Nothing
 
-    lRes = SetForegroundWindow(hWin)
+    SetForegroundWindow(hWin)
     SetActiveWindow(hWin)
 
     ' The selected node is re-expanded after the groups dialog so group changes can appear.
@@ -628,7 +625,7 @@ Partial Public Class frmMain
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
-      Dim frm As frmViewFiles, hWin As IntPtr, lRes As Integer
+      Dim frm As frmViewFiles, hWin As IntPtr
 
       hWin = GetActiveWindow()
 
@@ -636,7 +633,7 @@ Partial Public Class frmMain
       frm.ShowDialog()
       frm.Dispose()
       frm = Nothing
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -661,7 +658,7 @@ Partial Public Class frmMain
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
-      Dim frmVB As frmViewBirthday, hWin As IntPtr, lRes As Integer
+      Dim frmVB As frmViewBirthday, hWin As IntPtr
 
       hWin = GetActiveWindow()
 
@@ -670,7 +667,7 @@ Partial Public Class frmMain
       frmVB.Dispose()
       frmVB = Nothing
 
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -684,7 +681,7 @@ Partial Public Class frmMain
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
-      Dim frmVA As frmViewAnniversaries, hWin As IntPtr, lRes As Integer
+      Dim frmVA As frmViewAnniversaries, hWin As IntPtr
 
       hWin = GetActiveWindow()
 
@@ -693,7 +690,7 @@ Partial Public Class frmMain
       frmVA.Dispose()
       frmVA = Nothing
 
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -707,7 +704,7 @@ Partial Public Class frmMain
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
-      Dim frmDFC As frmDateFinCalc, hWin As IntPtr, lRes As Integer
+      Dim frmDFC As frmDateFinCalc, hWin As IntPtr
 
       hWin = GetActiveWindow()
 
@@ -716,7 +713,7 @@ Partial Public Class frmMain
       frmDFC.Dispose()
       frmDFC = Nothing
 
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()

@@ -640,7 +640,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewAppoints
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -685,8 +684,7 @@ Partial Public Class frmMain
             ' The dialog is disposed only after ShowDialog returns.
             frmDialog.Dispose()
             frmDialog = Nothing
-            ' The result of SetForegroundWindow is stored but not checked.
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
             FocusTreeAsNeeded()
 
@@ -702,7 +700,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewTasks
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -749,7 +746,7 @@ Partial Public Class frmMain
             End With
             frmDialog.Dispose()
             frmDialog = Nothing
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
             FocusTreeAsNeeded()
 
@@ -765,7 +762,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewContacts
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -811,7 +807,7 @@ Partial Public Class frmMain
             End With
             frmDialog.Dispose()
             frmDialog = Nothing
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
             FocusTreeAsNeeded()
 
@@ -827,7 +823,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewEmployees
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -857,7 +852,7 @@ Partial Public Class frmMain
             End With
             frmDialog.Dispose()
             frmDialog = Nothing
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
 
 
@@ -873,7 +868,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewNotes
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -923,7 +917,7 @@ Partial Public Class frmMain
             End With
             frmDialog.Dispose()
             frmDialog = Nothing
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
             FocusTreeAsNeeded()
 

@@ -1,7 +1,5 @@
 #Region "Imports"
 
-Imports SolviRa.clsConstants
-Imports SolviRa.clsSorter
 Imports SolviRa.clsSysAPI
 
 Imports InTheHand.PocketOutlook
@@ -18,7 +16,6 @@ Partial Public Class frmMain
   Private Sub btnViewCalls1_Click()
     Dim frm As frmViewCalls
     Dim hWin As IntPtr
-    Dim lRes As Integer
     Try
       ' When RequestProcessesStop returns True, nothing opens.
       If RequestProcessesStop() = True Then Exit Sub
@@ -26,7 +23,7 @@ Partial Public Class frmMain
       If treeProfiles.SelectedNode Is Nothing = True Then Exit Sub
 
       ' Nothing opens for a company node tagged "<No Company>".
-      If treeProfiles.SelectedNode.ImageIndex = 0 And _
+      If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And _
          treeProfiles.SelectedNode.Tag = "<No Company>" = True Then Exit Sub
 
       ' Must run before lSelItemOID is read below. The query and the parent value both come from
@@ -59,9 +56,8 @@ Partial Public Class frmMain
       frm.Dispose()
       frm = Nothing
 
-      ' Restores the saved window after the dialog. SetForegroundWindow's result is kept in lRes
-      ' and not checked.
-      lRes = SetForegroundWindow(hWin)
+      ' Restores the saved window after the dialog. SetForegroundWindow's result is not checked.
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -74,13 +70,12 @@ Partial Public Class frmMain
   Private Sub btnViewDocs1_Click()
     Dim frmVD As frmViewDocs
     Dim hWin As IntPtr
-    Dim lRes As Integer
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
       If treeProfiles.SelectedNode Is Nothing = True Then Exit Sub
 
-      If treeProfiles.SelectedNode.ImageIndex = 0 And _
+      If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And _
          treeProfiles.SelectedNode.Tag = "<No Company>" = True Then Exit Sub
 
       SetSelNodeID(treeProfiles.SelectedNode)
@@ -104,7 +99,7 @@ Partial Public Class frmMain
       frmVD.Dispose()
       frmVD = Nothing
 
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -120,13 +115,13 @@ Partial Public Class frmMain
 
     Try
       Dim frmProf As frmProfile
-      Dim hWin As IntPtr, lRes As Integer
+      Dim hWin As IntPtr
       Try
         If RequestProcessesStop() = True Then Exit Sub
 
         If treeProfiles.SelectedNode Is Nothing = True Then Exit Sub
 
-        If treeProfiles.SelectedNode.ImageIndex = 0 And _
+        If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And _
            treeProfiles.SelectedNode.Tag = "<No Company>" = True Then Exit Sub
 
         SetSelNodeID(treeProfiles.SelectedNode)
@@ -145,7 +140,7 @@ Partial Public Class frmMain
         frmProf.ShowDialog()
         frmProf.Dispose()
         frmProf = Nothing
-        lRes = SetForegroundWindow(hWin)
+        SetForegroundWindow(hWin)
         SetActiveWindow(hWin)
 
         FocusTreeAsNeeded()
@@ -504,7 +499,7 @@ Partial Public Class frmMain
   ''' Runs no RequestProcessesStop check and has no error handler of its own.
   ''' </summary>
   Private Sub btnEditGroups_Click()
-    Dim hWin As IntPtr, lRes As Integer
+    Dim hWin As IntPtr
     Dim frmEG As frmEditGroups
 
     hWin = GetActiveWindow()
@@ -514,7 +509,7 @@ Partial Public Class frmMain
     frmEG.Dispose()
     frmEG = Nothing
 
-    lRes = SetForegroundWindow(hWin)
+    SetForegroundWindow(hWin)
     SetActiveWindow(hWin)
 
     ' The selected node is re-expanded after the groups dialog so group changes can appear.
@@ -604,10 +599,10 @@ Partial Public Class frmMain
 #End Region
 
   Private Sub lstSearch_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstSearch.ItemActivate
-    ' While process 16 is running, activating a result only asks it to stop. Details open only
+    ' While the search is running, activating a result only asks it to stop. Details open only
     ' once it is idle. mnuStop4 and mnuClear4 check the same id.
-    If IsProcessRunning(16) = True Then
-      SetProcessStop(16)
+    If IsProcessRunning(ciProcSearchList) = True Then
+      SetProcessStop(ciProcSearchList)
     Else
       SetAllCategoriesMode()
       Dim lvi As ListViewItem
@@ -619,7 +614,7 @@ Partial Public Class frmMain
   End Sub
 
   Private Sub mnuStop4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuStop4.Click
-    If IsProcessRunning(16) = True Then SetProcessStop(16)
+    If IsProcessRunning(ciProcSearchList) = True Then SetProcessStop(ciProcSearchList)
   End Sub
 
   Private Sub lstSearch_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lstSearch.ColumnClick
@@ -630,7 +625,7 @@ Partial Public Class frmMain
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
-      Dim frm As frmViewFiles, hWin As IntPtr, lRes As Integer
+      Dim frm As frmViewFiles, hWin As IntPtr
 
       hWin = GetActiveWindow()
 
@@ -638,7 +633,7 @@ Partial Public Class frmMain
       frm.ShowDialog()
       frm.Dispose()
       frm = Nothing
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -649,10 +644,10 @@ Partial Public Class frmMain
   End Sub
 
   Private Sub mnuClear4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuClear4.Click
-    ' A running process 16 is stopped first, so the list is not cleared while it may still be
+    ' A running search is stopped first, so the list is not cleared while it may still be
     ' filling it.
-    If IsProcessRunning(16) = True Then
-      SetProcessStop(16)
+    If IsProcessRunning(ciProcSearchList) = True Then
+      SetProcessStop(ciProcSearchList)
     Else
       lstSearch.Items.Clear()
       txtSearch.Text = ""
@@ -663,7 +658,7 @@ Partial Public Class frmMain
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
-      Dim frmVB As frmViewBirthday, hWin As IntPtr, lRes As Integer
+      Dim frmVB As frmViewBirthday, hWin As IntPtr
 
       hWin = GetActiveWindow()
 
@@ -672,7 +667,7 @@ Partial Public Class frmMain
       frmVB.Dispose()
       frmVB = Nothing
 
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -686,16 +681,16 @@ Partial Public Class frmMain
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
-      Dim frmVB As frmViewAnniversaries, hWin As IntPtr, lRes As Integer
+      Dim frmVA As frmViewAnniversaries, hWin As IntPtr
 
       hWin = GetActiveWindow()
 
-      frmVB = New frmViewAnniversaries()
-      frmVB.ShowDialog()
-      frmVB.Dispose()
-      frmVB = Nothing
+      frmVA = New frmViewAnniversaries()
+      frmVA.ShowDialog()
+      frmVA.Dispose()
+      frmVA = Nothing
 
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()
@@ -709,7 +704,7 @@ Partial Public Class frmMain
     Try
       If RequestProcessesStop() = True Then Exit Sub
 
-      Dim frmDFC As frmDateFinCalc, hWin As IntPtr, lRes As Integer
+      Dim frmDFC As frmDateFinCalc, hWin As IntPtr
 
       hWin = GetActiveWindow()
 
@@ -718,7 +713,7 @@ Partial Public Class frmMain
       frmDFC.Dispose()
       frmDFC = Nothing
 
-      lRes = SetForegroundWindow(hWin)
+      SetForegroundWindow(hWin)
       SetActiveWindow(hWin)
 
       FocusTreeAsNeeded()

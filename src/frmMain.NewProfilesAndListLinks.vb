@@ -95,7 +95,7 @@ Partial Public Class frmMain
             frmpro.ShowDialog()
             frmpro.Dispose()
             frmpro = Nothing
-			Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+			clsSysAPI.SetForegroundWindow(lHWndCurrent)
 			clsSysAPI.SetActiveWindow(lHWndCurrent)
 
             ' When bSelItemDelete is set after the dialog, tnCompanyNew is left alone and the
@@ -177,10 +177,10 @@ Partial Public Class frmMain
             Else
                 Dim oItem As Contact = CType(pOLA.GetItemFromOid(lID, ItemType.Contact), Contact)
                 ' Categories are read before the company item is disposed.
-                Dim sCatOrig As Object = oItem.Categories
+                Dim sCatOrig As String = oItem.Categories
                 oItem.Dispose()
                 oItem = Nothing
-                SetCategoriesForContact(oCont, CStr(sCatOrig))
+                SetCategoriesForContact(oCont, sCatOrig)
             End If
 
             Dim sFirst As String = "Noname"
@@ -215,12 +215,12 @@ Partial Public Class frmMain
             ' Mark as New
             bSelItemNew = True
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-            Dim frmOwner As New frmProfile
+            Dim frmPro As New frmProfile
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
-            frmOwner.ShowDialog()
-            frmOwner.Dispose()
-            frmOwner = Nothing
-            Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+            frmPro.ShowDialog()
+            frmPro.Dispose()
+            frmPro = Nothing
+            clsSysAPI.SetForegroundWindow(lHWndCurrent)
             clsSysAPI.SetActiveWindow(lHWndCurrent)
 
             If Not bSelItemDelete Then
@@ -278,7 +278,7 @@ Partial Public Class frmMain
                 frmAppointCalls.ShowDialog()
                 frmAppointCalls.Dispose()
                 frmAppointCalls = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 ' The caption is rebuilt from a fresh row count after the dialog closes, e.g.
                 ' "Calls: 3".
@@ -300,7 +300,7 @@ Partial Public Class frmMain
                 frmAppointCalls.ShowDialog()
                 frmAppointCalls.Dispose()
                 frmAppointCalls = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuCalls2.Text = "Calls: " & AdoGetRowCount("SELECT * FROM TASK_CALLS WHERE TC_TASK_ID=" & lParentID)
             End If
@@ -317,46 +317,46 @@ Partial Public Class frmMain
             If RequestProcessesStop() Then Exit Sub
             Dim lHWndCurrent As IntPtr = clsSysAPI.GetActiveWindow()
 
-            Dim frmAppoints As New frmViewContacts
-            frmAppoints.ResetInited()
+            Dim frmAppointContacts As New frmViewContacts
+            frmAppointContacts.ResetInited()
 
             Dim lParentID As Integer
             If iTabPane = 1 Then    'appointments
-                If lstList2.SelectedIndices.Count = 0 Then frmAppoints.Dispose() : Exit Sub 'None selected
+                If lstList2.SelectedIndices.Count = 0 Then frmAppointContacts.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList2))
                 lSavedOID = lParentID
                 ' APPOINTS_CONTACTS and TASKS_CONTACTS are spelled in the plural, unlike the
                 ' calls, docs and notes tables.
-                frmAppoints.sContactSQL = "SELECT * FROM APPOINTS_CONTACTS WHERE AC_APPOINT_ID=" & lParentID
-                frmAppoints.sContactTable = "APPOINTS_CONTACTS"
+                frmAppointContacts.sContactSQL = "SELECT * FROM APPOINTS_CONTACTS WHERE AC_APPOINT_ID=" & lParentID
+                frmAppointContacts.sContactTable = "APPOINTS_CONTACTS"
                 ' Here sContactFldID names the linked contact column and sContactFldPK the row
                 ' key. The calls, docs and notes views pass the row key as their FldID.
-                frmAppoints.sContactFldID = "AC_CONTACT_ID"
-                frmAppoints.sContactFldPK = "AC_ID"
-                frmAppoints.sContactFldNote = "AC_NOTE"
-                frmAppoints.sContactFldParent = "AC_APPOINT_ID"
-                frmAppoints.lContactValParent = lParentID
-                frmAppoints.ShowDialog()
-                frmAppoints.Dispose()
-                frmAppoints = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                frmAppointContacts.sContactFldID = "AC_CONTACT_ID"
+                frmAppointContacts.sContactFldPK = "AC_ID"
+                frmAppointContacts.sContactFldNote = "AC_NOTE"
+                frmAppointContacts.sContactFldParent = "AC_APPOINT_ID"
+                frmAppointContacts.lContactValParent = lParentID
+                frmAppointContacts.ShowDialog()
+                frmAppointContacts.Dispose()
+                frmAppointContacts = Nothing
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuContacts2.Text = "Contacts: " & AdoGetRowCount("SELECT * FROM APPOINTS_CONTACTS WHERE AC_APPOINT_ID=" & lParentID)
             Else
-                If lstList3.SelectedIndices.Count = 0 Then frmAppoints.Dispose() : Exit Sub 'None selected
+                If lstList3.SelectedIndices.Count = 0 Then frmAppointContacts.Dispose() : Exit Sub 'None selected
                 lParentID = CInt(GetSelectedLVIKey(lstList3))
                 lSavedOID = lParentID
-                frmAppoints.sContactSQL = "SELECT * FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lParentID
-                frmAppoints.sContactTable = "TASKS_CONTACTS"
-                frmAppoints.sContactFldID = "TC_CONTACT_ID"
-                frmAppoints.sContactFldPK = "TC_ID"
-                frmAppoints.sContactFldNote = "TC_NOTE"
-                frmAppoints.sContactFldParent = "TC_TASK_ID"
-                frmAppoints.lContactValParent = lParentID
-                frmAppoints.ShowDialog()
-                frmAppoints.Dispose()
-                frmAppoints = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                frmAppointContacts.sContactSQL = "SELECT * FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lParentID
+                frmAppointContacts.sContactTable = "TASKS_CONTACTS"
+                frmAppointContacts.sContactFldID = "TC_CONTACT_ID"
+                frmAppointContacts.sContactFldPK = "TC_ID"
+                frmAppointContacts.sContactFldNote = "TC_NOTE"
+                frmAppointContacts.sContactFldParent = "TC_TASK_ID"
+                frmAppointContacts.lContactValParent = lParentID
+                frmAppointContacts.ShowDialog()
+                frmAppointContacts.Dispose()
+                frmAppointContacts = Nothing
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuContacts2.Text = "Contacts: " & AdoGetRowCount("SELECT * FROM TASKS_CONTACTS WHERE TC_TASK_ID=" & lParentID)
             End If
@@ -393,7 +393,7 @@ Partial Public Class frmMain
                 frmAppointDocs.ShowDialog()
                 frmAppointDocs.Dispose()
                 frmAppointDocs = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuDocs2.Text = "Docs: " & AdoGetRowCount("SELECT * FROM APPOINT_DOCS WHERE AD_APPOINT_ID=" & lParentID)
             Else        'tasks
@@ -411,7 +411,7 @@ Partial Public Class frmMain
                 frmAppointDocs.ShowDialog()
                 frmAppointDocs.Dispose()
                 frmAppointDocs = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuDocs2.Text = "Docs: " & AdoGetRowCount("SELECT * FROM TASK_DOCS WHERE TD_TASK_ID=" & lParentID)
             End If
@@ -448,7 +448,7 @@ Partial Public Class frmMain
                 frmAppointNotes.ShowDialog()
                 frmAppointNotes.Dispose()
                 frmAppointNotes = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuNotes2.Text = "Notes: " & AdoGetRowCount("SELECT * FROM APPOINT_NOTES WHERE AN_APPOINT_ID=" & lParentID)
             Else
@@ -467,7 +467,7 @@ Partial Public Class frmMain
                 frmAppointNotes.ShowDialog()
                 frmAppointNotes.Dispose()
                 frmAppointNotes = Nothing
-                Dim lHWnd As Integer = clsSysAPI.SetForegroundWindow(lHWndCurrent)
+                clsSysAPI.SetForegroundWindow(lHWndCurrent)
                 clsSysAPI.SetActiveWindow(lHWndCurrent)
                 mnuNotes2.Text = "Notes: " & AdoGetRowCount("SELECT * FROM TASK_NOTES WHERE TN_TASK_ID=" & lParentID)
             End If

@@ -12,7 +12,7 @@ Partial Public Class frmMain
         Dim Cos As InTheHand.PocketOutlook.OutlookItemCollection
         Dim sPar As String
         Dim sFilter As String
-        Dim msaMultEx() As String
+        Dim saFilterParts() As String
         Dim tn As TreeNode
         Dim rst As Recordset
 
@@ -21,9 +21,9 @@ Partial Public Class frmMain
 
             '------------------------------------------------------------------------------
             If treeProfiles.SelectedNode Is Nothing Then Exit Sub
-            If treeProfiles.SelectedNode.ImageIndex = 0 Then
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany Then
                 bSelItemCompany = True
-            ElseIf treeProfiles.SelectedNode.ImageIndex = 3 Then
+            ElseIf treeProfiles.SelectedNode.ImageIndex = ciIconTypePerson Then
                 bSelItemCompany = False
             Else
                 ShowError("Please select a company or person!")
@@ -154,11 +154,11 @@ Partial Public Class frmMain
                     ' sPar holds a double quote here, so for Tag Acme the filter is [CompanyName]
                     ' = "Acme" And [FileAs] <> "Acme". Contacts filed under the company name
                     ' itself are left out of the renaming.
-                    msaMultEx = New String(7) { _
+                    saFilterParts = New String(7) { _
                         "[CompanyName] = ", sPar, sSQL, sPar, _
                         " And [FileAs] <> ", sPar, sSQL, sPar _
                     }
-                    sFilter = String.Concat(msaMultEx)
+                    sFilter = String.Concat(saFilterParts)
                     Cos = pOLA.Contacts.Items.Restrict(sFilter)
                     ' Count down, because saving a new CompanyName can drop the contact out of the
                     ' restricted collection; going backwards keeps the indexes of contacts not yet
@@ -215,7 +215,6 @@ Partial Public Class frmMain
         Dim H As IntPtr
 
         Dim oAp As InTheHand.PocketOutlook.Appointment
-        Dim lR As Integer
         Dim ts As InTheHand.PocketOutlook.Task
 
         Try
@@ -234,7 +233,7 @@ Partial Public Class frmMain
                 Try
                     oAp = pOLA.GetItemFromOid(lOid, InTheHand.PocketOutlook.ItemType.Appointment)
                     oAp.Display()
-                    lR = clsSysAPI.SetForegroundWindow(H)
+                    clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
                 Catch ex As Exception
                     MsgBox("Error finding appointment " & lOid & ": " & ex.Message)
@@ -243,7 +242,7 @@ Partial Public Class frmMain
                     oAp = Nothing
                 End Try
                 '-----------------------------------------------------
-                PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+                PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
                 SetListViewSelection(lstList2, CStr(lOid))
 
             ElseIf iTabPane = 2 Then
@@ -256,7 +255,7 @@ Partial Public Class frmMain
                 Try
                     ts = pOLA.GetItemFromOid(lOid, InTheHand.PocketOutlook.ItemType.Task)
                     ts.Display()
-                    lR = clsSysAPI.SetForegroundWindow(H)
+                    clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
                 Catch ex As Exception
                     MsgBox("Error finding task " & lOid & ": " & ex.Message)
@@ -265,7 +264,7 @@ Partial Public Class frmMain
                     ts = Nothing
                 End Try
                 '-----------------------------------------------------
-                PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
                 SetListViewSelection(lstList3, CStr(lOid))
             End If
 
@@ -280,7 +279,6 @@ Partial Public Class frmMain
         Dim H As IntPtr
 
         Dim oAp As InTheHand.PocketOutlook.Appointment
-        Dim lR As Integer
         Dim ts As InTheHand.PocketOutlook.Task
 
         Try
@@ -300,9 +298,9 @@ Partial Public Class frmMain
                     ' Disposed here so the item is released before the list is rebuilt. Finally
                     ' then finds Nothing.
                     oAp.Dispose() : oAp = Nothing
-                    lR = clsSysAPI.SetForegroundWindow(H)
+                    clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
-                    PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+                    PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
                     SetListViewSelection(lstList2, CStr(lOid))
                 Catch ex As Exception
                     MsgBox("Error creating appointment: " & ex.Message)
@@ -318,9 +316,9 @@ Partial Public Class frmMain
                     ts.Display()
                     lOid = ts.Oid
                     ts.Dispose() : ts = Nothing
-                    lR = clsSysAPI.SetForegroundWindow(H)
+                    clsSysAPI.SetForegroundWindow(H)
                     clsSysAPI.SetActiveWindow(H)
-                    PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                    PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
                     SetListViewSelection(lstList3, CStr(lOid))
                 Catch ex As Exception
                     MsgBox("Error creating task: " & ex.Message)
@@ -376,7 +374,7 @@ Partial Public Class frmMain
                     oAp = Nothing
                 End Try
                 '-------------------------------------
-                PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+                PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
 
             ElseIf iTabPane = 2 Then
                 'delete
@@ -402,7 +400,7 @@ Partial Public Class frmMain
                         'complete
                         ts.Complete = True
                         ts.Save()
-                        PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                        PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
                         SetListViewSelection(lstList3, CStr(lOid))
                         ' This leaves before the shared refresh at the end, so the list is
                         ' refreshed and the task reselected here.
@@ -439,7 +437,7 @@ Partial Public Class frmMain
                     ts = Nothing
                 End Try
                 '-------------------------------------
-                PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
             End If
 
         Catch ex As Exception

@@ -119,7 +119,7 @@ Partial Public Class frmMain
             '   Department
             '   Groups
             'Note: don't expand a person and not a blank node.
-            If e.Node.Nodes.Count = 0 And e.Node.ImageIndex <> 3 Then
+            If e.Node.Nodes.Count = 0 And e.Node.ImageIndex <> ciIconTypePerson Then
                 ' Only a node with no loaded children is expanded, so a filled node is not
                 ' reloaded. Selections that are not made by mouse exit early, which means setting
                 ' SelectedNode in code never triggers an expansion.
@@ -131,7 +131,7 @@ Partial Public Class frmMain
 
             'Display selection (if we have an actual selection)
             'Note: node image index of 3 = new, 0 = old.
-            If e.Node.ImageIndex = 3 Or (e.Node.ImageIndex = 0 And e.Node.Nodes.Count = 0) Then
+            If e.Node.ImageIndex = ciIconTypePerson Or (e.Node.ImageIndex = ciIconTypeCompany And e.Node.Nodes.Count = 0) Then
 
                 'Let the tree process its tasks before clicking the show event.
                 Application.DoEvents()
@@ -216,12 +216,12 @@ Partial Public Class frmMain
         'Expand node if it is a company or category or a group or department.
         'REFERENCE: 2=dept, 24=groups, 25=category, 0 = company.
 
-        If oNode.ImageIndex = 0 Then
+        If oNode.ImageIndex = ciIconTypeCompany Then
             treeProfiles.BeginUpdate()
             ProfilesTreeExpandCompany(oNode, txtProfileFilter.Text)
             oNode.Expand()
             treeProfiles.EndUpdate()
-        ElseIf oNode.ImageIndex = 25 Then
+        ElseIf oNode.ImageIndex = ciIconTypeCategory Then
             treeProfiles.BeginUpdate()
             ' This is set before the expand call, so it already holds this category's tag while
             ' the category loads.
@@ -229,19 +229,19 @@ Partial Public Class frmMain
             ProfilesTreeExpandCategory(oNode, txtProfileFilter.Text)
             oNode.Expand()
             treeProfiles.EndUpdate()
-        ElseIf oNode.ImageIndex = 24 Then
+        ElseIf oNode.ImageIndex = ciIconTypePersGroup Then
             treeProfiles.BeginUpdate()
             ProfilesTreeExpandPersGroup(oNode, txtProfileFilter.Text)
             oNode.Expand()
             treeProfiles.EndUpdate()
-        ElseIf oNode.ImageIndex = 2 Then
+        ElseIf oNode.ImageIndex = ciIconTypeDepartment Then
             treeProfiles.BeginUpdate()
             ProfilesTreeExpandDept(oNode, txtProfileFilter.Text)
             oNode.Expand()
             treeProfiles.EndUpdate()
 
             'Expand everything to first level if node is "all" organizations.
-        ElseIf oNode.ImageIndex = 4 Then
+        ElseIf oNode.ImageIndex = ciIconTypeMyprofiles Then
             treeProfiles.BeginUpdate()
             ' Image 4 reloads the whole tree from the filter, like the refresh menu, instead of
             ' adding children under oNode. That is why no Expand call follows.
@@ -257,7 +257,6 @@ Partial Public Class frmMain
         'After putting up a FORM_NEW of type COMPANY, we should have a new company entry.
         'Posts oNode as current node.
 
-        Dim lTempID As Integer
         Dim CONTACT As InTheHand.PocketOutlook.Contact
 
         'Add new company
@@ -269,9 +268,7 @@ Partial Public Class frmMain
         CONTACT = Nothing
 
         Try
-            lTempID = oNode.ImageIndex
-            Dim tempString As String = oNode.Tag
-            If oNode.ImageIndex = 0 Then
+            If oNode.ImageIndex = ciIconTypeCompany Then
                 ' The "<No Company>" node has no contact behind it, so it is never renamed.
                 If oNode.Tag <> "<No Company>" Then
                     ' The id comes from lSelItemOID, not from oNode. It must already identify this
@@ -281,7 +278,7 @@ Partial Public Class frmMain
                     oNode.Tag = CONTACT.CompanyName
                     oNode.Text = CONTACT.CompanyName
                 End If
-            ElseIf oNode.ImageIndex = 3 Then
+            ElseIf oNode.ImageIndex = ciIconTypePerson Then
                 ' For a person only the text changes. The Tag keeps the value that SetSelNodeID
                 ' reads the id from.
                 CONTACT = pOLA.GetItemFromOid(lSelItemOID, InTheHand.PocketOutlook.ItemType.Contact)
@@ -392,24 +389,24 @@ Partial Public Class frmMain
             If RequestProcessesStop() = True Then Exit Sub
 
             'Save the second filter date
-            g_sMyPickedDate2 = CDate(Me.m_picker22.Value)
-            ' Pickers 22 and 32 both write the same g_sMyPickedDate2, so the last end date picked
+            dtMyPickedDate2 = Me.m_picker22.Value
+            ' Pickers 22 and 32 both write the same dtMyPickedDate2, so the last end date picked
             ' applies to whichever list reloads next.
             dtLastChangedPickedDate = Now()
 
             'Check if date is less than other date
             'If so, change other date - and then it'll auto set itself.
-            If g_sMyPickedDate > g_sMyPickedDate2 Then
+            If dtMyPickedDate > dtMyPickedDate2 Then
                 ' When the start date is later than the new end date, the start picker is moved to
                 ' the end date. For example, a start of the 10th with a picked end of the 5th
                 ' gives the 5th to the 5th. No list is reloaded on this path.
-                m_picker2.Value = g_sMyPickedDate2
+                m_picker2.Value = dtMyPickedDate2
 
                 'Else, both dates are ok.  Re-get both lists.
             Else
                 ' Both dates and both From/To checkbox states go to the list load, so the range
                 ' follows those checkboxes.
-                PopulateDateAppointsList(lstList2, g_sMyPickedDate, g_sMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
+                PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
 
                 'Clear the details box and setup links
                 txtDetails2.Text = ""
@@ -441,19 +438,19 @@ Partial Public Class frmMain
             If RequestProcessesStop() = True Then Exit Sub
 
             'Save the second filter date
-            g_sMyPickedDate2 = CDate(Me.m_picker32.Value)
+            dtMyPickedDate2 = Me.m_picker32.Value
             dtLastChangedPickedDate = Now()
 
             'Check if date is less than other date
             'If so, change other date - and then it'll auto set itself.
-            If g_sMyPickedDate > g_sMyPickedDate2 Then
+            If dtMyPickedDate > dtMyPickedDate2 Then
                 ' Same rule as picker 22, applied to the task list's start picker.
-                m_picker3.Value = g_sMyPickedDate2
+                m_picker3.Value = dtMyPickedDate2
 
                 'Else, both dates are ok.  Re-get both lists.
             Else
                 ' Same as the appointment list, using the task filter and checkboxes.
-                PopulateDateTasksList(lstList3, g_sMyPickedDate, g_sMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
+                PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
 
                 'Clear the details box and setup links
                 txtDetails3.Text = ""
@@ -505,10 +502,10 @@ Partial Public Class frmMain
         '   24=groups
 
         Select Case oNode.ImageIndex
-            Case 4
+            Case ciIconTypeMyprofiles
                 'Reference contact_profiles.bmp file (all organizations)
                 treeProfiles.ContextMenu = Nothing
-            Case 25
+            Case ciIconTypeCategory
                 'Reference contact_profiles.bmp file (organization by category)
                 Me.mnuNew1.Enabled = True
                 Me.mnuNewCompany.Enabled = True
@@ -516,7 +513,7 @@ Partial Public Class frmMain
 
                 'Select category by category
                 treeProfiles.ContextMenu = menuCategory
-            Case 24
+            Case ciIconTypePersGroup
                 'Group menu
                 Me.mnuNew1.Enabled = True
                 Me.mnuNewCompany.Enabled = True
@@ -526,7 +523,7 @@ Partial Public Class frmMain
                 treeProfiles.ContextMenu = menuGroup
 
             ' A department allows a new person but not a new company.
-            Case 2
+            Case ciIconTypeDepartment
                 'Department menu 1
                 Me.mnuNew1.Enabled = True
                 Me.mnuNewPerson.Enabled = True
@@ -535,7 +532,7 @@ Partial Public Class frmMain
                 treeProfiles.ContextMenu = menuDept
 
             ' A company is the only type that enables Employees.
-            Case 0
+            Case ciIconTypeCompany
                 'Company menu
                 Me.mnuView1.Enabled = True
                 Me.mnuNew1.Enabled = True
@@ -555,7 +552,7 @@ Partial Public Class frmMain
                 treeProfiles.ContextMenu = menuCompany
 
             ' A person enables no New items and no Employees.
-            Case 3
+            Case ciIconTypePerson
                 'Person menu
                 Me.mnuView1.Enabled = True
                 Me.mnuDelete1.Enabled = True
@@ -591,7 +588,7 @@ Partial Public Class frmMain
         'Must have a company name, so use the text of the node itself.
         'Get the primary id.
         '---------------------------------------------------------------------
-        If oNode.ImageIndex = 0 Then
+        If oNode.ImageIndex = ciIconTypeCompany Then
             ' bSelItemCompany and lSelItemOID are the shared selection that the dialogs opened
             ' next read. For any image other than 0 or 3, both keep their previous values.
             bSelItemCompany = True
@@ -627,7 +624,7 @@ Partial Public Class frmMain
             End If
 
             'CONTACT NODE: If contact node (has already been saved), get the primary id.
-        ElseIf oNode.ImageIndex = 3 Then
+        ElseIf oNode.ImageIndex = ciIconTypePerson Then
             bSelItemCompany = False
             ' A person's id is taken from the trailing number in its tag, so the tag must end with
             ' the contact id.
@@ -643,7 +640,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewAppoints
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -654,7 +650,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -688,8 +684,7 @@ Partial Public Class frmMain
             ' The dialog is disposed only after ShowDialog returns.
             frmDialog.Dispose()
             frmDialog = Nothing
-            ' The result of SetForegroundWindow is stored but not checked.
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
             FocusTreeAsNeeded()
 
@@ -705,7 +700,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewTasks
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -716,7 +710,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -752,7 +746,7 @@ Partial Public Class frmMain
             End With
             frmDialog.Dispose()
             frmDialog = Nothing
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
             FocusTreeAsNeeded()
 
@@ -768,7 +762,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewContacts
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -779,7 +772,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -814,7 +807,7 @@ Partial Public Class frmMain
             End With
             frmDialog.Dispose()
             frmDialog = Nothing
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
             FocusTreeAsNeeded()
 
@@ -830,7 +823,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewEmployees
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -841,7 +833,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -860,7 +852,7 @@ Partial Public Class frmMain
             End With
             frmDialog.Dispose()
             frmDialog = Nothing
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
 
 
@@ -876,7 +868,6 @@ Partial Public Class frmMain
 
         Dim frmDialog As frmViewNotes
         Dim lHandle As IntPtr
-        Dim lResult As Integer
 
         Try
             'Make sure we can process this action
@@ -887,7 +878,7 @@ Partial Public Class frmMain
 
             'PRECONDITION: Selected Company.
             'Cannot do action without having a valid company selected (i.e. return silently).
-            If treeProfiles.SelectedNode.ImageIndex = 0 And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
+            If treeProfiles.SelectedNode.ImageIndex = ciIconTypeCompany And treeProfiles.SelectedNode.Tag = "<No Company>" Then Exit Sub
 
             'Get selected node info
             SetSelNodeID(treeProfiles.SelectedNode)
@@ -926,7 +917,7 @@ Partial Public Class frmMain
             End With
             frmDialog.Dispose()
             frmDialog = Nothing
-            lResult = clsSysAPI.SetForegroundWindow(lHandle)
+            clsSysAPI.SetForegroundWindow(lHandle)
             Call clsSysAPI.SetActiveWindow(lHandle)
             FocusTreeAsNeeded()
 

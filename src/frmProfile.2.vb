@@ -1,4 +1,0 @@
-Partial Public Class frmProfile
-    Inherits System.Windows.Forms.Form
-
-End Class

@@ -1,6 +1,5 @@
 Imports InTheHand.Data.Adoce
 Imports InTheHand.PocketOutlook
-Imports InTheHand.Interop
 Imports System.IO
 
 Partial Public Class frmProfile

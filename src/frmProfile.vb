@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.WindowsCE.Forms
-Imports SolviRa.SFA
 Imports SolviRa.DateTimePickerControl
 
 Partial Public Class frmProfile

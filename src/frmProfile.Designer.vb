@@ -97,12 +97,12 @@ Partial Public Class frmProfile
         Me.mnuHelp = New System.Windows.Forms.MenuItem()
         Me.mnu2Help = New System.Windows.Forms.MenuItem()
         Me.mnu3Help = New System.Windows.Forms.MenuItem()
-        CType(Me.menuList, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListShowAll)
-        CType(Me.menuList, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListAllowEditing)
-        CType(Me.menuList, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListDetails)
-        CType(Me.menuList, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListSendMail)
-        CType(Me.menuList, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListStockExchange)
-        CType(Me.menuList, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListLinks)
+        Me.menuList.MenuItems.Add(Me.mnuListShowAll)
+        Me.menuList.MenuItems.Add(Me.mnuListAllowEditing)
+        Me.menuList.MenuItems.Add(Me.mnuListDetails)
+        Me.menuList.MenuItems.Add(Me.mnuListSendMail)
+        Me.menuList.MenuItems.Add(Me.mnuListStockExchange)
+        Me.menuList.MenuItems.Add(Me.mnuListLinks)
         '
         'mnuListShowAll
         '
@@ -126,13 +126,13 @@ Partial Public Class frmProfile
         '
         'mnuListLinks
         '
-        CType(Me.mnuListLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListAppoints)
-        CType(Me.mnuListLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListTasks)
-        CType(Me.mnuListLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListContacts)
-        CType(Me.mnuListLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListNotes)
-        CType(Me.mnuListLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListDocs)
-        CType(Me.mnuListLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListCalls)
-        CType(Me.mnuListLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListEmployees)
+        Me.mnuListLinks.MenuItems.Add(Me.mnuListAppoints)
+        Me.mnuListLinks.MenuItems.Add(Me.mnuListTasks)
+        Me.mnuListLinks.MenuItems.Add(Me.mnuListContacts)
+        Me.mnuListLinks.MenuItems.Add(Me.mnuListNotes)
+        Me.mnuListLinks.MenuItems.Add(Me.mnuListDocs)
+        Me.mnuListLinks.MenuItems.Add(Me.mnuListCalls)
+        Me.mnuListLinks.MenuItems.Add(Me.mnuListEmployees)
         Me.mnuListLinks.Text = "Links"
         '
         'mnuListAppoints
@@ -165,21 +165,21 @@ Partial Public Class frmProfile
         '
         'menuMain
         '
-        CType(Me.menuMain, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuHelp)
-        CType(Me.menuMain, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuView)
-        CType(Me.menuMain, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuSendMail)
-        CType(Me.menuMain, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuLinks)
-        CType(Me.menuMain, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuOptions)
-        CType(Me.menuMain, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuDelete)
+        Me.menuMain.MenuItems.Add(Me.mnuHelp)
+        Me.menuMain.MenuItems.Add(Me.mnuView)
+        Me.menuMain.MenuItems.Add(Me.mnuSendMail)
+        Me.menuMain.MenuItems.Add(Me.mnuLinks)
+        Me.menuMain.MenuItems.Add(Me.mnuOptions)
+        Me.menuMain.MenuItems.Add(Me.mnuDelete)
         '
         'mnuView
         '
-        CType(Me.mnuView, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuShowAll)
-        CType(Me.mnuView, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuAllowEditing)
-        CType(Me.mnuView, System.Windows.Forms.Menu).MenuItems.Add(Me.MenuItem3)
-        CType(Me.mnuView, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuViewDetails)
-        CType(Me.mnuView, System.Windows.Forms.Menu).MenuItems.Add(Me.MenuItem4)
-        CType(Me.mnuView, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuStockExchange)
+        Me.mnuView.MenuItems.Add(Me.mnuShowAll)
+        Me.mnuView.MenuItems.Add(Me.mnuAllowEditing)
+        Me.mnuView.MenuItems.Add(Me.MenuItem3)
+        Me.mnuView.MenuItems.Add(Me.mnuViewDetails)
+        Me.mnuView.MenuItems.Add(Me.MenuItem4)
+        Me.mnuView.MenuItems.Add(Me.mnuStockExchange)
         Me.mnuView.Text = "View"
         '
         'mnuShowAll
@@ -212,14 +212,14 @@ Partial Public Class frmProfile
         '
         'mnuLinks
         '
-        CType(Me.mnuLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuAppoints)
-        CType(Me.mnuLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuTasks)
-        CType(Me.mnuLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuContacts)
-        CType(Me.mnuLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuNotes)
-        CType(Me.mnuLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuDocs)
-        CType(Me.mnuLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuCalls)
-        CType(Me.mnuLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.MenuItem10)
-        CType(Me.mnuLinks, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuEmployees)
+        Me.mnuLinks.MenuItems.Add(Me.mnuAppoints)
+        Me.mnuLinks.MenuItems.Add(Me.mnuTasks)
+        Me.mnuLinks.MenuItems.Add(Me.mnuContacts)
+        Me.mnuLinks.MenuItems.Add(Me.mnuNotes)
+        Me.mnuLinks.MenuItems.Add(Me.mnuDocs)
+        Me.mnuLinks.MenuItems.Add(Me.mnuCalls)
+        Me.mnuLinks.MenuItems.Add(Me.MenuItem10)
+        Me.mnuLinks.MenuItems.Add(Me.mnuEmployees)
         Me.mnuLinks.Text = "Links"
         '
         'mnuAppoints
@@ -407,10 +407,10 @@ Partial Public Class frmProfile
         '
         'menuList2
         '
-        CType(Me.menuList2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuList2ShowAll)
-        CType(Me.menuList2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuList2AllowEditing)
-        CType(Me.menuList2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListFollowLink)
-        CType(Me.menuList2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuList2Feature)
+        Me.menuList2.MenuItems.Add(Me.mnuList2ShowAll)
+        Me.menuList2.MenuItems.Add(Me.mnuList2AllowEditing)
+        Me.menuList2.MenuItems.Add(Me.mnuListFollowLink)
+        Me.menuList2.MenuItems.Add(Me.mnuList2Feature)
         '
         'mnuList2ShowAll
         '
@@ -426,9 +426,9 @@ Partial Public Class frmProfile
         '
         'mnuList2Feature
         '
-        CType(Me.mnuList2Feature, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListFeatureEdit)
-        CType(Me.mnuList2Feature, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListFeatureNew)
-        CType(Me.mnuList2Feature, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuListFeatureDel)
+        Me.mnuList2Feature.MenuItems.Add(Me.mnuListFeatureEdit)
+        Me.mnuList2Feature.MenuItems.Add(Me.mnuListFeatureNew)
+        Me.mnuList2Feature.MenuItems.Add(Me.mnuListFeatureDel)
         Me.mnuList2Feature.Text = "Feature"
         '
         'mnuListFeatureEdit
@@ -476,9 +476,9 @@ Partial Public Class frmProfile
         '
         'menuCmb2
         '
-        CType(Me.menuCmb2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuCmbTemplateAdd)
-        CType(Me.menuCmb2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuCmbTemplateDel)
-        CType(Me.menuCmb2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuCmbTemplateEdit)
+        Me.menuCmb2.MenuItems.Add(Me.mnuCmbTemplateAdd)
+        Me.menuCmb2.MenuItems.Add(Me.mnuCmbTemplateDel)
+        Me.menuCmb2.MenuItems.Add(Me.mnuCmbTemplateEdit)
         Me.mnuCmbTemplateAdd.Text = "Apply Features"
         Me.mnuCmbTemplateDel.Text = "Remove Features"
         Me.mnuCmbTemplateEdit.Text = "Templates..."
@@ -507,16 +507,16 @@ Partial Public Class frmProfile
         '
         'menuMain2
         '
-        CType(Me.menuMain2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnu2Help)
-        CType(Me.menuMain2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnu2View)
-        CType(Me.menuMain2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuFollowLink)
-        CType(Me.menuMain2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuTemplate)
-        CType(Me.menuMain2, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuFeature)
+        Me.menuMain2.MenuItems.Add(Me.mnu2Help)
+        Me.menuMain2.MenuItems.Add(Me.mnu2View)
+        Me.menuMain2.MenuItems.Add(Me.mnuFollowLink)
+        Me.menuMain2.MenuItems.Add(Me.mnuTemplate)
+        Me.menuMain2.MenuItems.Add(Me.mnuFeature)
         '
         'mnu2View
         '
-        CType(Me.mnu2View, System.Windows.Forms.Menu).MenuItems.Add(Me.mnu2ShowAll)
-        CType(Me.mnu2View, System.Windows.Forms.Menu).MenuItems.Add(Me.mnu2AllowEditing)
+        Me.mnu2View.MenuItems.Add(Me.mnu2ShowAll)
+        Me.mnu2View.MenuItems.Add(Me.mnu2AllowEditing)
         Me.mnu2View.Text = "View"
         '
         'mnu2ShowAll
@@ -533,10 +533,10 @@ Partial Public Class frmProfile
         '
         'mnuTemplate
         '
-        CType(Me.mnuTemplate, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuTemplateAdd)
-        CType(Me.mnuTemplate, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuTemplateDel)
-        CType(Me.mnuTemplate, System.Windows.Forms.Menu).MenuItems.Add(Me.MenuItem1)
-        CType(Me.mnuTemplate, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuTemplateEdit)
+        Me.mnuTemplate.MenuItems.Add(Me.mnuTemplateAdd)
+        Me.mnuTemplate.MenuItems.Add(Me.mnuTemplateDel)
+        Me.mnuTemplate.MenuItems.Add(Me.MenuItem1)
+        Me.mnuTemplate.MenuItems.Add(Me.mnuTemplateEdit)
         Me.mnuTemplate.Text = "Template"
         '
         'mnuTemplateAdd
@@ -557,9 +557,9 @@ Partial Public Class frmProfile
         '
         'mnuFeature
         '
-        CType(Me.mnuFeature, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuFeatureEdit)
-        CType(Me.mnuFeature, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuFeatureNew)
-        CType(Me.mnuFeature, System.Windows.Forms.Menu).MenuItems.Add(Me.mnuFeatureDel)
+        Me.mnuFeature.MenuItems.Add(Me.mnuFeatureEdit)
+        Me.mnuFeature.MenuItems.Add(Me.mnuFeatureNew)
+        Me.mnuFeature.MenuItems.Add(Me.mnuFeatureDel)
         Me.mnuFeature.Text = "Feature"
         '
         'mnuFeatureEdit
@@ -576,7 +576,7 @@ Partial Public Class frmProfile
         '
         'menuMain3
         '
-        CType(Me.menuMain3, System.Windows.Forms.Menu).MenuItems.Add(Me.mnu3Help)
+        Me.menuMain3.MenuItems.Add(Me.mnu3Help)
         '
         'mnuHelp
         '

@@ -51,17 +51,17 @@ Public Class frmEditFeature
 
             ' The ItemData type codes are what is stored. They must match the cases in
             ' cmbType_SelectedIndexChanged, which builds the format list for each type.
-            Dim objListItem As New MyList("Text", 8)
+            Dim objListItem As New MyList("Text", vbString)
             cmbType.Items.Add(objListItem)
-            objListItem = New MyList("Currency", 6)
+            objListItem = New MyList("Currency", vbCurrency)
             cmbType.Items.Add(objListItem)
-            objListItem = New MyList("Percent", 8192)
+            objListItem = New MyList("Percent", vbArray)
             cmbType.Items.Add(objListItem)
-            objListItem = New MyList("Number", 5)
+            objListItem = New MyList("Number", vbDouble)
             cmbType.Items.Add(objListItem)
-            objListItem = New MyList("Integer", 3)
+            objListItem = New MyList("Integer", vbLong)
             cmbType.Items.Add(objListItem)
-            objListItem = New MyList("DateTime", 7)
+            objListItem = New MyList("DateTime", vbDate)
             cmbType.Items.Add(objListItem)
             objListItem = Nothing
             ' Runs after the type list is filled, because QueryRS selects a type by its stored
@@ -133,11 +133,11 @@ Public Class frmEditFeature
                 ' Importance is stored as 0, 1 or 2. On load, any value other than 0 or 1 shows as
                 ' High.
                 If optImpLow.Checked = True Then
-                    adoListRS.Fields(sFldImp).Value = 0 'IMP_LOW
+                    adoListRS.Fields(sFldImp).Value = ciImpLow
                 ElseIf optImpNormal.Checked = True Then
-                    adoListRS.Fields(sFldImp).Value = 1 'IMP_NORMAL
+                    adoListRS.Fields(sFldImp).Value = ciImpNormal
                 Else
-                    adoListRS.Fields(sFldImp).Value = 2 'IMP_HIGH
+                    adoListRS.Fields(sFldImp).Value = ciImpHigh
                 End If
 
                 If sFldDesc <> "" Then adoListRS.Fields(sFldDesc).Value = txtDesc.Text
@@ -210,10 +210,10 @@ Public Class frmEditFeature
             End If
 
             nTmp = adoRs.Fields(sFldImp).Value
-            If nTmp = 0 Then
+            If nTmp = ciImpLow Then
                 optImpLow.Checked = True
             Else
-                If nTmp = 1 Then
+                If nTmp = ciImpNormal Then
                     optImpNormal.Checked = True
                 Else
                     optImpHigh.Checked = True
@@ -285,31 +285,31 @@ Public Class frmEditFeature
             objListItem = CType(cmbType.Items(cmbType.SelectedIndex), MyList)
 
             Select Case objListItem.ItemData
-                Case 8
+                Case vbString
                     objListItem = New MyList("Text", 0)
                     cmbFormat.Items.Add(objListItem)
 
-                Case 6
+                Case vbCurrency
                     ' Each non-date type offers one format, code 0. Its label shows a sample
                     ' value, such as 12345.67 as currency.
                     objListItem = New MyList("General - " + FormatCurrency(12345.67), 0)
                     cmbFormat.Items.Add(objListItem)
 
-                Case 8192
+                Case vbArray
                     objListItem = New MyList("General - " + FormatPercent(0.1234), 0)
                     cmbFormat.Items.Add(objListItem)
 
-                Case 5
+                Case vbDouble
                     objListItem = New MyList("General - " + FormatNumber(12345.67), 0)
                     cmbFormat.Items.Add(objListItem)
 
-                Case 3
+                Case vbLong
                     ' No decimals, with digit grouping, so the sample reads like 12,345 in a
                     ' culture with comma grouping.
                     objListItem = New MyList("General - " + FormatNumber(12345, 0, TriState.True, TriState.False, TriState.True), 0)
                     cmbFormat.Items.Add(objListItem)
 
-                Case 7
+                Case vbDate
                     ' Each label is the current time in that format. Only the codes 0 to 4 are
                     ' stored.
                     objListItem = New MyList(FormatDateTime(Now, DateFormat.GeneralDate), 0)

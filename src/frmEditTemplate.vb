@@ -47,11 +47,11 @@ Public Class frmEditTemplate
                 myTemp = cmbTemplate.SelectedItem
                 .Fields("CTD_TEMPLATE_ID").Value = myTemp.ItemData
                 .Fields("CTD_NAME").Value = "Noname"
-                .Fields("CTD_TYPE").Value = 8 'general type
+                .Fields("CTD_TYPE").Value = vbString
                 ' Type 8 carries no format, so the format is stored as DBNull, not as an empty
                 ' string.
                 .Fields("CTD_FORMAT").Value = System.DBNull.Value 'general type = no format
-                .Fields("CTD_IMPORTANCE").Value = 1 'medium
+                .Fields("CTD_IMPORTANCE").Value = ciImpNormal
                 .Fields("CTD_DEPR").Value = False
                 .Fields("CTD_DATE").Value = Now
                 .Fields("CTD_DEF_VALUE").Value = "" 'no value

@@ -418,7 +418,7 @@ Partial Public Class frmProfile
                 ' gives 0, which means no lookup.
                 lDetail = NullVal(rs.Fields("CP_DETAIL_ID").Value, 0)
                 ' Features of type 7 are edited with the date picker rather than the text box.
-                If rs.Fields("CP_TYPE").Value = 7 Then
+                If rs.Fields("CP_TYPE").Value = vbDate Then
                     bDateBox = True
                 End If
                 ' A null or zero CP_URL turns the link check box and both follow-link menus off.

@@ -540,9 +540,9 @@ Partial Public Class frmProfile
             ' here, which is what the duplicate check in btnAddTemplate_Click searches.
             rs.Fields("CP_DETAIL_ID").Value = 0
             rs.Fields("CP_NAME").Value = "Noname"
-            rs.Fields("CP_TYPE").Value = 8
+            rs.Fields("CP_TYPE").Value = vbString
             rs.Fields("CP_FORMAT").Value = System.DBNull.Value
-            rs.Fields("CP_IMPORTANCE").Value = 1
+            rs.Fields("CP_IMPORTANCE").Value = ciImpNormal
             rs.Fields("CP_DATE").Value = Now
             rs.Fields("CP_URL").Value = 0
             rs.Update()

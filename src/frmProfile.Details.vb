@@ -68,7 +68,7 @@ Partial Public Class frmProfile
             Else
                 Me.Text = "Person's Profile"
             End If
-            lblName.Text = CType(GetHeaderInfo(conThis, bSelItemCompany), String)
+            lblName.Text = GetHeaderInfo(conThis, bSelItemCompany)
             If bEditable = True Then
                 lstDetails.Height = txtDetails.Top - 4 - lstDetails.Top
                 txtDetails.Visible = True
@@ -520,7 +520,7 @@ Partial Public Class frmProfile
                 conThis.Save()
             End If
             ' The header is rebuilt with the company flag, which may have just changed.
-            lblName.Text = CType(GetHeaderInfo(conThis, bSelItemCompany), String)
+            lblName.Text = GetHeaderInfo(conThis, bSelItemCompany)
         Catch ex As Exception
             MsgBox("Error saving contact details: " & ex.Message)
             bLVIOk = False

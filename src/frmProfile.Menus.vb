@@ -13,7 +13,7 @@ Partial Public Class frmProfile
 	''' Builds the header text: for a company, its name plus its parent; for a person, the name with
 	''' title and company on a second line.
 	''' </summary>
-	Private Function GetHeaderInfo(ByRef pItem As Contact, ByVal bCompany As Boolean) As Object
+	Private Function GetHeaderInfo(ByRef pItem As Contact, ByVal bCompany As Boolean) As String
 
         Dim sInfo As String
 

@@ -10,9 +10,7 @@ Partial Public Class frmProfile
     Private Sub frmProfile_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             iTabHeight = tabPane.Height
-            Dim lh As ListView
-            lh = lstDetails
-            With lh
+            With lstDetails
                 .FullRowSelect = True
                 .Activation = ItemActivation.OneClick
                 ' Widths are 40% and 53% of the list width, e.g. 240 gives 96 and 127.
@@ -24,8 +22,7 @@ Partial Public Class frmProfile
                 .HeaderStyle = ColumnHeaderStyle.None
             End With
             bUpdated = False
-            lh = lstProfile
-            With lh
+            With lstProfile
                 .LargeImageList = lhIcons
                 .SmallImageList = lhIcons
                 .FullRowSelect = True
@@ -53,7 +50,6 @@ Partial Public Class frmProfile
     End Sub
 
     Private Sub RefreshForm1()
-        Dim lh As ListView
         Dim conThis As Contact = Nothing
         Try
             conThis = CType(pOLA.GetItemFromOid(lSelItemOID, ItemType.Contact), Contact)
@@ -81,9 +77,7 @@ Partial Public Class frmProfile
                 btnEditGroups.Visible = False
             End If
             SetupLinksMenu(conThis)
-            lh = lstDetails
-            PopulateDetailsList(lh, conThis, bSelItemCompany, bShowAll, bEditable)
-            lstDetails = lh
+            PopulateDetailsList(lstDetails, conThis, bSelItemCompany, bShowAll, bEditable)
             SetupCommonProfile(conThis, bSelItemCompany)
         Catch ex As Exception
             MsgBox("Error showing contact " & lSelItemOID & ": " & ex.Message)
@@ -100,9 +94,7 @@ Partial Public Class frmProfile
         txtDetails.Text = ""
         cmbDetails.Items.Clear()
         bUpdated = False
-        lh = lstDetails
-        SetListViewSelection(lh, sSelDetail)
-        lstDetails = lh
+        SetListViewSelection(lstDetails, sSelDetail)
         lstDetails_ItemActivate(lstDetails, Nothing)
     End Sub
 
@@ -126,10 +118,7 @@ Partial Public Class frmProfile
             mnuList2Feature.Enabled = False
         End If
         PopulateTemplatesCombo()
-        Dim lhTmp As ListView
-        lhTmp = lstProfile
-        PopulateProfileList(lhTmp, lSelItemOID, bShowAll, bEditable)
-        lstProfile = lhTmp
+        PopulateProfileList(lstProfile, lSelItemOID, bShowAll, bEditable)
         lUpdatedProfileID = 0
         lblFeature.Text = ""
         txtDetails2.Text = ""
@@ -139,10 +128,8 @@ Partial Public Class frmProfile
         mnuListFollowLink.Enabled = False
         sDetailText = ""
         sOrigDetail = ""
-        lhTmp = lstProfile
         ' Selection matches rows by the profile ID as a string.
-        SetListViewSelection(lhTmp, CStr(lSelProfileID))
-        lstProfile = lhTmp
+        SetListViewSelection(lstProfile, CStr(lSelProfileID))
         lstProfile_ItemActivate(lstProfile, Nothing)
     End Sub
 

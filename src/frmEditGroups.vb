@@ -26,7 +26,7 @@ Partial Public Class frmEditGroups
 
 #Region " Main Form Screen "
 
-    Private Sub brnDelGroup_Click()
+    Private Sub btnDelGroup_Click()
         Try
 
             Dim bCancel As Boolean
@@ -241,7 +241,7 @@ Partial Public Class frmEditGroups
     End Sub
 
     Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
-        brnDelGroup_Click()
+        btnDelGroup_Click()
     End Sub
 
     Private Sub lstGroups_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstGroups.SelectedIndexChanged
@@ -275,7 +275,7 @@ Partial Public Class frmEditGroups
         btnAddGroup_Click()
     End Sub
     Private Sub mnuListDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListDelete.Click
-        brnDelGroup_Click()
+        btnDelGroup_Click()
     End Sub
 
     Private Sub btnAdd_Click(ByVal sender As Object, ByVal e As System.EventArgs)

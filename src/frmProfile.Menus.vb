@@ -185,7 +185,7 @@ Partial Public Class frmProfile
 	End Sub
 	
 	Private Sub mnuListContacts_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuListContacts.Click
-		btnviewcontacts_click()
+		btnViewContacts_Click()
 		
 	End Sub
 	
@@ -464,7 +464,7 @@ Partial Public Class frmProfile
     End Sub
 	
 	Private Sub mnuDelete_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuDelete.Click
-		btnDeletePRofile_Click()
+		btnDeleteProfile_Click()
 	End Sub
 	
 	Private Sub lstDetails_ItemActivate(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles lstDetails.ItemActivate

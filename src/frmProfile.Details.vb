@@ -329,8 +329,8 @@ Partial Public Class frmProfile
             cmbDetails.Items.Clear()
             ' Categories appear as a single disabled entry and are changed only through the "..."
             ' button.
-            Dim iEst As Integer = cmbDetails.Items.Add(txtDetails.Text)
-            cmbDetails.SelectedIndex = iEst
+            Dim iIndex As Integer = cmbDetails.Items.Add(txtDetails.Text)
+            cmbDetails.SelectedIndex = iIndex
         ElseIf sSelDetail = "Birthday" Or sSelDetail = "Anniversary" Then
             Try
                 If Len(txtDetails.Text) > 0 Then

@@ -580,15 +580,15 @@ Partial Public Class frmProfile
         End Try
     End Sub
 
-    Private Sub SetupDatePicker(ByRef picker As DateTimePickerControl.DateTimePicker, ByRef lblOrig As Control)
+    Private Sub SetupDatePicker(ByRef picker As DateTimePickerControl.DateTimePicker, ByRef ctlOrig As Control)
         ' The picker joins the same parent as the control it overlays and takes its position and
         ' size. It stays hidden until shown in that control's place.
-        lblOrig.Parent.Controls.Add(picker)
+        ctlOrig.Parent.Controls.Add(picker)
         With picker
             'set position
-            .Location = lblOrig.Location
+            .Location = ctlOrig.Location
             'set size
-            .Size = lblOrig.Size
+            .Size = ctlOrig.Size
             .Format = DateTimePickerControl.DateTimePickerFormat.Short
             .BackColor = clrEditable
             .Visible = False

@@ -314,7 +314,7 @@ Partial Public Class frmProfile
         Dim sComp, sCompID As String
         Dim colItems As OutlookItemCollection
         Dim pItem As Contact
-        Dim sDown, sFilter, sQuote As String
+        Dim sParentName, sFilter, sQuote As String
         Dim rs As Recordset
 
         Try
@@ -349,12 +349,12 @@ Partial Public Class frmProfile
             If bSelItemCompany = True Then
                 sSQL = "SELECT CCO_PARENT_ID FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & lSelItemOID
                 sCompID = CStr(AdoGetFirstField(sSQL))
-                ' A parent ID of 0 means the company has no parent, so sDown stays empty.
+                ' A parent ID of 0 means the company has no parent, so sParentName stays empty.
                 If Not IsDBNull(sCompID) _
                   And Not CDbl(sCompID) = 0 Then
                     Try
                         pItem = pOLA.GetItemFromOid(CInt(sCompID), ItemType.Contact)
-                        sDown = pItem.CompanyName
+                        sParentName = pItem.CompanyName
                         'Before deleting the company, need to set the parent of the children
                         sSQL = "SELECT * FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & lSelItemOID
                         rs = AdoSelectDyn(sSQL)
@@ -374,7 +374,7 @@ Partial Public Class frmProfile
                         ' CHILD_COMPANIES rows, as child and as parent, are removed, and employees
                         ' end up with no company name. A parent that was loaded keeps its rows.
                         If pItem Is Nothing Then
-                            sDown = ""
+                            sParentName = ""
                             sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & sCompID
                             AdoUpdate(sSQL)
                             sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & sCompID
@@ -387,7 +387,7 @@ Partial Public Class frmProfile
                         End If
                     End Try
                 Else
-                    sDown = ""
+                    sParentName = ""
                 End If
                 ' Runs whether or not a parent was found, so the company's own child row is always
                 ' gone before the contact is deleted. Children not moved to a parent above (a
@@ -415,7 +415,7 @@ Partial Public Class frmProfile
                         pItem = colItems.Item(iTop)
                         ' Employees move to the parent company's name, or get an empty company
                         ' name when there is no parent or it could not be loaded.
-                        pItem.CompanyName = sDown
+                        pItem.CompanyName = sParentName
                         pItem.Save()
                         pItem.Dispose()
                     Next iTop
@@ -522,9 +522,9 @@ Partial Public Class frmProfile
 
         Dim dlgFeat As frmEditFeature
         Dim sMsg As String
-        Dim iID, ivoid As Integer
+        Dim iID, lret As Integer
         Dim rs As Recordset
-        Dim hCurrCol As IntPtr
+        Dim lhWnd As IntPtr
 
         Try
             If RequestProcessesStop() Then Exit Sub
@@ -551,7 +551,7 @@ Partial Public Class frmProfile
 
             ' The active window is saved so focus can be handed back to it after the modal dialog
             ' closes.
-            hCurrCol = clsSysAPI.GetActiveWindow()
+            lhWnd = clsSysAPI.GetActiveWindow()
             dlgFeat = New frmEditFeature
             dlgFeat.sSQL = "SELECT * FROM CONTACT_PROFILES WHERE CP_ID=" & iID
             dlgFeat.sFldID = "CP_ID"
@@ -566,8 +566,8 @@ Partial Public Class frmProfile
             dlgFeat.ShowDialog()
             dlgFeat.Dispose()
             dlgFeat = Nothing
-            ivoid = clsSysAPI.SetForegroundWindow(hCurrCol)
-            clsSysAPI.SetActiveWindow(hCurrCol)
+            lret = clsSysAPI.SetForegroundWindow(lhWnd)
+            clsSysAPI.SetActiveWindow(lhWnd)
 
             PopulateProfileList(lstProfile, lSelItemOID, bShowAll, bEditable)
             ' The new row is selected and activated so its details show straight away.

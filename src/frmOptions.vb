@@ -32,18 +32,18 @@ Public Class frmOptions
 
             Me.BackColor = modGlobals.clrEditable3
 
-            Dim data As Object
-            data = "Please check the fields you like to be visible for "
+            Dim sText As String
+            sText = "Please check the fields you like to be visible for "
             If modGlobals.bSelItemCompany Then
                 ' Companies use bit 2 and persons bit 1, so one option value per detail holds the
                 ' setting for both kinds.
                 iFlag = 2
-                data = data & "a company"
+                sText = sText & "a company"
             Else
                 iFlag = 1
-                data = data & "a person"
+                sText = sText & "a person"
             End If
-            lblName.Text = CStr(data)
+            lblName.Text = sText
 
             RefreshForm()
 

@@ -321,7 +321,6 @@ Partial Public Class frmProfile
     Private Sub cmbDetails2_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbDetails2.SelectedIndexChanged
         'this procedure will set the details of the feature
         'based on a picked value from the cmbDetails combo
-        Dim sString As String
 
         Try
             If lstProfile.SelectedIndices.Count = 0 Then Exit Sub
@@ -330,10 +329,8 @@ Partial Public Class frmProfile
             If cmbDetails2.SelectedIndex < 0 Then Exit Sub
 
             'set the text box value
-            sString = CType(cmbDetails2.Items(cmbDetails2.SelectedIndex), String)
-            txtDetails2.Text = sString
+            txtDetails2.Text = CType(cmbDetails2.Items(cmbDetails2.SelectedIndex), String)
             lUpdatedProfileID = GetSelectedLVIKey(lstProfile)
-            sString = Nothing
         Catch ex As Exception
             MsgBox("Error setting feature: " & ex.Message)
         End Try

@@ -588,7 +588,6 @@ Partial Public Class frmProfile
         Dim sSQL, sMsg As String
         Dim cmbSel As MyList
         Dim sSel As String
-        Dim sCP_ID As String
         Dim iSel As Integer
 
         Try
@@ -618,11 +617,10 @@ Partial Public Class frmProfile
                 Do While Not rs1.EOF
                     ' Details flagged CTD_DEPR are skipped.
                     If Not rs1.Fields("CTD_DEPR").Value Then
-                        sCP_ID = "CP_DETAIL_ID"
                         ' Only details this contact lacks are added, because rs holds only this
                         ' contact's rows and is searched by detail ID, so applying a template
                         ' twice adds nothing the second time.
-                        If Not AdoFind(rs, sCP_ID, rs1.Fields("CTD_ID").Value) Then
+                        If Not AdoFind(rs, "CP_DETAIL_ID", rs1.Fields("CTD_ID").Value) Then
                             rs.AddNew()
                             rs.Fields("CP_ID").Value = AdoGetID("CONTACT_PROFILES")
                             rs.Fields("CP_CONTACT_ID").Value = lSelItemOID

@@ -13,7 +13,7 @@ Partial Public Class frmProfile
 	''' Builds the header text: for a company, its name plus its parent; for a person, the name with
 	''' title and company on a second line.
 	''' </summary>
-	Private Function GetHeaderInfo(ByRef pItem As Contact, ByVal bCompany As Boolean) As Object
+	Private Function GetHeaderInfo(ByRef pItem As Contact, ByVal bCompany As Boolean) As String
 
         Dim sInfo As String
 
@@ -185,7 +185,7 @@ Partial Public Class frmProfile
 	End Sub
 	
 	Private Sub mnuListContacts_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuListContacts.Click
-		btnviewcontacts_click()
+		btnViewContacts_Click()
 		
 	End Sub
 	
@@ -314,7 +314,7 @@ Partial Public Class frmProfile
         Dim sComp, sCompID As String
         Dim colItems As OutlookItemCollection
         Dim pItem As Contact
-        Dim sDown, sFilter, sQuote As String
+        Dim sParentName, sFilter, sQuote As String
         Dim rs As Recordset
 
         Try
@@ -349,12 +349,12 @@ Partial Public Class frmProfile
             If bSelItemCompany = True Then
                 sSQL = "SELECT CCO_PARENT_ID FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & lSelItemOID
                 sCompID = CStr(AdoGetFirstField(sSQL))
-                ' A parent ID of 0 means the company has no parent, so sDown stays empty.
+                ' A parent ID of 0 means the company has no parent, so sParentName stays empty.
                 If Not IsDBNull(sCompID) _
                   And Not CDbl(sCompID) = 0 Then
                     Try
                         pItem = pOLA.GetItemFromOid(CInt(sCompID), ItemType.Contact)
-                        sDown = pItem.CompanyName
+                        sParentName = pItem.CompanyName
                         'Before deleting the company, need to set the parent of the children
                         sSQL = "SELECT * FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & lSelItemOID
                         rs = AdoSelectDyn(sSQL)
@@ -374,7 +374,7 @@ Partial Public Class frmProfile
                         ' CHILD_COMPANIES rows, as child and as parent, are removed, and employees
                         ' end up with no company name. A parent that was loaded keeps its rows.
                         If pItem Is Nothing Then
-                            sDown = ""
+                            sParentName = ""
                             sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_PARENT_ID=" & sCompID
                             AdoUpdate(sSQL)
                             sSQL = "DELETE FROM CHILD_COMPANIES WHERE CCO_COMPANY_ID=" & sCompID
@@ -387,7 +387,7 @@ Partial Public Class frmProfile
                         End If
                     End Try
                 Else
-                    sDown = ""
+                    sParentName = ""
                 End If
                 ' Runs whether or not a parent was found, so the company's own child row is always
                 ' gone before the contact is deleted. Children not moved to a parent above (a
@@ -415,7 +415,7 @@ Partial Public Class frmProfile
                         pItem = colItems.Item(iTop)
                         ' Employees move to the parent company's name, or get an empty company
                         ' name when there is no parent or it could not be loaded.
-                        pItem.CompanyName = sDown
+                        pItem.CompanyName = sParentName
                         pItem.Save()
                         pItem.Dispose()
                     Next iTop
@@ -464,7 +464,7 @@ Partial Public Class frmProfile
     End Sub
 	
 	Private Sub mnuDelete_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuDelete.Click
-		btnDeletePRofile_Click()
+		btnDeleteProfile_Click()
 	End Sub
 	
 	Private Sub lstDetails_ItemActivate(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles lstDetails.ItemActivate
@@ -522,9 +522,9 @@ Partial Public Class frmProfile
 
         Dim dlgFeat As frmEditFeature
         Dim sMsg As String
-        Dim iID, ivoid As Integer
+        Dim iID, lret As Integer
         Dim rs As Recordset
-        Dim hCurrCol As IntPtr
+        Dim lhWnd As IntPtr
 
         Try
             If RequestProcessesStop() Then Exit Sub
@@ -540,9 +540,9 @@ Partial Public Class frmProfile
             ' here, which is what the duplicate check in btnAddTemplate_Click searches.
             rs.Fields("CP_DETAIL_ID").Value = 0
             rs.Fields("CP_NAME").Value = "Noname"
-            rs.Fields("CP_TYPE").Value = 8
+            rs.Fields("CP_TYPE").Value = vbString
             rs.Fields("CP_FORMAT").Value = System.DBNull.Value
-            rs.Fields("CP_IMPORTANCE").Value = 1
+            rs.Fields("CP_IMPORTANCE").Value = ciImpNormal
             rs.Fields("CP_DATE").Value = Now
             rs.Fields("CP_URL").Value = 0
             rs.Update()
@@ -551,7 +551,7 @@ Partial Public Class frmProfile
 
             ' The active window is saved so focus can be handed back to it after the modal dialog
             ' closes.
-            hCurrCol = clsSysAPI.GetActiveWindow()
+            lhWnd = clsSysAPI.GetActiveWindow()
             dlgFeat = New frmEditFeature
             dlgFeat.sSQL = "SELECT * FROM CONTACT_PROFILES WHERE CP_ID=" & iID
             dlgFeat.sFldID = "CP_ID"
@@ -566,8 +566,8 @@ Partial Public Class frmProfile
             dlgFeat.ShowDialog()
             dlgFeat.Dispose()
             dlgFeat = Nothing
-            ivoid = clsSysAPI.SetForegroundWindow(hCurrCol)
-            clsSysAPI.SetActiveWindow(hCurrCol)
+            lret = clsSysAPI.SetForegroundWindow(lhWnd)
+            clsSysAPI.SetActiveWindow(lhWnd)
 
             PopulateProfileList(lstProfile, lSelItemOID, bShowAll, bEditable)
             ' The new row is selected and activated so its details show straight away.
@@ -588,7 +588,6 @@ Partial Public Class frmProfile
         Dim sSQL, sMsg As String
         Dim cmbSel As MyList
         Dim sSel As String
-        Dim sCP_ID As String
         Dim iSel As Integer
 
         Try
@@ -618,11 +617,10 @@ Partial Public Class frmProfile
                 Do While Not rs1.EOF
                     ' Details flagged CTD_DEPR are skipped.
                     If Not rs1.Fields("CTD_DEPR").Value Then
-                        sCP_ID = "CP_DETAIL_ID"
                         ' Only details this contact lacks are added, because rs holds only this
                         ' contact's rows and is searched by detail ID, so applying a template
                         ' twice adds nothing the second time.
-                        If Not AdoFind(rs, sCP_ID, rs1.Fields("CTD_ID").Value) Then
+                        If Not AdoFind(rs, "CP_DETAIL_ID", rs1.Fields("CTD_ID").Value) Then
                             rs.AddNew()
                             rs.Fields("CP_ID").Value = AdoGetID("CONTACT_PROFILES")
                             rs.Fields("CP_CONTACT_ID").Value = lSelItemOID

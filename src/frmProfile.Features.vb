@@ -1,6 +1,5 @@
 Imports InTheHand.Data.Adoce
 Imports InTheHand.PocketOutlook
-Imports InTheHand.Interop
 Imports System.IO
 
 Partial Public Class frmProfile
@@ -322,7 +321,6 @@ Partial Public Class frmProfile
     Private Sub cmbDetails2_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbDetails2.SelectedIndexChanged
         'this procedure will set the details of the feature
         'based on a picked value from the cmbDetails combo
-        Dim sString As String
 
         Try
             If lstProfile.SelectedIndices.Count = 0 Then Exit Sub
@@ -331,10 +329,8 @@ Partial Public Class frmProfile
             If cmbDetails2.SelectedIndex < 0 Then Exit Sub
 
             'set the text box value
-            sString = CType(cmbDetails2.Items(cmbDetails2.SelectedIndex), String)
-            txtDetails2.Text = sString
+            txtDetails2.Text = CType(cmbDetails2.Items(cmbDetails2.SelectedIndex), String)
             lUpdatedProfileID = GetSelectedLVIKey(lstProfile)
-            sString = Nothing
         Catch ex As Exception
             MsgBox("Error setting feature: " & ex.Message)
         End Try
@@ -419,7 +415,7 @@ Partial Public Class frmProfile
                 ' gives 0, which means no lookup.
                 lDetail = NullVal(rs.Fields("CP_DETAIL_ID").Value, 0)
                 ' Features of type 7 are edited with the date picker rather than the text box.
-                If rs.Fields("CP_TYPE").Value = 7 Then
+                If rs.Fields("CP_TYPE").Value = vbDate Then
                     bDateBox = True
                 End If
                 ' A null or zero CP_URL turns the link check box and both follow-link menus off.

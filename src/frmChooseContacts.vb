@@ -190,10 +190,10 @@ Public Class frmChooseContacts
                 .FullRowSelect = True
                 ' At the designer width of 232 this gives columns of 70, 72 and 81 pixels, leaving
                 ' 9 pixels spare.
-                .Columns.Add(New ColHeader("First", CInt(.Width * 3.0 / 10), HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("Last", CInt(.Width * 3.1 / 10), HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("Company", CInt(.Width * 3.5 / 10), HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, 2))
+                .Columns.Add(New ColHeader("First", CInt(.Width * 3.0 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Last", CInt(.Width * 3.1 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Company", CInt(.Width * 3.5 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
             'Set backcolor

@@ -109,9 +109,9 @@ Public Class frmChooseFile
 
                 ' Columns take 50%, 25% and 24% of the list width, e.g. 232 px gives 116, 58 and
                 ' 56.
-                .Columns.Add(New ColHeader("File name", CInt(.Width * 5 / 10), HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("Size", CInt(.Width * 2.5 / 10), HorizontalAlignment.Right, False, 2))
-                .Columns.Add(New ColHeader("Date", CInt(.Width * 2.4 / 10), HorizontalAlignment.Left, False, 4))
+                .Columns.Add(New ColHeader("File name", CInt(.Width * 5 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Size", CInt(.Width * 2.5 / 10), HorizontalAlignment.Right, False, ColHeader.eDataType.iInteger))
+                .Columns.Add(New ColHeader("Date", CInt(.Width * 2.4 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
 
             End With
 

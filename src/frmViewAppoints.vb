@@ -492,10 +492,10 @@ Public Class frmViewAppoints
                 ' The widths are fractions of the list width and sum to 11.4 tenths. At the
                 ' designer width of 224 that gives about 128, 90 and 38 pixels, wider than the
                 ' list.
-                .Columns.Add(New ColHeader("Subject", .Width * 5.7 / 10, HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("Starts", .Width * 4 / 10, HorizontalAlignment.Left, False, 4))
-                .Columns.Add(New ColHeader("Ends", .Width * 1.7 / 10, HorizontalAlignment.Left, False, 4))
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, 2))
+                .Columns.Add(New ColHeader("Subject", .Width * 5.7 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Starts", .Width * 4 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("Ends", .Width * 1.7 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
 

@@ -287,10 +287,10 @@ Public Class frmViewCalls
                 .FullRowSelect = True
                 ' With the 225-pixel list: 90, 87.75 and 45 pixels. The zero-width ID column holds
                 ' the key, and Close/Delete reads column 2 as the open flag.
-                .Columns.Add(New ColHeader("Subject", .Width * 4 / 10, 0, False, 1))
-                .Columns.Add(New ColHeader("Date", .Width * 3.9 / 10, 0, False, 4))
-                .Columns.Add(New ColHeader("Open", .Width * 2 / 10, 0, True, 1))
-                .Columns.Add(New ColHeader("ID", 0, 0, False, 2))
+                .Columns.Add(New ColHeader("Subject", .Width * 4 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Date", .Width * 3.9 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("Open", .Width * 2 / 10, HorizontalAlignment.Left, True, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
             Me.BackColor = clrEditable3
             bUpdated = False

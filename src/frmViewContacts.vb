@@ -316,10 +316,10 @@ Public Class frmViewContacts
                 .FullRowSelect = True
                 ' The columns take 30%, 31% and 35% of the list width. For a width of 232 that
                 ' gives 70, 72 and 81 pixels, with the ID column hidden at 0.
-                .Columns.Add(New ColHeader("First", CInt(.Width * 3 / 10), HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("Last", CInt(.Width * 3.1 / 10), HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("Company", CInt(.Width * 3.5 / 10), HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, 2))
+                .Columns.Add(New ColHeader("First", CInt(.Width * 3 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Last", CInt(.Width * 3.1 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Company", CInt(.Width * 3.5 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
             Me.BackColor = clrEditable3

@@ -30,9 +30,9 @@ Public Class frmViewFiles
                 .Activation = ItemActivation.OneClick
 
                 ' The same columns as the file chooser, so SortListOnColumn sorts them the same way.
-                .Columns.Add(New ColHeader("File name", CInt(.Width * 5 / 10), HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("Size", CInt(.Width * 2.5 / 10), HorizontalAlignment.Right, False, 2))
-                .Columns.Add(New ColHeader("Date", CInt(.Width * 2.4 / 10), HorizontalAlignment.Left, False, 4))
+                .Columns.Add(New ColHeader("File name", CInt(.Width * 5 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Size", CInt(.Width * 2.5 / 10), HorizontalAlignment.Right, False, ColHeader.eDataType.iInteger))
+                .Columns.Add(New ColHeader("Date", CInt(.Width * 2.4 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
             End With
 
             Me.BackColor = clrEditable4

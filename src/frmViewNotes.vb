@@ -256,9 +256,9 @@ Public Class frmViewNotes
 
                 ' The widths are 58% and 41% of the list width. For example, a width of 225 gives
                 ' 130 and 92. The ID column has width 0, so it stays hidden.
-                .Columns.Add(New ColHeader("Subject", CInt((.Width * 5.8) / 10), HorizontalAlignment.Left, True, 1))
-                .Columns.Add(New ColHeader("Date", CInt((.Width * 4.1) / 10), HorizontalAlignment.Left, False, 4))
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, 2))
+                .Columns.Add(New ColHeader("Subject", CInt((.Width * 5.8) / 10), HorizontalAlignment.Left, True, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Date", CInt((.Width * 4.1) / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
             Me.BackColor = modGlobals.clrEditable3

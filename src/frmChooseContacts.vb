@@ -47,7 +47,6 @@ Public Class frmChooseContacts
         lstContacts.Items.Clear()
 
         'Declare variables
-        Dim i As Integer
         Dim li As ListViewItem
         Dim poiContacts As OutlookItemCollection = Nothing
         Dim pciContact As Contact = Nothing
@@ -65,7 +64,6 @@ Public Class frmChooseContacts
             ' company are left out.
             sRestricted = "[FirstName] <> " & sQuote & sQuote & " Or [LastName] <> " & sQuote & sQuote
             poiContacts = pOLA.Contacts.Items.Restrict(sRestricted)
-            i = 3  'Image
 
             'Loop through items
             For Each pciContact In poiContacts
@@ -82,7 +80,7 @@ Public Class frmChooseContacts
                     sSubItems(2) = pciContact.CompanyName
 
                     'Create and add new item
-                    li = NewListViewItem(CStr(pciContact.Oid), pciContact.FirstName, i, sSubItems)
+                    li = NewListViewItem(CStr(pciContact.Oid), pciContact.FirstName, ciIconTypePerson, sSubItems)
                     lstContacts.Items.Add(li)
 
                     'Allow events

@@ -189,7 +189,7 @@ Public Class frmChooseFile
 
             ' Image 14 marks a folder; lstFiles_ItemActivate relies on this to tell folders from
             ' files.
-            iIcon = 14
+            iIcon = ciIconFileDir
             subdirs = di.GetDirectories
 
             For Each dirNext In subdirs
@@ -224,7 +224,7 @@ Public Class frmChooseFile
                 Application.DoEvents()
             Next
 
-            iIcon = 15
+            iIcon = ciIconFileFile
             subFiles = di.GetFiles
 
             For Each fiNext In subFiles
@@ -326,7 +326,7 @@ Public Class frmChooseFile
             selectedLI = GetSelectedLVI(lstFiles)
 
             ' Folders are told from files only by the icon index set in PopulateFileList.
-            If selectedLI.ImageIndex = 14 Then
+            If selectedLI.ImageIndex = ciIconFileDir Then
                 'Navigate into selection
                 If Mid(sCurPath, Len(sCurPath), 1) <> "\" Then sCurPath = sCurPath & "\"
                 sCurPath = sCurPath & selectedLI.Text

@@ -46,7 +46,6 @@ Public Class frmViewAnniversaries
             Dim sRestr As String = "[FirstName] <> " & sA & sA & " Or [LastName] <> " & sA & sA
 
             objItms = pOLA.Contacts.Items.Restrict(sRestr)
-            Dim iImgRoleMember As Integer = 3
 
             ' A non-numeric pick such as "-" leaves -1, which lists every contact with a valid
             ' anniversary.
@@ -84,7 +83,7 @@ Public Class frmViewAnniversaries
                         Dim sNm As String = GetContactName(oCnt)
                         vSubItms(1) = oCnt.LastName
                         vSubItms(2) = Format(oCnt.Anniversary, "Short Date")
-                        lvItm = NewListViewItem(CStr(oCnt.Oid), oCnt.FirstName, iImgRoleMember, vSubItms)
+                        lvItm = NewListViewItem(CStr(oCnt.Oid), oCnt.FirstName, ciIconTypePerson, vSubItms)
                         lstContacts.Items.Add(lvItm)
                         'just in case
                         System.Windows.Forms.Application.DoEvents()

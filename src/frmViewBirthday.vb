@@ -36,7 +36,6 @@ Public Class frmViewBirthday
         Dim lviX As ListViewItem
         Dim sQ As String
         Dim sCN As String
-        Dim iInd As Integer
         Dim dtEnd As Date
         Dim dtStart As Date
         Dim dtNow As Date
@@ -64,7 +63,6 @@ Public Class frmViewBirthday
             ' name are skipped.
             sCrit = "[FirstName] <> " & sQ & sQ & " Or [LastName] <> " & sQ & sQ
             objRestrict = pOLA.Contacts.Items.Restrict(sCrit)
-            iInd = 3
 
             ' -1 means no day limit, which is what the "-" entry gives. Every contact with a valid
             ' birthday is listed.
@@ -96,7 +94,7 @@ Public Class frmViewBirthday
                         'Create a new listview item
                         sT(1) = objData.LastName
                         sT(2) = Format(objData.Birthday, "Short Date")
-                        lviX = NewListViewItem(CType(objData.Oid, String), objData.FirstName, iInd, sT)
+                        lviX = NewListViewItem(CType(objData.Oid, String), objData.FirstName, ciIconTypePerson, sT)
 
                         'Add the new row to the listview
                         lstContacts.Items.Add(lviX)

@@ -138,7 +138,7 @@ Public Class frmViewCalls
                     If Not lvi Is Nothing Then
                         With lvi
                             ' Only the list row changes here; the list is not queried again.
-                            lvi.ImageIndex = 11
+                            lvi.ImageIndex = ciIconCallClosed
                             .SubItems(2).Text = "No"
                         End With
                         lvi = Nothing
@@ -235,7 +235,7 @@ Public Class frmViewCalls
 
 
                 If Not lvi Is Nothing Then
-                    lvi.ImageIndex = 9
+                    lvi.ImageIndex = ciIconNoteFile
                     lvi = Nothing
                 End If
             End If

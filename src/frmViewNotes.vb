@@ -202,7 +202,7 @@ Public Class frmViewNotes
                 If Not oLvi Is Nothing Then
                     ' Only the item's icon changes; the list is not reloaded, so the selection is
                     ' kept.
-                    oLvi.ImageIndex = 9
+                    oLvi.ImageIndex = ciIconNoteFile
                     oLvi = Nothing
                 End If
             End If

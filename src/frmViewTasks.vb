@@ -206,7 +206,7 @@ Public Class frmViewTasks
                     txtSubject.Text = GetTaskDesc(tmpTask)
                     Dim tmpLVI As ListViewItem = GetListViewItem(lstListAppoints, CStr(lTaskID))
                     If Not tmpLVI Is Nothing Then
-                        tmpLVI.ImageIndex = 16
+                        tmpLVI.ImageIndex = ciIconTaskOff
                         tmpLVI = Nothing
                     End If
                 Else

@@ -143,7 +143,7 @@ Public Class frmChooseFile
         Dim curSubItem As ListViewItem.ListViewSubItem
         Dim sCrumbs() As String
         Dim I As Integer
-        Dim mnuID As Integer
+        Dim iIndex As Integer
 
         Dim di As DirectoryInfo
         Dim dirNext As DirectoryInfo
@@ -168,8 +168,8 @@ Public Class frmChooseFile
             If I = 0 Or (sCrumbs(I) <> "") Then
                 If Mid(sFolderName, Len(sFolderName), 1) <> "\" Then sFolderName = sFolderName & "\"
                 sFolderName = sFolderName & sCrumbs(I)
-                mnuID = cmbPath.Items.Add(sFolderName)
-                If sFolderName = sCurPath Then cmbPath.SelectedIndex = mnuID
+                iIndex = cmbPath.Items.Add(sFolderName)
+                If sFolderName = sCurPath Then cmbPath.SelectedIndex = iIndex
             End If
         Next
         sCrumbs = Nothing

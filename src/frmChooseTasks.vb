@@ -20,7 +20,7 @@ Public Class frmChooseTasks
         Dim oCur As InTheHand.PocketOutlook.Task
         Dim sName As String
         Dim lviCur As ListViewItem
-        Dim itmp As Integer
+        Dim iIcon As Integer
         Dim asSubs(2) As String
 
 
@@ -45,7 +45,7 @@ Public Class frmChooseTasks
                 If bProgress = False Then Exit For
 
                 sName = GetTaskName(oCur)
-                itmp = GetTaskIcon(oCur)
+                iIcon = GetTaskIcon(oCur)
 
                 ' An empty filter shows every task.
                 If sFilter = "" Or IsTaskShown(oCur, sFilter) Then
@@ -61,7 +61,7 @@ Public Class frmChooseTasks
                         asSubs(2) = ""
                     End If
 
-                    lviCur = NewListViewItem(CStr(oCur.Oid), sName, itmp, asSubs)
+                    lviCur = NewListViewItem(CStr(oCur.Oid), sName, iIcon, asSubs)
                     lstContacts.Items.Add(lviCur)
                 End If
                 ' Lets Stop, Refresh, Filter, item clicks and Close run during the loop, also

@@ -40,7 +40,7 @@ Public Class frmViewBirthday
         Dim dtStart As Date
         Dim dtNow As Date
         Dim lDaysFromB As Integer
-        Dim n As Integer
+        Dim lDaysNext As Integer
         Dim iCritDigit As Integer
 
         'Disable user input
@@ -56,7 +56,7 @@ Public Class frmViewBirthday
         lstContacts.Items.Clear()
 
         objData = Nothing
-        Dim sT(2) As String
+        Dim sSubItems(2) As String
         Try
             sQ = Chr(34)
             ' Chr(34) builds the empty-string literal, so contacts without both a first and a last
@@ -86,15 +86,15 @@ Public Class frmViewBirthday
                     ' DateValue drops the time of day, so a birthday today counts as 0 days.
                     dtNow = DateValue(Now)
                     lDaysFromB = DateDiff(DateInterval.DayOfYear, dtNow, dtStart)
-                    n = DateDiff(DateInterval.DayOfYear, dtNow, dtEnd)
-                    If (iCritDigit = -1) Or ((lDaysFromB >= 0) And (lDaysFromB <= iCritDigit)) Or ((n >= 0) And (n <= iCritDigit)) Then
+                    lDaysNext = DateDiff(DateInterval.DayOfYear, dtNow, dtEnd)
+                    If (iCritDigit = -1) Or ((lDaysFromB >= 0) And (lDaysFromB <= iCritDigit)) Or ((lDaysNext >= 0) And (lDaysNext <= iCritDigit)) Then
                         'Get the complete fullName
                         sCN = GetContactName(objData)
 
                         'Create a new listview item
-                        sT(1) = objData.LastName
-                        sT(2) = Format(objData.Birthday, "Short Date")
-                        lviX = NewListViewItem(CType(objData.Oid, String), objData.FirstName, ciIconTypePerson, sT)
+                        sSubItems(1) = objData.LastName
+                        sSubItems(2) = Format(objData.Birthday, "Short Date")
+                        lviX = NewListViewItem(CType(objData.Oid, String), objData.FirstName, ciIconTypePerson, sSubItems)
 
                         'Add the new row to the listview
                         lstContacts.Items.Add(lviX)
@@ -113,7 +113,7 @@ Public Class frmViewBirthday
         End Try
 
         lviX = Nothing
-        sT = Nothing
+        sSubItems = Nothing
 
         'Turn user input back on
         bProgress = False

@@ -54,8 +54,8 @@ Public Class frmViewDocs
             SaveAsNeeded()
             Dim hTarget As IntPtr
             Dim frmChoose As frmChooseFile
-            Dim lterm As Integer
-            Dim lterm2 As Integer
+            Dim iRow As Integer
+            Dim iResult As Integer
             Dim lvi As ListViewItem
             Dim sFile As String
             hTarget = clsSysAPI.GetActiveWindow
@@ -67,11 +67,11 @@ Public Class frmViewDocs
             sFile = sChosenText
             ' The window that was active before the file dialog opened is brought back to the
             ' front.
-            lterm2 = clsSysAPI.SetForegroundWindow(hTarget)
+            iResult = clsSysAPI.SetForegroundWindow(hTarget)
             clsSysAPI.SetActiveWindow(hTarget)
-            For lterm = 0 To lstDocs.Items.Count - 1
-                If lstDocs.Items.Item(lterm).Text = sFile Then Exit Sub
-            Next lterm
+            For iRow = 0 To lstDocs.Items.Count - 1
+                If lstDocs.Items.Item(iRow).Text = sFile Then Exit Sub
+            Next iRow
             ' This sets bUpdated through TextChanged. The new path is stored later, when the text
             ' box loses focus or another record is chosen. The list row is updated straight away
             ' so it matches.
@@ -122,8 +122,8 @@ Public Class frmViewDocs
             Dim rs As Recordset
             Dim frmChoose As frmChooseFile
             Dim hTarget As IntPtr
-            Dim lterm As Integer
-            Dim lterm2 As Integer
+            Dim iRow As Integer
+            Dim iResult As Integer
             Dim sFile As String
             hTarget = clsSysAPI.GetActiveWindow
             frmChoose = New frmChooseFile
@@ -132,12 +132,12 @@ Public Class frmViewDocs
             frmChoose = Nothing
             If sChosenText = "" Then Exit Sub
             sFile = sChosenText
-            lterm2 = clsSysAPI.SetForegroundWindow(hTarget)
+            iResult = clsSysAPI.SetForegroundWindow(hTarget)
             clsSysAPI.SetActiveWindow(hTarget)
             ' A path already in the list is not added a second time.
-            For lterm = 0 To lstDocs.Items.Count - 1
-                If lstDocs.Items.Item(lterm).Text = sFile Then Exit Sub
-            Next lterm
+            For iRow = 0 To lstDocs.Items.Count - 1
+                If lstDocs.Items.Item(iRow).Text = sFile Then Exit Sub
+            Next iRow
             rs = AdoSelectDyn(sDocSQL)
             rs.AddNew()
             ' The new ID is taken before any field is filled, because the list is reselected by it

@@ -109,7 +109,7 @@ Public Class frmViewAnniversaries
             mnuRefresh.Enabled = True
         End If
     End Sub
-    Private Sub frmChooseContacts_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmViewAnniversaries_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         Try
             ' A close during a search is cancelled and only stops the search. A second close then
             ' goes through.
@@ -125,7 +125,7 @@ Public Class frmViewAnniversaries
         End Try
     End Sub
 
-    Private Sub frmChooseContacts_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmViewAnniversaries_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Try
             With lstContacts

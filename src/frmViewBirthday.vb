@@ -124,8 +124,8 @@ Public Class frmViewBirthday
         End If
     End Sub
 
-    Private Sub frmChooseContacts_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        Const mSub As String = "frmChooseContacts_Closing"
+    Private Sub frmViewBirthday_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        Const mSub As String = "frmViewBirthday_Closing"
         Try
             ' Closing during a load cancels the close and only stops the load, because the loop is
             ' still inside DoEvents. The user has to close again.
@@ -142,8 +142,8 @@ Public Class frmViewBirthday
         End Try
     End Sub
 
-    Private Sub frmChooseContacts_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Const mSub As String = "frmChooseContacts_Load"
+    Private Sub frmViewBirthday_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Const mSub As String = "frmViewBirthday_Load"
         Try
             With lstContacts
                 .LargeImageList = lhIcons

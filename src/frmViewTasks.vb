@@ -174,7 +174,7 @@ Public Class frmViewTasks
         End Try
 	End Sub
 
-	Private Sub btnDeleteAppoint_Click()
+	Private Sub btnDeleteTask_Click()
         Dim bDeleted As Boolean
         Dim tmpTask As InTheHand.PocketOutlook.Task = Nothing
         Try
@@ -238,7 +238,7 @@ Public Class frmViewTasks
         End Try
 	End Sub
 
-	 Private Sub btnNewAppoint_Click()
+	 Private Sub btnNewTask_Click()
 		Dim iForegroundWindow, rValForegroundWindow As Integer
 		Dim rValActiveWindow As IntPtr
 
@@ -248,18 +248,18 @@ Public Class frmViewTasks
             If RequestProcessesStop() Then Exit Sub
             SaveAsNeeded()
             rValActiveWindow = GetActiveWindow()
-            Dim tmpAppoint As InTheHand.PocketOutlook.Task = Nothing
+            Dim tmpTask As InTheHand.PocketOutlook.Task = Nothing
             Try
-                tmpAppoint = pOLA.CreateTask()
-                tmpAppoint.Display()
+                tmpTask = pOLA.CreateTask()
+                tmpTask.Display()
                 ' The link below is keyed on the new task's Oid.
-                lTaskID = tmpAppoint.Oid
+                lTaskID = tmpTask.Oid
             Catch ex As Exception
                 MsgBox("Error creating task: " & ex.Message)
                 Exit Sub
             Finally
-                If Not tmpAppoint Is Nothing Then tmpAppoint.Dispose()
-                tmpAppoint = Nothing
+                If Not tmpTask Is Nothing Then tmpTask.Dispose()
+                tmpTask = Nothing
             End Try
 
             iForegroundWindow = SetForegroundWindow(rValActiveWindow)
@@ -289,8 +289,8 @@ Public Class frmViewTasks
         End Try
 	End Sub
 
-	Private Sub btnViewAppoint_Click()
-		Dim tmpAppoint As InTheHand.PocketOutlook.Task
+	Private Sub btnViewTask_Click()
+		Dim tmpTask As InTheHand.PocketOutlook.Task
 		Dim iForegroundWindow As Integer
 		Dim rValActiveWindow As IntPtr
 
@@ -300,8 +300,8 @@ Public Class frmViewTasks
             SaveAsNeeded()
             rValActiveWindow = GetActiveWindow()
             Try
-                tmpAppoint = CType(pOLA.GetItemFromOid(lTaskID, ItemType.Task), InTheHand.PocketOutlook.Task)
-                tmpAppoint.Display()
+                tmpTask = CType(pOLA.GetItemFromOid(lTaskID, ItemType.Task), InTheHand.PocketOutlook.Task)
+                tmpTask.Display()
 
                 iForegroundWindow = SetForegroundWindow(rValActiveWindow)
                 SetActiveWindow(rValActiveWindow)
@@ -313,8 +313,8 @@ Public Class frmViewTasks
                 sSQL = "DELETE FROM " & sTaskTable & " WHERE " & sTaskFldParent & "=" & lTaskValParent & " And " & sTaskFldID & "=" & lTaskID
                 AdoUpdate(sSQL)
             Finally
-                If Not tmpAppoint Is Nothing Then tmpAppoint.Dispose()
-                tmpAppoint = Nothing
+                If Not tmpTask Is Nothing Then tmpTask.Dispose()
+                tmpTask = Nothing
             End Try
 
             PopulateTasksList(lstListAppoints, sTaskSQL, sTaskFldID, sTaskTable, sTaskFldPK)
@@ -611,7 +611,7 @@ Public Class frmViewTasks
     End Sub
 
 	Private Sub mnuView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuView.Click
-		btnViewAppoint_Click()
+		btnViewTask_Click()
 	End Sub
 
 	Private Sub mnuAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAdd.Click
@@ -619,11 +619,11 @@ Public Class frmViewTasks
 	End Sub
 
 	Private Sub mnuNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNew.Click
-		btnNewAppoint_Click()
+		btnNewTask_Click()
 	End Sub
 
 	Private Sub mnuRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuRemove.Click
-		btnDeleteAppoint_Click()
+		btnDeleteTask_Click()
 	End Sub
 
 	Private Sub mnuContacts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuContacts.Click
@@ -645,7 +645,7 @@ Public Class frmViewTasks
     Private Sub lstListAppoints_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstListAppoints.SelectedIndexChanged
         Dim rs As Recordset
 
-        Dim tmpAppoint As InTheHand.PocketOutlook.Task
+        Dim tmpTask As InTheHand.PocketOutlook.Task
         Try
             If lstListAppoints.SelectedIndices.Count = 0 Then Exit Sub
             If RequestProcessesStop() Then Exit Sub
@@ -664,10 +664,10 @@ Public Class frmViewTasks
                 SetComboListIndex(cmbRole, CInt(rs.Fields(sTaskFldRole).Value))
                 SetComboListIndex(cmbStatus, CInt(rs.Fields(sTaskFldStatus).Value))
 
-                tmpAppoint = Nothing
+                tmpTask = Nothing
                 Try
-                    tmpAppoint = CType(pOLA.GetItemFromOid(lTaskID, ItemType.Task), InTheHand.PocketOutlook.Task)
-                    txtSubject.Text = GetTaskDesc(tmpAppoint)
+                    tmpTask = CType(pOLA.GetItemFromOid(lTaskID, ItemType.Task), InTheHand.PocketOutlook.Task)
+                    txtSubject.Text = GetTaskDesc(tmpTask)
                 Catch ex As Exception
                     MsgBox("Error finding task " & lTaskID & ": " & ex.Message)
                     ' A task missing from the store has its link row removed. The list item stays
@@ -675,8 +675,8 @@ Public Class frmViewTasks
                     sSQL = "DELETE FROM " & sTaskTable & " WHERE " & sTaskFldParent & "=" & lTaskValParent & " And " & sTaskFldID & "=" & lTaskID
                     AdoUpdate(sSQL)
                 Finally
-                    If Not tmpAppoint Is Nothing Then tmpAppoint.Dispose()
-                    tmpAppoint = Nothing
+                    If Not tmpTask Is Nothing Then tmpTask.Dispose()
+                    tmpTask = Nothing
                 End Try
             Else
                 cmbRole.SelectedIndex = -1
@@ -716,7 +716,7 @@ Public Class frmViewTasks
     End Sub
 
     Private Sub mnuListView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListView.Click
-        btnViewAppoint_Click()
+        btnViewTask_Click()
     End Sub
 
     Private Sub mnuListAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListAdd.Click
@@ -724,11 +724,11 @@ Public Class frmViewTasks
     End Sub
 
     Private Sub mnuListNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListNew.Click
-        btnNewAppoint_Click()
+        btnNewTask_Click()
     End Sub
 
     Private Sub mnuListRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListRemove.Click
-        btnDeleteAppoint_Click()
+        btnDeleteTask_Click()
     End Sub
 
     Private Sub mnuListContacts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListContacts.Click
@@ -748,7 +748,7 @@ Public Class frmViewTasks
     End Sub
 
     Private Sub lstListAppoints_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstListAppoints.ItemActivate
-        btnViewAppoint_Click()
+        btnViewTask_Click()
     End Sub
 
     ''' <summary>

@@ -237,7 +237,7 @@ Public Class frmChooseFile
                     Exit For
                 End If
 
-                lSize = CLng(fiNext.Length)
+                lSize = fiNext.Length
                 sSize = CStr(lSize)
 
                 curLI = New ListViewItem(fiNext.Name)

@@ -68,8 +68,8 @@ Public Class frmDateFinCalc
         bMyAction = True
 
         ' set date (midnight)
-        dtpFrom.Value = CDate(DateValue(CStr(Now)))
-        dtpTo.Value = CDate(DateValue(CStr(Now)))
+        dtpFrom.Value = DateValue(CStr(Now))
+        dtpTo.Value = DateValue(CStr(Now))
 
         ' set in
         cmbIn.SelectedIndex = 0
@@ -100,7 +100,7 @@ Public Class frmDateFinCalc
             ' Interest always uses this whole-day count, whatever unit cmbIn shows. It is negative
             ' when To is before From, which makes the interest negative. Example: sum 1000 at 6%
             ' over 90 days gives 1000 * 0.06 * 90 / 360 = 15.00.
-            intTotalNumDays = CInt(DateDiff(DateInterval.DayOfYear, CDate(dtpFrom.Value), CDate(dtpTo.Value), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+            intTotalNumDays = CInt(DateDiff(DateInterval.DayOfYear, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
             ' determine number of days
             intNumDays = 0
@@ -108,19 +108,19 @@ Public Class frmDateFinCalc
             ' must match the items added to cmbIn in the designer, or the count stays 0.
             Select Case cmbIn.SelectedItem
                 Case "days"
-                    intNumDays = CInt(DateDiff(DateInterval.DayOfYear, CDate(dtpFrom.Value), CDate(dtpTo.Value), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumDays = CInt(DateDiff(DateInterval.DayOfYear, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
                 Case "weeks"
-                    intNumDays = CInt(DateDiff(DateInterval.WeekOfYear, CDate(dtpFrom.Value), CDate(dtpTo.Value), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumDays = CInt(DateDiff(DateInterval.WeekOfYear, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
                 Case "months"
-                    intNumDays = CInt(DateDiff(DateInterval.Month, CDate(dtpFrom.Value), CDate(dtpTo.Value), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumDays = CInt(DateDiff(DateInterval.Month, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
                 Case "quarters"
-                    intNumDays = CInt(DateDiff(DateInterval.Quarter, CDate(dtpFrom.Value), CDate(dtpTo.Value), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumDays = CInt(DateDiff(DateInterval.Quarter, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
                 Case "years"
-                    intNumDays = CInt(DateDiff(DateInterval.Year, CDate(dtpFrom.Value), CDate(dtpTo.Value), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumDays = CInt(DateDiff(DateInterval.Year, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
             End Select
 

@@ -68,7 +68,7 @@ Public Class frmViewNotes
         Try
             If RequestProcessesStop() Then Exit Sub 'operation interrupted
 
-            Dim sNoteSQL As String
+            Dim sSQL As String
 
             If Me.lstListNotes.SelectedIndices.Count = 0 Then
                 Exit Sub
@@ -84,8 +84,8 @@ Public Class frmViewNotes
                 ' Clearing the boxes fires TextChanged. The flag is reset so that the empty
                 ' subject and text are never saved over the next selected note.
                 Me.bUpdated = False
-                sNoteSQL = "DELETE FROM " & Me.sNoteTable & " WHERE " & Me.sNoteFldID & "=" & CStr(Me.lNoteID)
-                AdoUpdate(sNoteSQL)
+                sSQL = "DELETE FROM " & Me.sNoteTable & " WHERE " & Me.sNoteFldID & "=" & CStr(Me.lNoteID)
+                AdoUpdate(sSQL)
                 ' Only notes turned into files have a path. DBNull or an empty value means a plain
                 ' text note with nothing on disk.
                 If Not IsDBNull(Me.vNoteFile) AndAlso Len(Me.vNoteFile) > 0 Then
@@ -325,7 +325,7 @@ Public Class frmViewNotes
             If RequestProcessesStop() Then Exit Sub 'operation interrupted
 
             Dim objRs As Recordset
-            Dim sNoteSQL As String
+            Dim sSQL As String
 
             'Stop current edition
             SaveNoteAsNeeded()
@@ -334,8 +334,8 @@ Public Class frmViewNotes
             ' previous lNoteID. Reading the new key first would save the old text into the newly
             ' selected note.
             Me.lNoteID = CInt(GetSelectedLVIKey(Me.lstListNotes))
-            sNoteSQL = "SELECT * FROM " & Me.sNoteTable & " WHERE " & Me.sNoteFldID & "=" & CStr(Me.lNoteID)
-            objRs = AdoSelect(sNoteSQL)
+            sSQL = "SELECT * FROM " & Me.sNoteTable & " WHERE " & Me.sNoteFldID & "=" & CStr(Me.lNoteID)
+            objRs = AdoSelect(sSQL)
             If Not objRs.EOF Then
                 Me.txtSubject.Text = CStr(objRs.Fields(Me.sNoteFldSubject).Value)
                 Me.vNoteFile = objRs.Fields(Me.sNoteFldFile).Value

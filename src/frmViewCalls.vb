@@ -65,10 +65,10 @@ Public Class frmViewCalls
         bUpdated = False
         bInited = True
         If lstListNotes.Items.Count = 0 Then
-            btnNewTextNote_Click()
+            btnNewCall_Click()
         End If
     End Sub
-    Private Sub btnDeleteDoc_Click()
+    Private Sub btnDeleteCall_Click()
         ' Delete the selected note (after confirmation)
         Try
             If RequestProcessesStop() Then Exit Sub
@@ -149,7 +149,7 @@ Public Class frmViewCalls
             MsgBox("Error deleting call: " & excError.Message)
         End Try
     End Sub
-    Private Sub btnNewTextNote_Click()
+    Private Sub btnNewCall_Click()
         ' Create a new note of type TEXT, write it to the db, set the current
         ' note ID to the new note ID, and focus on it in the listview.
         Try
@@ -353,11 +353,11 @@ Public Class frmViewCalls
     End Sub
 
     Private Sub mnuNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNew.Click
-        btnNewTextNote_Click()
+        btnNewCall_Click()
     End Sub
 
     Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
-        btnDeleteDoc_Click()
+        btnDeleteCall_Click()
     End Sub
 
     Private Sub lstListNotes_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstListNotes.SelectedIndexChanged
@@ -430,11 +430,11 @@ Public Class frmViewCalls
     End Sub
 
     Private Sub mnuListNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListNew.Click
-        btnNewTextNote_Click()
+        btnNewCall_Click()
     End Sub
 
     Private Sub mnuListRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListRemove.Click
-        btnDeleteDoc_Click()
+        btnDeleteCall_Click()
     End Sub
 
     Private Sub lstListNotes_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstListNotes.ItemActivate

@@ -64,7 +64,7 @@ Public Class frmViewNotes
         End If
     End Sub
 
-    Private Sub btnDeleteDoc_Click()
+    Private Sub btnDeleteNote_Click()
         Try
             If RequestProcessesStop() Then Exit Sub 'operation interrupted
 
@@ -316,7 +316,7 @@ Public Class frmViewNotes
     End Sub
 
     Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
-        Call btnDeleteDoc_Click()
+        Call btnDeleteNote_Click()
     End Sub
 
     Private Sub lstListNotes_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstListNotes.SelectedIndexChanged
@@ -389,7 +389,7 @@ Public Class frmViewNotes
     End Sub
 
     Private Sub mnuListRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListRemove.Click
-        Call btnDeleteDoc_Click()
+        Call btnDeleteNote_Click()
     End Sub
 
     Private Sub mnuListNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListNew.Click

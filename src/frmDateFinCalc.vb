@@ -20,21 +20,19 @@ Public Class frmDateFinCalc
     Private bMyAction As Boolean = False
 
     Private Sub SetupDatePicker(ByRef picker As SolviRa.DateTimePickerControl.DateTimePicker, ByRef lblOrig As System.Windows.Forms.Label)
-        Dim OldCtl As System.Windows.Forms.Control
-        OldCtl = lblOrig
 
         ' The picker is added to the label's parent and takes its place and size before the label
         ' is removed and disposed.
-        OldCtl.Parent.Controls.Add(picker)
-        OldCtl.Visible = False
+        lblOrig.Parent.Controls.Add(picker)
+        lblOrig.Visible = False
 
         With picker
-            .Location = OldCtl.Location
-            .Size = OldCtl.Size
+            .Location = lblOrig.Location
+            .Size = lblOrig.Size
         End With
 
-        OldCtl.Parent.Controls.Remove(OldCtl)
-        OldCtl.Dispose()
+        lblOrig.Parent.Controls.Remove(lblOrig)
+        lblOrig.Dispose()
     End Sub
 
     Private Sub InitDatePickers()
@@ -86,7 +84,7 @@ Public Class frmDateFinCalc
 
     ' name: CalcDateFin
     Private Sub CalcDateFin()
-        Dim intNumDays As Integer       ' number of days request (e.g, 5)
+        Dim intNumUnits As Integer      ' number of units request (e.g, 5)
         Dim intTotalNumDays As Integer  ' naumber of days
         Dim dblIntPercent As Double     ' int percent
         Dim dblSum As Double            ' base money
@@ -103,29 +101,29 @@ Public Class frmDateFinCalc
             intTotalNumDays = CInt(DateDiff(DateInterval.DayOfYear, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
             ' determine number of days
-            intNumDays = 0
-            ' Despite its name, intNumDays holds the count in the chosen unit. The strings here
+            intNumUnits = 0
+            ' intNumUnits holds the count in the chosen unit. The strings here
             ' must match the items added to cmbIn in the designer, or the count stays 0.
             Select Case cmbIn.SelectedItem
                 Case "days"
-                    intNumDays = CInt(DateDiff(DateInterval.DayOfYear, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumUnits = CInt(DateDiff(DateInterval.DayOfYear, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
                 Case "weeks"
-                    intNumDays = CInt(DateDiff(DateInterval.WeekOfYear, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumUnits = CInt(DateDiff(DateInterval.WeekOfYear, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
                 Case "months"
-                    intNumDays = CInt(DateDiff(DateInterval.Month, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumUnits = CInt(DateDiff(DateInterval.Month, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
                 Case "quarters"
-                    intNumDays = CInt(DateDiff(DateInterval.Quarter, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumUnits = CInt(DateDiff(DateInterval.Quarter, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
                 Case "years"
-                    intNumDays = CInt(DateDiff(DateInterval.Year, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
+                    intNumUnits = CInt(DateDiff(DateInterval.Year, dtpFrom.Value, dtpTo.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
 
             End Select
 
             ' # days
-            lblDateCalc.Text = CStr(intNumDays)
+            lblDateCalc.Text = CStr(intNumUnits)
 
             ' read current values
             dblSum = 0

@@ -38,7 +38,7 @@ Public Class frmChooseTasks
 
         Try
             '---Loop through PIM tasks---
-            For Each oCur In POLA.Tasks.Items()
+            For Each oCur In pOLA.Tasks.Items()
 
                 ' Stops here, between items, when another handler has cleared bProgress; items
                 ' already added stay in the list.

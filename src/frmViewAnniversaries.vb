@@ -41,9 +41,9 @@ Public Class frmViewAnniversaries
         Try
             ' NOTE: Outlook imposes a limit of 32KB on this string; however it is unlikely
             '   that Smarty will pose that problem.
-            Dim sA As String = """"
+            Dim sQuote As String = """"
             ' Only contacts with a non-empty first or last name are fetched.
-            Dim sRestr As String = "[FirstName] <> " & sA & sA & " Or [LastName] <> " & sA & sA
+            Dim sRestr As String = "[FirstName] <> " & sQuote & sQuote & " Or [LastName] <> " & sQuote & sQuote
 
             objItms = pOLA.Contacts.Items.Restrict(sRestr)
 

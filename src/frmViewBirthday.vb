@@ -36,8 +36,8 @@ Public Class frmViewBirthday
         Dim lviX As ListViewItem
         Dim sQ As String
         Dim sCN As String
-        Dim dtEnd As Date
-        Dim dtStart As Date
+        Dim dtNext As Date
+        Dim dtThen As Date
         Dim dtNow As Date
         Dim lDaysFromB As Integer
         Dim lDaysNext As Integer
@@ -81,12 +81,12 @@ Public Class frmViewBirthday
                     ' New Year. For example, today Dec 30 and birthday Jan 1 gives -363 and 2,
                     ' which falls within 2 days. DateSerial moves Feb 29 to Mar 1 in non-leap
                     ' years.
-                    dtStart = DateSerial(Year(Now), Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
-                    dtEnd = DateSerial(Year(Now) + 1, Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
+                    dtThen = DateSerial(Year(Now), Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
+                    dtNext = DateSerial(Year(Now) + 1, Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
                     ' DateValue drops the time of day, so a birthday today counts as 0 days.
                     dtNow = DateValue(Now)
-                    lDaysFromB = DateDiff(DateInterval.DayOfYear, dtNow, dtStart)
-                    lDaysNext = DateDiff(DateInterval.DayOfYear, dtNow, dtEnd)
+                    lDaysFromB = DateDiff(DateInterval.DayOfYear, dtNow, dtThen)
+                    lDaysNext = DateDiff(DateInterval.DayOfYear, dtNow, dtNext)
                     If (iCritDigit = -1) Or ((lDaysFromB >= 0) And (lDaysFromB <= iCritDigit)) Or ((lDaysNext >= 0) And (lDaysNext <= iCritDigit)) Then
                         'Get the complete fullName
                         sCN = GetContactName(objData)

@@ -109,9 +109,9 @@ Public Class frmChooseFile
 
                 ' Columns take 50%, 25% and 24% of the list width, e.g. 232 px gives 116, 58 and
                 ' 56.
-                .Columns.Add(New ColHeader("File name", CInt(.Width * 5 / 10), HorizontalAlignment.Left, False, 1))
-                .Columns.Add(New ColHeader("Size", CInt(.Width * 2.5 / 10), HorizontalAlignment.Right, False, 2))
-                .Columns.Add(New ColHeader("Date", CInt(.Width * 2.4 / 10), HorizontalAlignment.Left, False, 4))
+                .Columns.Add(New ColHeader("File name", CInt(.Width * 5 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Size", CInt(.Width * 2.5 / 10), HorizontalAlignment.Right, False, ColHeader.eDataType.iInteger))
+                .Columns.Add(New ColHeader("Date", CInt(.Width * 2.4 / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
 
             End With
 
@@ -143,7 +143,7 @@ Public Class frmChooseFile
         Dim curSubItem As ListViewItem.ListViewSubItem
         Dim sCrumbs() As String
         Dim I As Integer
-        Dim mnuID As Integer
+        Dim iIndex As Integer
 
         Dim di As DirectoryInfo
         Dim dirNext As DirectoryInfo
@@ -168,8 +168,8 @@ Public Class frmChooseFile
             If I = 0 Or (sCrumbs(I) <> "") Then
                 If Mid(sFolderName, Len(sFolderName), 1) <> "\" Then sFolderName = sFolderName & "\"
                 sFolderName = sFolderName & sCrumbs(I)
-                mnuID = cmbPath.Items.Add(sFolderName)
-                If sFolderName = sCurPath Then cmbPath.SelectedIndex = mnuID
+                iIndex = cmbPath.Items.Add(sFolderName)
+                If sFolderName = sCurPath Then cmbPath.SelectedIndex = iIndex
             End If
         Next
         sCrumbs = Nothing
@@ -189,7 +189,7 @@ Public Class frmChooseFile
 
             ' Image 14 marks a folder; lstFiles_ItemActivate relies on this to tell folders from
             ' files.
-            iIcon = 14
+            iIcon = ciIconFileDir
             subdirs = di.GetDirectories
 
             For Each dirNext In subdirs
@@ -224,7 +224,7 @@ Public Class frmChooseFile
                 Application.DoEvents()
             Next
 
-            iIcon = 15
+            iIcon = ciIconFileFile
             subFiles = di.GetFiles
 
             For Each fiNext In subFiles
@@ -237,7 +237,7 @@ Public Class frmChooseFile
                     Exit For
                 End If
 
-                lSize = CLng(fiNext.Length)
+                lSize = fiNext.Length
                 sSize = CStr(lSize)
 
                 curLI = New ListViewItem(fiNext.Name)
@@ -326,7 +326,7 @@ Public Class frmChooseFile
             selectedLI = GetSelectedLVI(lstFiles)
 
             ' Folders are told from files only by the icon index set in PopulateFileList.
-            If selectedLI.ImageIndex = 14 Then
+            If selectedLI.ImageIndex = ciIconFileDir Then
                 'Navigate into selection
                 If Mid(sCurPath, Len(sCurPath), 1) <> "\" Then sCurPath = sCurPath & "\"
                 sCurPath = sCurPath & selectedLI.Text

@@ -41,12 +41,11 @@ Public Class frmViewAnniversaries
         Try
             ' NOTE: Outlook imposes a limit of 32KB on this string; however it is unlikely
             '   that Smarty will pose that problem.
-            Dim sA As String = """"
+            Dim sQuote As String = """"
             ' Only contacts with a non-empty first or last name are fetched.
-            Dim sRestr As String = "[FirstName] <> " & sA & sA & " Or [LastName] <> " & sA & sA
+            Dim sRestr As String = "[FirstName] <> " & sQuote & sQuote & " Or [LastName] <> " & sQuote & sQuote
 
             objItms = pOLA.Contacts.Items.Restrict(sRestr)
-            Dim iImgRoleMember As Integer = 3
 
             ' A non-numeric pick such as "-" leaves -1, which lists every contact with a valid
             ' anniversary.
@@ -84,7 +83,7 @@ Public Class frmViewAnniversaries
                         Dim sNm As String = GetContactName(oCnt)
                         vSubItms(1) = oCnt.LastName
                         vSubItms(2) = Format(oCnt.Anniversary, "Short Date")
-                        lvItm = NewListViewItem(CStr(oCnt.Oid), oCnt.FirstName, iImgRoleMember, vSubItms)
+                        lvItm = NewListViewItem(CStr(oCnt.Oid), oCnt.FirstName, ciIconTypePerson, vSubItms)
                         lstContacts.Items.Add(lvItm)
                         'just in case
                         System.Windows.Forms.Application.DoEvents()
@@ -110,7 +109,7 @@ Public Class frmViewAnniversaries
             mnuRefresh.Enabled = True
         End If
     End Sub
-    Private Sub frmChooseContacts_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmViewAnniversaries_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         Try
             ' A close during a search is cancelled and only stops the search. A second close then
             ' goes through.
@@ -126,7 +125,7 @@ Public Class frmViewAnniversaries
         End Try
     End Sub
 
-    Private Sub frmChooseContacts_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmViewAnniversaries_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Try
             With lstContacts

@@ -36,12 +36,11 @@ Public Class frmViewBirthday
         Dim lviX As ListViewItem
         Dim sQ As String
         Dim sCN As String
-        Dim iInd As Integer
-        Dim dtEnd As Date
-        Dim dtStart As Date
+        Dim dtNext As Date
+        Dim dtThen As Date
         Dim dtNow As Date
         Dim lDaysFromB As Integer
-        Dim n As Integer
+        Dim lDaysNext As Integer
         Dim iCritDigit As Integer
 
         'Disable user input
@@ -57,14 +56,13 @@ Public Class frmViewBirthday
         lstContacts.Items.Clear()
 
         objData = Nothing
-        Dim sT(2) As String
+        Dim sSubItems(2) As String
         Try
             sQ = Chr(34)
             ' Chr(34) builds the empty-string literal, so contacts without both a first and a last
             ' name are skipped.
             sCrit = "[FirstName] <> " & sQ & sQ & " Or [LastName] <> " & sQ & sQ
             objRestrict = pOLA.Contacts.Items.Restrict(sCrit)
-            iInd = 3
 
             ' -1 means no day limit, which is what the "-" entry gives. Every contact with a valid
             ' birthday is listed.
@@ -83,20 +81,20 @@ Public Class frmViewBirthday
                     ' New Year. For example, today Dec 30 and birthday Jan 1 gives -363 and 2,
                     ' which falls within 2 days. DateSerial moves Feb 29 to Mar 1 in non-leap
                     ' years.
-                    dtStart = DateSerial(Year(Now), Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
-                    dtEnd = DateSerial(Year(Now) + 1, Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
+                    dtThen = DateSerial(Year(Now), Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
+                    dtNext = DateSerial(Year(Now) + 1, Month(objData.Birthday), DateAndTime.Day(objData.Birthday))
                     ' DateValue drops the time of day, so a birthday today counts as 0 days.
                     dtNow = DateValue(Now)
-                    lDaysFromB = DateDiff(DateInterval.DayOfYear, dtNow, dtStart)
-                    n = DateDiff(DateInterval.DayOfYear, dtNow, dtEnd)
-                    If (iCritDigit = -1) Or ((lDaysFromB >= 0) And (lDaysFromB <= iCritDigit)) Or ((n >= 0) And (n <= iCritDigit)) Then
+                    lDaysFromB = DateDiff(DateInterval.DayOfYear, dtNow, dtThen)
+                    lDaysNext = DateDiff(DateInterval.DayOfYear, dtNow, dtNext)
+                    If (iCritDigit = -1) Or ((lDaysFromB >= 0) And (lDaysFromB <= iCritDigit)) Or ((lDaysNext >= 0) And (lDaysNext <= iCritDigit)) Then
                         'Get the complete fullName
                         sCN = GetContactName(objData)
 
                         'Create a new listview item
-                        sT(1) = objData.LastName
-                        sT(2) = Format(objData.Birthday, "Short Date")
-                        lviX = NewListViewItem(CType(objData.Oid, String), objData.FirstName, iInd, sT)
+                        sSubItems(1) = objData.LastName
+                        sSubItems(2) = Format(objData.Birthday, "Short Date")
+                        lviX = NewListViewItem(CType(objData.Oid, String), objData.FirstName, ciIconTypePerson, sSubItems)
 
                         'Add the new row to the listview
                         lstContacts.Items.Add(lviX)
@@ -115,7 +113,7 @@ Public Class frmViewBirthday
         End Try
 
         lviX = Nothing
-        sT = Nothing
+        sSubItems = Nothing
 
         'Turn user input back on
         bProgress = False
@@ -126,8 +124,8 @@ Public Class frmViewBirthday
         End If
     End Sub
 
-    Private Sub frmChooseContacts_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        Const mSub As String = "frmChooseContacts_Closing"
+    Private Sub frmViewBirthday_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        Const mSub As String = "frmViewBirthday_Closing"
         Try
             ' Closing during a load cancels the close and only stops the load, because the loop is
             ' still inside DoEvents. The user has to close again.
@@ -144,8 +142,8 @@ Public Class frmViewBirthday
         End Try
     End Sub
 
-    Private Sub frmChooseContacts_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Const mSub As String = "frmChooseContacts_Load"
+    Private Sub frmViewBirthday_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Const mSub As String = "frmViewBirthday_Load"
         Try
             With lstContacts
                 .LargeImageList = lhIcons

@@ -65,10 +65,10 @@ Public Class frmViewCalls
         bUpdated = False
         bInited = True
         If lstListNotes.Items.Count = 0 Then
-            btnNewTextNote_Click()
+            btnNewCall_Click()
         End If
     End Sub
-    Private Sub btnDeleteDoc_Click()
+    Private Sub btnDeleteCall_Click()
         ' Delete the selected note (after confirmation)
         Try
             If RequestProcessesStop() Then Exit Sub
@@ -138,7 +138,7 @@ Public Class frmViewCalls
                     If Not lvi Is Nothing Then
                         With lvi
                             ' Only the list row changes here; the list is not queried again.
-                            lvi.ImageIndex = 11
+                            lvi.ImageIndex = ciIconCallClosed
                             .SubItems(2).Text = "No"
                         End With
                         lvi = Nothing
@@ -149,7 +149,7 @@ Public Class frmViewCalls
             MsgBox("Error deleting call: " & excError.Message)
         End Try
     End Sub
-    Private Sub btnNewTextNote_Click()
+    Private Sub btnNewCall_Click()
         ' Create a new note of type TEXT, write it to the db, set the current
         ' note ID to the new note ID, and focus on it in the listview.
         Try
@@ -235,7 +235,7 @@ Public Class frmViewCalls
 
 
                 If Not lvi Is Nothing Then
-                    lvi.ImageIndex = 9
+                    lvi.ImageIndex = ciIconNoteFile
                     lvi = Nothing
                 End If
             End If
@@ -287,10 +287,10 @@ Public Class frmViewCalls
                 .FullRowSelect = True
                 ' With the 225-pixel list: 90, 87.75 and 45 pixels. The zero-width ID column holds
                 ' the key, and Close/Delete reads column 2 as the open flag.
-                .Columns.Add(New ColHeader("Subject", .Width * 4 / 10, 0, False, 1))
-                .Columns.Add(New ColHeader("Date", .Width * 3.9 / 10, 0, False, 4))
-                .Columns.Add(New ColHeader("Open", .Width * 2 / 10, 0, True, 1))
-                .Columns.Add(New ColHeader("ID", 0, 0, False, 2))
+                .Columns.Add(New ColHeader("Subject", .Width * 4 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Date", .Width * 3.9 / 10, HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("Open", .Width * 2 / 10, HorizontalAlignment.Left, True, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
             Me.BackColor = clrEditable3
             bUpdated = False
@@ -353,11 +353,11 @@ Public Class frmViewCalls
     End Sub
 
     Private Sub mnuNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuNew.Click
-        btnNewTextNote_Click()
+        btnNewCall_Click()
     End Sub
 
     Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
-        btnDeleteDoc_Click()
+        btnDeleteCall_Click()
     End Sub
 
     Private Sub lstListNotes_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstListNotes.SelectedIndexChanged
@@ -430,11 +430,11 @@ Public Class frmViewCalls
     End Sub
 
     Private Sub mnuListNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListNew.Click
-        btnNewTextNote_Click()
+        btnNewCall_Click()
     End Sub
 
     Private Sub mnuListRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListRemove.Click
-        btnDeleteDoc_Click()
+        btnDeleteCall_Click()
     End Sub
 
     Private Sub lstListNotes_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstListNotes.ItemActivate

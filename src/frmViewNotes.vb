@@ -64,11 +64,11 @@ Public Class frmViewNotes
         End If
     End Sub
 
-    Private Sub btnDeleteDoc_Click()
+    Private Sub btnDeleteNote_Click()
         Try
             If RequestProcessesStop() Then Exit Sub 'operation interrupted
 
-            Dim sNoteSQL As String
+            Dim sSQL As String
 
             If Me.lstListNotes.SelectedIndices.Count = 0 Then
                 Exit Sub
@@ -84,8 +84,8 @@ Public Class frmViewNotes
                 ' Clearing the boxes fires TextChanged. The flag is reset so that the empty
                 ' subject and text are never saved over the next selected note.
                 Me.bUpdated = False
-                sNoteSQL = "DELETE FROM " & Me.sNoteTable & " WHERE " & Me.sNoteFldID & "=" & CStr(Me.lNoteID)
-                AdoUpdate(sNoteSQL)
+                sSQL = "DELETE FROM " & Me.sNoteTable & " WHERE " & Me.sNoteFldID & "=" & CStr(Me.lNoteID)
+                AdoUpdate(sSQL)
                 ' Only notes turned into files have a path. DBNull or an empty value means a plain
                 ' text note with nothing on disk.
                 If Not IsDBNull(Me.vNoteFile) AndAlso Len(Me.vNoteFile) > 0 Then
@@ -202,7 +202,7 @@ Public Class frmViewNotes
                 If Not oLvi Is Nothing Then
                     ' Only the item's icon changes; the list is not reloaded, so the selection is
                     ' kept.
-                    oLvi.ImageIndex = 9
+                    oLvi.ImageIndex = ciIconNoteFile
                     oLvi = Nothing
                 End If
             End If
@@ -256,9 +256,9 @@ Public Class frmViewNotes
 
                 ' The widths are 58% and 41% of the list width. For example, a width of 225 gives
                 ' 130 and 92. The ID column has width 0, so it stays hidden.
-                .Columns.Add(New ColHeader("Subject", CInt((.Width * 5.8) / 10), HorizontalAlignment.Left, True, 1))
-                .Columns.Add(New ColHeader("Date", CInt((.Width * 4.1) / 10), HorizontalAlignment.Left, False, 4))
-                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, 2))
+                .Columns.Add(New ColHeader("Subject", CInt((.Width * 5.8) / 10), HorizontalAlignment.Left, True, ColHeader.eDataType.iString))
+                .Columns.Add(New ColHeader("Date", CInt((.Width * 4.1) / 10), HorizontalAlignment.Left, False, ColHeader.eDataType.iDate))
+                .Columns.Add(New ColHeader("ID", 0, HorizontalAlignment.Left, False, ColHeader.eDataType.iInteger))
             End With
 
             Me.BackColor = modGlobals.clrEditable3
@@ -316,7 +316,7 @@ Public Class frmViewNotes
     End Sub
 
     Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
-        Call btnDeleteDoc_Click()
+        Call btnDeleteNote_Click()
     End Sub
 
     Private Sub lstListNotes_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstListNotes.SelectedIndexChanged
@@ -325,7 +325,7 @@ Public Class frmViewNotes
             If RequestProcessesStop() Then Exit Sub 'operation interrupted
 
             Dim objRs As Recordset
-            Dim sNoteSQL As String
+            Dim sSQL As String
 
             'Stop current edition
             SaveNoteAsNeeded()
@@ -334,8 +334,8 @@ Public Class frmViewNotes
             ' previous lNoteID. Reading the new key first would save the old text into the newly
             ' selected note.
             Me.lNoteID = CInt(GetSelectedLVIKey(Me.lstListNotes))
-            sNoteSQL = "SELECT * FROM " & Me.sNoteTable & " WHERE " & Me.sNoteFldID & "=" & CStr(Me.lNoteID)
-            objRs = AdoSelect(sNoteSQL)
+            sSQL = "SELECT * FROM " & Me.sNoteTable & " WHERE " & Me.sNoteFldID & "=" & CStr(Me.lNoteID)
+            objRs = AdoSelect(sSQL)
             If Not objRs.EOF Then
                 Me.txtSubject.Text = CStr(objRs.Fields(Me.sNoteFldSubject).Value)
                 Me.vNoteFile = objRs.Fields(Me.sNoteFldFile).Value
@@ -389,7 +389,7 @@ Public Class frmViewNotes
     End Sub
 
     Private Sub mnuListRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListRemove.Click
-        Call btnDeleteDoc_Click()
+        Call btnDeleteNote_Click()
     End Sub
 
     Private Sub mnuListNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuListNew.Click

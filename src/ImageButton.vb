@@ -1,10 +1,3 @@
-Imports STR = System.String
-Imports INT = System.Int32
-Imports CHR = System.Char
-Imports BOOL = System.Boolean
-Imports DBL = System.Double
-Imports OBJ = System.Object
-
 ''' <summary>
 ''' A button that paints its image with the top-left pixel's colour made transparent, and shows a
 ''' pressed look while the mouse is down.
@@ -13,7 +6,7 @@ Public Class ImageButton
     Inherits Control
 
     Private img As Drawing.Image
-    Private bPushed As BOOL = False
+    Private bPushed As Boolean = False
     Private m_bmpOffscreen As Drawing.Bitmap
 
     Public Sub New()
@@ -66,8 +59,8 @@ Public Class ImageButton
         End If
 
         ' This centres the image; e.g. (21 - 16) / 2 = 2.5 rounds to 2.
-        Dim x As INT = CInt((Width - img.Width) / 2)
-        Dim y As INT = CInt((Height - img.Height) / 2)
+        Dim x As Integer = CInt((Width - img.Width) / 2)
+        Dim y As Integer = CInt((Height - img.Height) / 2)
         Dim drawrect As Rectangle
         If Not bPushed Then
             drawrect = New Rectangle(x, y, img.Width, img.Height)
@@ -93,11 +86,11 @@ Public Class ImageButton
 
     End Sub
 
-    Public Property Image() As OBJ
+    Public Property Image() As Object
         Get
             Return img
         End Get
-        Set(ByVal value As OBJ)
+        Set(ByVal value As Object)
             ' Any value that is not an Image throws here. Nothing is accepted.
             img = CType(value, Drawing.Image)
         End Set

@@ -56,7 +56,7 @@ Namespace InTheHand.Data.Adoce
         End Sub
         Public Property Value As Object
             Get
-                Return rs.Edit(i)
+                Return rs.GetValue(i)
             End Get
             Set(ByVal v As Object)
                 rs.SetValue(i, v)
@@ -152,7 +152,7 @@ Namespace InTheHand.Data.Adoce
             End Get
         End Property
 
-        Friend Function Edit(ByVal n As Integer) As Object
+        Friend Function GetValue(ByVal n As Integer) As Object
             If cur IsNot Nothing Then Return cur(n)
             Return rows(pos)(n)
         End Function

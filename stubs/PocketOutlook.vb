@@ -26,11 +26,11 @@ Namespace InTheHand.PocketOutlook
                 Dim item As PimItem = CType(Activator.CreateInstance(Type.GetType("InTheHand.PocketOutlook." & el.Name)), PimItem)
                 item.Oid = CInt(el.GetAttribute("Oid"))
                 PimItem.ReadProps(item, el)
-                For Each sub1 As XmlElement In el.ChildNodes
-                    If sub1.Name = "Recipient" Then
-                        PimItem.ReadProps(CType(item, Appointment).Recipients.Add(""), sub1)
+                For Each child As XmlElement In el.ChildNodes
+                    If child.Name = "Recipient" Then
+                        PimItem.ReadProps(CType(item, Appointment).Recipients.Add(""), child)
                     Else
-                        PimItem.ReadProps(item.Pattern(), sub1)
+                        PimItem.ReadProps(item.Pattern(), child)
                     End If
                 Next
                 Store.Add(item)

@@ -373,7 +373,7 @@ Module modExport
 
     End Sub
 
-    Private Sub ExportContactContacts(ByRef sout As IO.StreamWriter, ByVal sXmlTag As String, ByVal iOID As Integer, ByVal sTable As String, ByVal sContactField As String, ByVal sAppField As String, ByVal sNoteField As String, ByVal sIDField As String)
+    Private Sub ExportContactContacts(ByRef sout As IO.StreamWriter, ByVal sXmlTag As String, ByVal iOID As Integer, ByVal sTable As String, ByVal sContactField As String, ByVal sContact2Field As String, ByVal sNoteField As String, ByVal sIDField As String)
         Dim sSel As String = "select * from " & sTable & " where " & sContactField & " = " & iOID
 
         Dim rst As InTheHand.Data.Adoce.Recordset
@@ -385,7 +385,7 @@ Module modExport
         iIndent += iIndentStep
 
         Do While Not rst.EOF
-            Dim nContactOID As Integer = NullVal(rst.Fields(sAppField).Value, 0)
+            Dim nContactOID As Integer = NullVal(rst.Fields(sContact2Field).Value, 0)
             Dim sNote As String = NullVal(rst.Fields(sNoteField).Value, "")
             Dim nID As Integer = NullVal(rst.Fields(sIDField).Value, 0)
 

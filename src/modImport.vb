@@ -764,7 +764,7 @@ Module modImport
     Private Sub ImportContactContacts(ByVal iOID As Integer, _
                                      ByVal sTable As String, _
                                      ByVal sContactField As String, _
-                                     ByVal sAppField As String, _
+                                     ByVal sContact2Field As String, _
                                      ByVal sNoteField As String, _
                                      ByVal sIDField As String)
         Dim rs As Recordset
@@ -775,13 +775,13 @@ Module modImport
             If sElemName <> "data" Then Exit Do
             sSQL = "select * from " & sTable & " where " & sContactField & " = " & iOID
             rs = AdoSelectDyn(sSQL)
-            bExists = AdoFind(rs, sAppField, GetIntAttr("oid", 0))
+            bExists = AdoFind(rs, sContact2Field, GetIntAttr("oid", 0))
             If Not bExists Then
                 With rs
                     .AddNew()
                     .Fields(sIDField).Value = AdoGetID(sTable)
                     .Fields(sContactField).Value = iOID
-                    .Fields(sAppField).Value = GetIntAttr("oid", 0)
+                    .Fields(sContact2Field).Value = GetIntAttr("oid", 0)
                     .Fields(sNoteField).Value = GetStrAttr("note")
                     .Update()
                 End With

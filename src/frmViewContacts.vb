@@ -58,7 +58,7 @@ Public Class frmViewContacts
     End Sub
 
     Private Sub btnAddContact_Click()
-        Dim lShellyHWnd As IntPtr
+        Dim hActive As IntPtr
         Dim frmChooseContacts As frmChooseContacts
         Dim iResult As Integer
         Dim iRow As Integer
@@ -75,7 +75,7 @@ Public Class frmViewContacts
 
             ' The active window is captured before the dialog opens, so this screen can be brought
             ' back to the front afterwards.
-            lShellyHWnd = clsSysAPI.GetActiveWindow()
+            hActive = clsSysAPI.GetActiveWindow()
 
             frmChooseContacts = New frmChooseContacts
             frmChooseContacts.ShowDialog()
@@ -103,8 +103,8 @@ Public Class frmViewContacts
             frmChooseContacts.Dispose()
             frmChooseContacts = Nothing
 
-            iResult = clsSysAPI.SetForegroundWindow(lShellyHWnd)
-            clsSysAPI.SetActiveWindow(lShellyHWnd)
+            iResult = clsSysAPI.SetForegroundWindow(hActive)
+            clsSysAPI.SetActiveWindow(hActive)
             PopulateContactsList(lstList, sContactSQL, sContactFldID, sContactTable, sContactFldPK)
             SetListViewSelection(lstList, CStr(lContactID))
         Catch ex As Exception
@@ -202,7 +202,7 @@ Public Class frmViewContacts
     End Sub
 
     Private Sub btnViewContact_Click()
-        Dim lShellyHWnd As IntPtr
+        Dim hActive As IntPtr
         Dim iResult As Integer, frmProfile As frmProfile
         Dim con As InTheHand.PocketOutlook.Contact
 
@@ -219,15 +219,15 @@ Public Class frmViewContacts
             lSavedOID(iSaved) = lSelItemOID
             lSelItemOID = CInt(GetSelectedLVIKey(lstList))
             bSelItemCompany = False
-            lShellyHWnd = clsSysAPI.GetActiveWindow()
+            hActive = clsSysAPI.GetActiveWindow()
             Cursor.Current = Cursors.WaitCursor
             frmProfile = New frmProfile
             Cursor.Current = Cursors.Default
             frmProfile.ShowDialog()
             frmProfile.Dispose()
             frmProfile = Nothing
-            iResult = clsSysAPI.SetForegroundWindow(lShellyHWnd)
-            clsSysAPI.SetActiveWindow(lShellyHWnd)
+            iResult = clsSysAPI.SetForegroundWindow(hActive)
+            clsSysAPI.SetActiveWindow(hActive)
             lSelItemOID = lSavedOID(iSaved)
 
             con = Nothing

@@ -9,7 +9,7 @@ Partial Public Class frmMain
         Dim oC As InTheHand.PocketOutlook.Contact
         Dim iCo As Integer
         Dim sCo As String
-        Dim Cos As InTheHand.PocketOutlook.OutlookItemCollection
+        Dim oContacts As InTheHand.PocketOutlook.OutlookItemCollection
         Dim sPar As String
         Dim sFilter As String
         Dim saFilterParts() As String
@@ -147,7 +147,7 @@ Partial Public Class frmMain
                 AdoUpdate(sSQL)
 
                 'does it have other contacts with same company?
-                Cos = Nothing
+                oContacts = Nothing
                 Try
                     sSQL = treeProfiles.SelectedNode.Tag
                     sPar = """"
@@ -159,12 +159,12 @@ Partial Public Class frmMain
                         " And [FileAs] <> ", sPar, sSQL, sPar _
                     }
                     sFilter = String.Concat(saFilterParts)
-                    Cos = pOLA.Contacts.Items.Restrict(sFilter)
+                    oContacts = pOLA.Contacts.Items.Restrict(sFilter)
                     ' Count down, because saving a new CompanyName can drop the contact out of the
                     ' restricted collection; going backwards keeps the indexes of contacts not yet
                     ' visited valid.
-                    For iCo = Cos.Count - 1 To 0 Step -1
-                        oC = Cos.Item(iCo)
+                    For iCo = oContacts.Count - 1 To 0 Step -1
+                        oC = oContacts.Item(iCo)
                         oC.CompanyName = sCo
                         oC.Save()
                         oC.Dispose()
@@ -176,8 +176,8 @@ Partial Public Class frmMain
                     MsgBox("Error renaming company members: " & ex.Message)
                     Exit Sub
                 Finally
-                    If Not Cos Is Nothing Then Cos.Dispose()
-                    Cos = Nothing
+                    If Not oContacts Is Nothing Then oContacts.Dispose()
+                    oContacts = Nothing
                 End Try
             End If
             '--------------------------------------
@@ -212,7 +212,7 @@ Partial Public Class frmMain
     Private Sub btnDetails2_Click()
         Dim sSel As String
         Dim lOid As Integer
-        Dim H As IntPtr
+        Dim hActive As IntPtr
 
         Dim oAp As InTheHand.PocketOutlook.Appointment
         Dim ts As InTheHand.PocketOutlook.Task
@@ -228,13 +228,13 @@ Partial Public Class frmMain
                 ' ends in the outer handler.
                 lOid = sSel
                 '--------------------------------------------------------------------
-                H = clsSysAPI.GetActiveWindow()
+                hActive = clsSysAPI.GetActiveWindow()
                 oAp = Nothing
                 Try
                     oAp = pOLA.GetItemFromOid(lOid, InTheHand.PocketOutlook.ItemType.Appointment)
                     oAp.Display()
-                    clsSysAPI.SetForegroundWindow(H)
-                    clsSysAPI.SetActiveWindow(H)
+                    clsSysAPI.SetForegroundWindow(hActive)
+                    clsSysAPI.SetActiveWindow(hActive)
                 Catch ex As Exception
                     MsgBox("Error finding appointment " & lOid & ": " & ex.Message)
                 Finally
@@ -250,13 +250,13 @@ Partial Public Class frmMain
                 sSel = GetSelectedLVIKey(lstList3)
                 lOid = sSel
                 '--------------------------------------------------------------------
-                H = clsSysAPI.GetActiveWindow()
+                hActive = clsSysAPI.GetActiveWindow()
                 ts = Nothing
                 Try
                     ts = pOLA.GetItemFromOid(lOid, InTheHand.PocketOutlook.ItemType.Task)
                     ts.Display()
-                    clsSysAPI.SetForegroundWindow(H)
-                    clsSysAPI.SetActiveWindow(H)
+                    clsSysAPI.SetForegroundWindow(hActive)
+                    clsSysAPI.SetActiveWindow(hActive)
                 Catch ex As Exception
                     MsgBox("Error finding task " & lOid & ": " & ex.Message)
                 Finally
@@ -276,7 +276,7 @@ Partial Public Class frmMain
 
     Private Sub btnNew2_Click()
         Dim lOid As Integer
-        Dim H As IntPtr
+        Dim hActive As IntPtr
 
         Dim oAp As InTheHand.PocketOutlook.Appointment
         Dim ts As InTheHand.PocketOutlook.Task
@@ -287,7 +287,7 @@ Partial Public Class frmMain
             '---------------------------------------------------------
             If iTabPane = 1 Then
                 'create
-                H = clsSysAPI.GetActiveWindow()
+                hActive = clsSysAPI.GetActiveWindow()
                 oAp = Nothing
                 Try
                     oAp = pOLA.CreateAppointment
@@ -298,8 +298,8 @@ Partial Public Class frmMain
                     ' Disposed here so the item is released before the list is rebuilt. Finally
                     ' then finds Nothing.
                     oAp.Dispose() : oAp = Nothing
-                    clsSysAPI.SetForegroundWindow(H)
-                    clsSysAPI.SetActiveWindow(H)
+                    clsSysAPI.SetForegroundWindow(hActive)
+                    clsSysAPI.SetActiveWindow(hActive)
                     PopulateDateAppointsList(lstList2, dtMyPickedDate, dtMyPickedDate2, txtFilter2.Text, cbFrom2.Checked, cbTo2.Checked)
                     SetListViewSelection(lstList2, CStr(lOid))
                 Catch ex As Exception
@@ -309,15 +309,15 @@ Partial Public Class frmMain
                     oAp = Nothing
                 End Try
             ElseIf iTabPane = 2 Then
-                H = clsSysAPI.GetActiveWindow()
+                hActive = clsSysAPI.GetActiveWindow()
                 ts = Nothing
                 Try
                     ts = pOLA.CreateTask
                     ts.Display()
                     lOid = ts.Oid
                     ts.Dispose() : ts = Nothing
-                    clsSysAPI.SetForegroundWindow(H)
-                    clsSysAPI.SetActiveWindow(H)
+                    clsSysAPI.SetForegroundWindow(hActive)
+                    clsSysAPI.SetActiveWindow(hActive)
                     PopulateDateTasksList(lstList3, dtMyPickedDate, dtMyPickedDate2, txtFilter3.Text, cbFrom3.Checked, cbTo3.Checked)
                     SetListViewSelection(lstList3, CStr(lOid))
                 Catch ex As Exception

@@ -111,7 +111,7 @@ Partial Public Class frmMain
 
   Private Sub btnViewCustomFeatures_Click()
     ' Declared outside both Try blocks so the Finally can reach it whichever step failed.
-    Dim theC As Contact = Nothing
+    Dim conThis As Contact = Nothing
 
     Try
       Dim frmProf As frmProfile
@@ -126,13 +126,13 @@ Partial Public Class frmMain
 
         SetSelNodeID(treeProfiles.SelectedNode)
 
-        theC = pOLA.GetItemFromOid(lSelItemOID, ItemType.Contact)
-        SetupCommonProfile(theC, bSelItemCompany)
+        conThis = pOLA.GetItemFromOid(lSelItemOID, ItemType.Contact)
+        SetupCommonProfile(conThis, bSelItemCompany)
 
         ' The contact is released before frmProfile opens. The profile form therefore depends only
         ' on what SetupCommonProfile took from it, not on this object.
-        theC.Dispose()
-        theC = Nothing
+        conThis.Dispose()
+        conThis = Nothing
 
         hWin = GetActiveWindow()
 
@@ -152,8 +152,8 @@ Partial Public Class frmMain
       ' The inner Catch handles errors first and this Finally runs afterwards. If GetItemFromOid
       ' or SetupCommonProfile failed, the contact is still held and is released here. On the
       ' normal path it was already disposed and set to Nothing, so it is not disposed twice.
-      If theC Is Nothing = False Then theC.Dispose()
-      theC = Nothing
+      If conThis Is Nothing = False Then conThis.Dispose()
+      conThis = Nothing
     End Try
   End Sub
 

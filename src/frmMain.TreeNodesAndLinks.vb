@@ -17,7 +17,7 @@ Partial Public Class frmMain
         '   We have an initialized list of items in list #2 - no other list.
 
         Dim lngSelItemOID As Integer
-        Dim APPOINT As InTheHand.PocketOutlook.Appointment
+        Dim oAppoint As InTheHand.PocketOutlook.Appointment
 
         Try
             'Make sure we have a selection
@@ -28,23 +28,23 @@ Partial Public Class frmMain
 
             'Get Selection (appointment id) and appointment object
             lngSelItemOID = CInt(GetSelectedLVIKey(lstList2))
-            ' APPOINT is reset so the Finally block disposes only an object fetched on this pass.
+            ' oAppoint is reset so the Finally block disposes only an object fetched on this pass.
             ' If the lookup throws, nothing is disposed.
-            APPOINT = Nothing
+            oAppoint = Nothing
 
             'Display item (appointment text) in detail box
             Try
                 ' The text is copied out before Finally disposes the appointment.
-                APPOINT = pOLA.GetItemFromOid(lngSelItemOID, InTheHand.PocketOutlook.ItemType.Appointment)
-                txtDetails2.Text = GetAppointDesc(APPOINT)
+                oAppoint = pOLA.GetItemFromOid(lngSelItemOID, InTheHand.PocketOutlook.ItemType.Appointment)
+                txtDetails2.Text = GetAppointDesc(oAppoint)
             Catch ex As Exception
                 ' On failure the details box keeps its previous text.
                 MsgBox("Error finding appointment " & CStr(lngSelItemOID) & ": " & ex.Message)
             Finally
-                If APPOINT IsNot Nothing Then
-                    APPOINT.Dispose()
+                If oAppoint IsNot Nothing Then
+                    oAppoint.Dispose()
                 End If
-                APPOINT = Nothing
+                oAppoint = Nothing
             End Try
             ' This runs even when the lookup failed, so the links menu follows the new selection.
             SetupLinksMenu()
@@ -257,7 +257,7 @@ Partial Public Class frmMain
         'After putting up a FORM_NEW of type COMPANY, we should have a new company entry.
         'Posts oNode as current node.
 
-        Dim CONTACT As InTheHand.PocketOutlook.Contact
+        Dim oContact As InTheHand.PocketOutlook.Contact
 
         'Add new company
         'If company or contact id exists, find the text of the id contact name and 
@@ -265,7 +265,7 @@ Partial Public Class frmMain
 
         If oNode Is Nothing Then Exit Sub
 
-        CONTACT = Nothing
+        oContact = Nothing
 
         Try
             If oNode.ImageIndex = ciIconTypeCompany Then
@@ -273,16 +273,16 @@ Partial Public Class frmMain
                 If oNode.Tag <> "<No Company>" Then
                     ' The id comes from lSelItemOID, not from oNode. It must already identify this
                     ' node's contact, as SetSelNodeID leaves it.
-                    CONTACT = pOLA.GetItemFromOid(lSelItemOID, InTheHand.PocketOutlook.ItemType.Contact)
+                    oContact = pOLA.GetItemFromOid(lSelItemOID, InTheHand.PocketOutlook.ItemType.Contact)
                     ' Tag is updated along with Text because company lookups go by the tag name.
-                    oNode.Tag = CONTACT.CompanyName
-                    oNode.Text = CONTACT.CompanyName
+                    oNode.Tag = oContact.CompanyName
+                    oNode.Text = oContact.CompanyName
                 End If
             ElseIf oNode.ImageIndex = ciIconTypePerson Then
                 ' For a person only the text changes. The Tag keeps the value that SetSelNodeID
                 ' reads the id from.
-                CONTACT = pOLA.GetItemFromOid(lSelItemOID, InTheHand.PocketOutlook.ItemType.Contact)
-                oNode.Text = GetContactName(CONTACT)
+                oContact = pOLA.GetItemFromOid(lSelItemOID, InTheHand.PocketOutlook.ItemType.Contact)
+                oNode.Text = GetContactName(oContact)
             End If
 
         Catch ex As Exception
@@ -290,10 +290,10 @@ Partial Public Class frmMain
             ' Try.
             MsgBox("Error updating node: " & ex.Message)
         Finally
-            If CONTACT IsNot Nothing Then
-                CONTACT.Dispose()
+            If oContact IsNot Nothing Then
+                oContact.Dispose()
             End If
-            CONTACT = Nothing
+            oContact = Nothing
         End Try
 
         'Select node
@@ -580,7 +580,7 @@ Partial Public Class frmMain
         'Node id of 0 = COMPANY node, id of 3 = contact node
         'Display icon #0 if new company or ICON #3 for contact.
 
-        Dim CONTACT As InTheHand.PocketOutlook.Contact
+        Dim oContact As InTheHand.PocketOutlook.Contact
 
         If oNode Is Nothing Then Exit Sub
         '---------------------------------------------------------------------
@@ -600,26 +600,26 @@ Partial Public Class frmMain
                 ' When no contact exists for the company name, an organizer contact is created
                 ' with empty first and last names, FileAs set to the company name, and its new Oid
                 ' used.
-                CONTACT = Nothing
+                oContact = Nothing
                 Try
-                    CONTACT = pOLA.CreateContact
+                    oContact = pOLA.CreateContact
                     ' This reads the tree's selected node, not oNode. Every caller shown passes
                     ' SelectedNode, so the two are the same.
-                    CONTACT.CompanyName = CStr(treeProfiles.SelectedNode.Tag)
-                    CONTACT.FirstName = ""
-                    CONTACT.LastName = ""
-                    CONTACT.FileAs = CONTACT.CompanyName
-                    CONTACT.Save()
-                    lSelItemOID = CONTACT.Oid
+                    oContact.CompanyName = CStr(treeProfiles.SelectedNode.Tag)
+                    oContact.FirstName = ""
+                    oContact.LastName = ""
+                    oContact.FileAs = oContact.CompanyName
+                    oContact.Save()
+                    lSelItemOID = oContact.Oid
                 Catch ex As Exception
                     ' If creation fails before Save returns, lSelItemOID stays 0 and the dialogs
                     ' are opened with parent id 0.
                     MsgBox("Error creating contact: " & ex.Message)
                 Finally
-                    If CONTACT IsNot Nothing Then
-                        CONTACT.Dispose()
+                    If oContact IsNot Nothing Then
+                        oContact.Dispose()
                     End If
-                    CONTACT = Nothing
+                    oContact = Nothing
                 End Try
             End If
 
